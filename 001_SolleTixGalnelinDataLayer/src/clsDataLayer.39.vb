@@ -1,0 +1,148 @@
+Imports SolleTix.Galnelin.DataLayer.clsDataLayer.DataBaseType
+Imports System.Data.Sql
+Imports System.Data.OleDb
+Imports System.Data.SqlClient
+Imports libDAAB
+Imports libMessages
+
+Partial Public Class clsDataLayer
+
+#Region "Report user defined"
+
+#Region "For Ledger Report"
+
+    Public Function fnGetReportSourceForLedger() As DataSet
+        Dim ds As DataSet
+        Dim strSQL As String = ""
+        Try
+            If conn.State = 0 Then
+                fnAttachConnection(DataBaseType.User, False)
+                conn.Open()
+            End If
+
+            If strACName = "" Then
+
+                If blnTreegrid Then
+
+                    If blnShowNetAmtForGrpEntry = False Then
+
+                        strSQL = "USP_GetReportSourceForLEDGERFromTreeGridview " & intLoggedCompanyID & ","
+
+                        strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+
+                        strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
+
+                        strSQL &= "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
+
+                        strSQL &= "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1) & ",'" & Replace(strAccounts, "'", "''") & "'," & IIf(blnTreegrid = False, 0, 1) & ""
+
+                    Else
+                        If blnentrywiseNetAmt Then
+
+                            strSQL = "USP_GetReportSourceForLEDGERFromTreeGridview_NETAMT_Club " & intLoggedCompanyID & ","
+
+                            strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+
+                            strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
+
+                            strSQL &= "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
+
+                            strSQL &= "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1) & ",'" & Replace(strAccounts, "'", "''") & "'," & IIf(blnTreegrid = False, 0, 1) & ""
+
+                        Else
+
+
+                            strSQL = "USP_GetReportSourceForLEDGERFromTreeGridview_NETAMT " & intLoggedCompanyID & ","
+
+                            strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+
+                            strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
+
+                            strSQL &= "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
+
+                            strSQL &= "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1) & ",'" & Replace(strAccounts, "'", "''") & "'," & IIf(blnTreegrid = False, 0, 1) & ""
+                        End If
+
+
+                    End If
+
+                Else
+
+                    If blnShowNetAmtForGrpEntry = False Then
+
+
+                        strSQL = "USP_GetReportSourceForLedger " & intLoggedCompanyID & ","
+
+                        strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+
+                        strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
+
+                        strSQL &= "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
+
+                        strSQL &= "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1) & ",'" & Replace(strAccounts, "'", "''") & "'," & IIf(blnTreegrid = False, 0, 1) & ""
+
+                    Else
+
+                        If blnentrywiseNetAmt Then
+                            strSQL = "USP_GetReportSourceForSummaryLEDGER_NetAmt_Club " & intLoggedCompanyID & ","
+
+                            strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+
+                            strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
+
+                            strSQL &= "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
+
+                            strSQL &= "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1) & ",'" & Replace(strAccounts, "'", "''") & "'," & IIf(blnTreegrid = False, 0, 1) & ""
+
+                        Else
+
+                            strSQL = "USP_GetReportSourceForSummaryLEDGER_NetAmt " & intLoggedCompanyID & ","
+
+                            strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+
+                            strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
+
+                            strSQL &= "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
+
+                            strSQL &= "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1) & ",'" & Replace(strAccounts, "'", "''") & "'," & IIf(blnTreegrid = False, 0, 1) & ""
+
+                        End If
+
+
+                    End If
+
+                End If
+
+
+            Else
+
+                strSQL = "USP_GetReportSourceForSINGLELEDGER " & intLoggedCompanyID & ","
+
+                strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+
+                strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
+
+                strSQL &= "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
+
+                strSQL &= "," & IIf(blnIsIndiSumm = False, 0, 1) & ",'" & Replace(strACName, "'", "''") & "'"
+
+            End If
+
+            ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQL)
+            Return ds
+
+        Catch ex As Exception
+            ds = Nothing
+        Finally
+            conn.Close()
+        End Try
+
+    End Function
+
+
+#End Region
+
+
+#End Region
+
+End Class
