@@ -1,0 +1,20 @@
+' Short examples of the library parts, called the way a caller would call them.
+' Usage: mono Examples.exe messages
+Module Program
+    Function Main(args As String()) As Integer
+        Dim job As String = If(args.Length > 0, args(0).ToLowerInvariant(), "")
+        Select Case job
+            Case "messages"
+                ' 002: check a form whose compulsory "Narration" field is empty
+                Dim msg As New libMessages.Personalpack.Messages.clsMessages
+                msg.Labels = New String() {"Account Name", "Narration"}
+                msg.Values = New String() {"Cash", ""}
+                msg.Types = New Integer() {0, 0}
+                Console.WriteLine(msg.fnIsValidForm())
+            Case Else
+                Console.WriteLine("usage: Examples.exe messages")
+                Return 1
+        End Select
+        Return 0
+    End Function
+End Module
