@@ -1,5 +1,5 @@
 ' Short examples of the library parts, called the way a caller would call them.
-' Usage: mono Examples.exe messages
+' Usage: mono Examples.exe messages | qr TEXT
 Module Program
     Function Main(args As String()) As Integer
         Dim job As String = If(args.Length > 0, args(0).ToLowerInvariant(), "")
@@ -11,8 +11,14 @@ Module Program
                 msg.Values = New String() {"Cash", ""}
                 msg.Types = New Integer() {0, 0}
                 Console.WriteLine(msg.fnIsValidForm())
+            Case "qr"
+                ' 001: the invoice QR code, written as a JPEG under the RepPath setting
+                Dim text As String = If(args.Length > 1, args(1), "INV-1")
+                Call New SolleTix.QrCodeGenerator().GenerateQRCode(text, "EXAMPLE", "ExampleDb")
+                Dim appSettings As New System.Configuration.AppSettingsReader
+                Console.WriteLine(IO.Path.GetFullPath(IO.Path.Combine(appSettings.GetValue("RepPath", GetType(String)), "QRCodeImage", "ExampleDb", "EXAMPLE", "EINV_QR_EXAMPLE.jpeg")))
             Case Else
-                Console.WriteLine("usage: Examples.exe messages")
+                Console.WriteLine("usage: Examples.exe messages | qr TEXT")
                 Return 1
         End Select
         Return 0

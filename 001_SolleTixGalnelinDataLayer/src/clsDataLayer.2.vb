@@ -57,6 +57,15 @@ Partial Public Class clsDataLayer
         End Set
     End Property
 
+    Public Property DT() As String
+        Get
+            Return strDT
+        End Get
+        Set(ByVal Value As String)
+            strDT = Value
+        End Set
+    End Property
+
     Public Property ItemPackingType() As String
         Get
             Return strItemPackingType
@@ -666,6 +675,13 @@ Partial Public Class clsDataLayer
         Dim cnSQL As New SqlConnection
         prcReadSettings()
         cnSQL.ConnectionString = "Data Source = " & server & "; Initial Catalog =selsaraMaster; User id =sa; password =<db-password> "
+        Return cnSQL
+    End Function
+
+    Public Function fnGetSbyMasterDBConnectionWithSa() As Data.SqlClient.SqlConnection
+        Dim cnSQL As New SqlConnection
+        prcReadSettings()
+        cnSQL.ConnectionString = "Data Source = " & server & "; Initial Catalog =sbyMaster; User id =sa; password =<db-password> "
         Return cnSQL
     End Function
 

@@ -8,29 +8,10 @@ Imports ZXing.Common
 Imports System.Drawing.Drawing2D
 
 Partial Public Class clsDataLayer
-    Dim strMSMENO As String, dtpDateOfCommencement As DateTime,
-        strGender As String, strAadharNo As String, strMobileITR As String,
-        strFatherName As String, strWard As String, strResStatus As String,
-        strAgeCategoryITR As String, strITLoginPW As String, strITAISPW As String,
-        strCO_First_Name As String, strCO_Middle_Name As String,
-        strCO_Last_Name As String, strCO_Employer_Category As String,
-        strCO_Return_Filed_Us As String, blnCO_Is_Revised_Return As Boolean,
-        dtCO_Original_Return_Date As Date, strCO_Original_Ack_No As String,
-        blnCO_Is_Audit_Applicable As Boolean, dtCO_Audit_Date As Date,
-        strCO_Auditor_Name As String, strCO_Auditor_PAN As String,
-        strCO_Auditor_Membership_No As String, strCO_Representative_Capacity As String,
-        strCO_Representative_Name As String, strCO_Representative_PAN As String,
-        strCO_CA_FirmStatus As String, strCO_CA_FRN As String,
-        strCO_CA_SignName As String, strCO_CA_SignDesig As String,
-        strCO_CA_UDIN As String, blnIsValidUpTo As Boolean, dtpValidUpTo As DateTime,
-        strLUTNO As String, strGstRange As String
-    Dim strName As String, intId As Integer, stradd1 As String,
-        stradd2 As String, stradd3 As String, stradd4 As String,
-        stremailid As String, strfax As String, strwebsite As String
-    Dim strCoDivCode As String, strCoRangeCode As String,
-        strCoAcCode As String, strServiceAcCode As String
-    Dim strCoCommCode As String, strCoCatgCode As String,
-        strCoECessCode As String, strCoHCessCode As String
+    Dim strMSMENO As String
+    Dim strName As String
+    Dim strCoDivCode As String
+    Dim strCoCommCode As String
 
     ''' <summary>
     ''' Inserts one company through usp_AddNewCompany inside a transaction and stores the scalar the

@@ -169,6 +169,21 @@ Partial Public Class clsDataLayer
     End Function
 
     ''' <summary>
+    ''' Drops the half-made database that a failed fnCreateNewDataBase leaves behind. It runs on
+    ''' the master database as sa; a failure here is ignored, as the create already failed.
+    ''' </summary>
+    Private Sub prcCleanUpDatabase(ByVal strDbName As String)
+        Dim cnMaster As SqlConnection = fnGetmasterDBConnection()
+        Try
+            strSql = "DECLARE @s nvarchar(max) = 'ALTER DATABASE ' + QUOTENAME(@DbName) + ' SET SINGLE_USER WITH ROLLBACK IMMEDIATE; DROP DATABASE ' + QUOTENAME(@DbName)" & vbCrLf & "IF DB_ID(@DbName) IS NOT NULL EXEC(@s)"
+            SqlHelper.ExecuteNonQuery(cnMaster, CommandType.Text, strSql, New SqlParameter("@DbName", strDbName))
+        Catch ex As Exception
+        Finally
+            cnMaster.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Creates the database, adds its users, runs the setup script and then records the period
     ''' under the temporary name Copy. Returns False and keeps the message in StrMsg on failure.
     ''' </summary>

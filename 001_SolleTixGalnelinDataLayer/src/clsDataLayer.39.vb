@@ -1,4 +1,4 @@
-Imports SolleTix.Galnelin.DataLayer.clsDataLayer.DataBaseType
+Imports SolleTix.Galnelin.DataLayer.clsDataLayer
 Imports System.Data.Sql
 Imports System.Data.OleDb
 Imports System.Data.SqlClient

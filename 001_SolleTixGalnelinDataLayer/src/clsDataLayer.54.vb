@@ -589,12 +589,4 @@ Partial Public Class clsDataLayer
         Return blnResult
     End Function
 
-    ''' <summary>
-    ''' Converting to Decimal gives a plain numeral for SQL text, for example a Double 1E-05 comes
-    ''' out as 0.00001. DBNull or text that is not numeric throws InvalidCastException.
-    ''' </summary>
-    Private Function fnSqlNumber(ByVal value As Object) As String
-        Return CDec(value).ToString()
-    End Function
-
 End Class

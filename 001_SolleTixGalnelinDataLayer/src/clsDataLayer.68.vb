@@ -79,7 +79,7 @@ Partial Public Class clsDataLayer
                             "'" & Format(dtTransDate, "yyyyMMdd") & "', " & dblHdrAmt & ", " & _
                             "'" & Replace(strBillNo, "'", "''") & "', " & _
                             "'" & dtBillDate & "', " & IIf(blnMemo = True, 1, 0) & ", '" & Replace(strNarration, "'", "''") & "', " & _
-                            IIf(blnLock_Status = True, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "', " & intLoggedCompanyID() & ", '" & Replace(strACName, "'", "''") & "', '" & Replace(strSalesHead, "'", "''") & "'"
+                            IIf(blnLock_Status = True, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "', " & intLoggedCompanyID & ", '" & Replace(strACName, "'", "''") & "', '" & Replace(strSalesHead, "'", "''") & "'"
             If strCostCenter = "" Then
                 StrQry &= ",Null"
             Else
@@ -97,7 +97,7 @@ Partial Public Class clsDataLayer
                 Exit Function
             End If
 
-            StrQry = "Execute Usp_DeleteDaybook " & "'" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID()
+            StrQry = "Execute Usp_DeleteDaybook " & "'" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID
             SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
 
             For i = 0 To dtTaxDltDt.Rows.Count - 1
@@ -121,23 +121,23 @@ Partial Public Class clsDataLayer
             'end of party review
             If dblPrevAmt > 0 And strOrgParty <> "" Then
                 If strTransNo <> strOrgTransNo Then
-                    StrQryOS = "usp_DelOS '" & Replace(strOrgTransNo, "'", "''") & "'," & intLoggedCompanyID()
+                    StrQryOS = "usp_DelOS '" & Replace(strOrgTransNo, "'", "''") & "'," & intLoggedCompanyID
                     SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQryOS)
                 End If
                 If Round(dblHdrAmt, 2) < Round(dblPrevAmt, 2) Or strACName <> strOrgParty Then
-                    StrQryOS = "usp_DelOs '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID()
+                    StrQryOS = "usp_DelOs '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID
                     SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQryOS)
                 End If
             End If
             StrQry = "Execute usp_insertOS " & intDocID & ", " & _
-                            "'" & Replace(strTransNo, "'", "''") & "', '" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID() & ""
+                            "'" & Replace(strTransNo, "'", "''") & "', '" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID & ""
             SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
 
             StrQryBal = "Usp_AgUpdatebalanceofSingleAC '" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID
             SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQryBal)
 
             If strOrgTransNo <> strTransNo Then
-                StrQry = "Execute Usp_DeleteDayBook_Invoice " & "'" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID()
+                StrQry = "Execute Usp_DeleteDayBook_Invoice " & "'" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID
                 SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
             End If
 
@@ -197,7 +197,7 @@ Partial Public Class clsDataLayer
                 StrQry &= "'" & Replace(strExciseHead, "'", "''") & "',"
             End If
 
-            StrQry &= dblExcisePer & "," & dblExciseAmt & "," & intLoggedCompanyID() & ",'" & Replace(strBillNo, "'", "''") & "', " & dblNetAmt & _
+            StrQry &= dblExcisePer & "," & dblExciseAmt & "," & intLoggedCompanyID & ",'" & Replace(strBillNo, "'", "''") & "', " & dblNetAmt & _
                 " , '" & Replace(strCostCenter, "'", "''") & "','" & Replace(strVehNo, "'", "''") & "'," & dblIssueTime & ",'" & Replace(strChapterHead, "'", "''") & "'," & dblCessAmt & "," & dblHECessAmt & "," & dblTaxableAmt
 
             StrQry &= ",'" & Replace(strEx_GpNo, "'", "''") & "'," & dblEx_Basic & "," & dblEx_BedPerc & "," & dblEx_Bed & "," & dblEx_CessPerc & "," & _
@@ -234,7 +234,7 @@ Partial Public Class clsDataLayer
 
             'Save Item Details
 
-            StrQry = "Execute Usp_DeleteDayBook_ItemDtl " & "'" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID()
+            StrQry = "Execute Usp_DeleteDayBook_ItemDtl " & "'" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID
             SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
 
             Dim strDtlChallanNo As String = "", strPkg As String = ""
@@ -316,7 +316,7 @@ Partial Public Class clsDataLayer
 
             If intDocID = DirectCast(clsDataLayer.DocumentID.Sales, Integer) Then
                 'Save Packing wise Item Details
-                StrQry = "Execute Usp_DeleteDayBook_ItemDtl_Packing " & "'" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID()
+                StrQry = "Execute Usp_DeleteDayBook_ItemDtl_Packing " & "'" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID
                 SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
                 If dtPackingBreakup IsNot Nothing Then
                     For i = 0 To dtPackingBreakup.Rows.Count - 1
@@ -324,7 +324,7 @@ Partial Public Class clsDataLayer
                         DtItemDetails.DefaultView.RowFilter = "Item='" & Replace(strItem, "'", "''") & "'"
                         If DtItemDetails.DefaultView.ToTable.Rows.Count > 0 Then
                             With dtPackingBreakup.Rows(i)
-                                StrQry = "Execute Usp_SaveDayBook_ItemDtl_Packing " & "'" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID() & ","
+                                StrQry = "Execute Usp_SaveDayBook_ItemDtl_Packing " & "'" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ","
                                 StrQry &= .Item("DIP_SRNO") & "," & .Item("DIP_PackNo") & ",'" & Replace(.Item("DIP_Packing"), "'", "''") & "'"
                                 StrQry &= ",'" & Replace(.Item("DIP_PkgType"), "'", "''") & "'," & IIf(IsDBNull(.Item("DIP_Nos")) = True, 0, .Item("DIP_Nos"))
 
@@ -360,8 +360,8 @@ Partial Public Class clsDataLayer
                 StrQry &= "'" & Replace(strNarration, "'", "''") & "', " & _
                         "'', 0, '', 0, " & _
                         "'" & Replace(strUserID, "'", "''") & "', " & _
-                        "" & intLoggedCompanyID() & ", " & _
-                        "" & intLoggedPeriodID() & ", '" & Replace(strCashAc, "'", "''") & "'"
+                        "" & intLoggedCompanyID & ", " & _
+                        "" & intLoggedPeriodID & ", '" & Replace(strCashAc, "'", "''") & "'"
 
 
                 StrQry &= ",'" & Replace(strACName, "'", "''") & "','" & "" & "'" & ",'" & "" & "',"
@@ -385,7 +385,7 @@ Partial Public Class clsDataLayer
                     Exit Function
                 End If
 
-                StrQry = "USP_DeletePaymentEntryDtl  " & "'" & Replace(strCashTransNo, "'", "''") & "'," & intLoggedCompanyID()
+                StrQry = "USP_DeletePaymentEntryDtl  " & "'" & Replace(strCashTransNo, "'", "''") & "'," & intLoggedCompanyID
                 SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
 
                 StrQry = "USP_SavePaymentDtlFORMAH   " & _
@@ -402,7 +402,7 @@ Partial Public Class clsDataLayer
 
                 StrQry &= "Null"
 
-                StrQry &= "," & intLoggedCompanyID() & "," & intGrpCoId
+                StrQry &= "," & intLoggedCompanyID & "," & intGrpCoId
                 SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
 
                 If tmpCashTransNo <> strCashTransNo Then
@@ -411,19 +411,19 @@ Partial Public Class clsDataLayer
                     SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQryOS)
 
                     'save Cash OS   
-                    StrQry = "Execute usp_insertOS 2 ,'" & Replace(strCashTransNo, "'", "''") & "', '" & Replace(strCashAc, "'", "''") & "', " & intLoggedCompanyID() & ""
+                    StrQry = "Execute usp_insertOS 2 ,'" & Replace(strCashTransNo, "'", "''") & "', '" & Replace(strCashAc, "'", "''") & "', " & intLoggedCompanyID & ""
                     SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
                 Else
                     'save cash OS 
                     StrQryOS = "Execute Usp_DelOsForMAD '" & Replace(strCashTransNo, "'", "''") & "'," & intLoggedCompanyID
                     SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQryOS)
                     'save Cash OS   
-                    StrQry = "Execute usp_insertOS 2 ,'" & Replace(strCashTransNo, "'", "''") & "', '" & Replace(strCashAc, "'", "''") & "', " & intLoggedCompanyID() & ""
+                    StrQry = "Execute usp_insertOS 2 ,'" & Replace(strCashTransNo, "'", "''") & "', '" & Replace(strCashAc, "'", "''") & "', " & intLoggedCompanyID & ""
                     SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
 
                 End If
                 'save party OS 
-                StrQry = "Execute usp_insertOS 2, '" & Replace(strCashTransNo, "'", "''") & "', '" & Replace(strACName, "'", "''") & "', " & intLoggedCompanyID() & ""
+                StrQry = "Execute usp_insertOS 2, '" & Replace(strCashTransNo, "'", "''") & "', '" & Replace(strACName, "'", "''") & "', " & intLoggedCompanyID & ""
                 SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
                 StrQry = "USP_AgDeleteDtlForMAH '" & Replace(strCashTransNo, "'", "''") & "','" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID
                 SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)

@@ -1,7 +1,6 @@
 Imports System
 Imports System.Data
 Imports System.Data.SqlClient
-Imports System.Data.SqlDbType
 Imports libDAAB.SqlHelper
 Imports libDAAB
 Imports SolleTix.Galnelin.Common

@@ -36,11 +36,6 @@ Partial Public Class clsDataLayer
 #End Region
 
 #Region " Properties "
-    Public Property Name() As String
-    Public Property Remark() As String
-    Public Property Amount() As Double
-    Public Property State() As String
-    Public Property Tax() As DataTable
     Public Property Basic() As Double
 
 #End Region

@@ -51,7 +51,7 @@ Partial Public Class clsDataLayer
             ' A new connection is attached and opened only when the state is exactly Closed.
             ' Any other state is used as it is.
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(Personalpack.DataLayer.clsDataLayer.DataBaseType.User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 
@@ -116,7 +116,7 @@ Partial Public Class clsDataLayer
     Public Function fnDeleteSalary(ByVal intSalary_ID As Integer) As Boolean
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(Personalpack.DataLayer.clsDataLayer.DataBaseType.User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 
@@ -138,7 +138,7 @@ Partial Public Class clsDataLayer
     Public Function fnGetSalaryByCoIDYear(ByVal intCoID As Integer, ByVal strAsstYear As String) As DataTable
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(Personalpack.DataLayer.clsDataLayer.DataBaseType.User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 
@@ -184,7 +184,7 @@ Partial Public Class clsDataLayer
         Dim intNewID As Integer = 0
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(Personalpack.DataLayer.clsDataLayer.DataBaseType.User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 
@@ -244,7 +244,7 @@ Partial Public Class clsDataLayer
                                             Optional ByVal strRemarks As String = "") As Boolean
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(Personalpack.DataLayer.clsDataLayer.DataBaseType.User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 
@@ -274,7 +274,7 @@ Partial Public Class clsDataLayer
     Public Function fnDeleteBusinessIncome(ByVal intBusiness_ID As Integer) As Boolean
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(Personalpack.DataLayer.clsDataLayer.DataBaseType.User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 
@@ -296,7 +296,7 @@ Partial Public Class clsDataLayer
     Public Function fnGetBusinessIncomeByCoIDYear(ByVal intCoID As Integer, ByVal strAsstYear As String) As DataTable
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(Personalpack.DataLayer.clsDataLayer.DataBaseType.User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 
@@ -336,7 +336,7 @@ Partial Public Class clsDataLayer
         Dim intNewID As Integer = 0
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(Personalpack.DataLayer.clsDataLayer.DataBaseType.User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 
@@ -400,7 +400,7 @@ Partial Public Class clsDataLayer
                                        Optional ByVal strAIS_ID As String = "") As Boolean
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(Personalpack.DataLayer.clsDataLayer.DataBaseType.User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 
@@ -431,7 +431,7 @@ Partial Public Class clsDataLayer
     Public Function fnGetTaxPaymentsByCoIDYear(ByVal intCoID As Integer, ByVal strAsstYear As String) As DataTable
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(Personalpack.DataLayer.clsDataLayer.DataBaseType.User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 
@@ -460,7 +460,7 @@ Partial Public Class clsDataLayer
     Public Function fnDeleteTaxPayment(ByVal intPayment_ID As Integer) As Boolean
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(Personalpack.DataLayer.clsDataLayer.DataBaseType.User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 
@@ -482,7 +482,7 @@ Partial Public Class clsDataLayer
     Public Function fnGetTaxPaymentsSummary(ByVal intCoID As Integer, ByVal strAsstYear As String) As DataTable
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(Personalpack.DataLayer.clsDataLayer.DataBaseType.User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 

@@ -30,6 +30,22 @@ Partial Public Class clsDataLayer
     End Function
 
     ''' <summary>
+    ''' Keeps the daybook header of a transaction, with who deleted it, before fnDeleteTrans
+    ''' deletes it. Runs on the caller's open connection; False stops the delete.
+    ''' </summary>
+    Public Function fnInsertDayBookHdrDeletedData(ByVal cn As SqlConnection, ByVal strTransNo As String, ByVal intDocID As Integer, ByVal intUserId As Integer, ByVal intCompanyId As Integer) As Boolean
+        Try
+            SqlHelper.ExecuteNonQuery(cn, CommandType.Text, "Execute Usp_InsertDayBookHdrDeletedData @TransNo, @DocID, @UserID, @CompanyID",
+                New SqlParameter("@TransNo", strTransNo), New SqlParameter("@DocID", intDocID),
+                New SqlParameter("@UserID", intUserId), New SqlParameter("@CompanyID", intCompanyId))
+            Return True
+        Catch ex As Exception
+            StrMsg = ex.Message
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
     ''' The header is archived before anything is deleted. If archiving returns False, nothing
     ''' is deleted and False is returned.
     ''' </summary>

@@ -12,11 +12,6 @@ Partial Public Class clsDataLayer
 
 
 #Region "Enums"
-    Public Enum DataBaseType
-        Master
-        Model
-        User
-    End Enum
     Public Enum ImportType
         Display
         Script
@@ -28,6 +23,14 @@ Partial Public Class clsDataLayer
         FullAllotment
         FullRefund
         Part
+    End Enum
+    ''' <summary>
+    ''' The document ids that the sales invoice saves compare intDocID with.
+    ''' </summary>
+    Public Enum DocumentID
+        Sales = 10
+        Sales_Return = 11
+        Debit_Note = 18
     End Enum
 
 #End Region

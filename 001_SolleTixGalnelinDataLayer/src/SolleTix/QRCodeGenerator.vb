@@ -20,19 +20,18 @@ Public Class QrCodeGenerator
                 Dim appSettings As New System.Configuration.AppSettingsReader
                 Dim strPath As String
                 Dim qrContent = QrText
-                ' RepPath is joined by plain string concatenation, so it needs a trailing
-                ' backslash. For example, "C:\Rep\" with database "DB1" and transaction "T9" gives
-                ' "C:\Rep\QRCodeImage\DB1\T9\EINV_QR_T9.jpeg".
+                ' For example, RepPath "C:\Rep\" with database "DB1" and transaction "T9" gives
+                ' "C:\Rep\QRCodeImage\DB1\T9\EINV_QR_T9.jpeg", with the platform's separator.
                 strPath = appSettings.GetValue("RepPath", GetType(System.String))
                 Dim fileName As String = "EINV_QR_" + strTransNO + ".jpeg"
-                Dim QrFolder As String = strPath + "QRCodeImage\" + strDataBase + "\" + strTransNO
+                Dim QrFolder As String = Path.Combine(strPath, "QRCodeImage", strDataBase, strTransNO)
                 If Not Directory.Exists(QrFolder) Then
                     Directory.CreateDirectory(QrFolder)
-                    If System.IO.File.Exists(QrFolder + "\" + fileName) = True Then
-                        File.Delete(QrFolder + "\" + fileName)
+                    If System.IO.File.Exists(Path.Combine(QrFolder, fileName)) = True Then
+                        File.Delete(Path.Combine(QrFolder, fileName))
                     End If
                 End If
-                SaveQrCode(qrContent, QrFolder + "\" + fileName, ImageFormat.Jpeg)
+                SaveQrCode(qrContent, Path.Combine(QrFolder, fileName), ImageFormat.Jpeg)
             End If
         Catch ex As Exception
             MsgBox(ex.Message)

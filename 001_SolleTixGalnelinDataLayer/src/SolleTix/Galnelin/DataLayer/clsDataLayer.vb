@@ -21,27 +21,10 @@ Namespace SolleTix.Galnelin.DataLayer
 
     Partial Public Class clsDataLayer
 
-        Dim conn As SqlConnection
 
 #Region "Existing Methods Modified.."
 #Region "Report Parameters"
-        Dim intCompanyId As Integer
-        Dim strSecurityType As String
-        Dim strScriptType As String
-        Dim strTransNo As String
 
-        Dim dtpSdate As Date
-        Dim dtpEDate As Date
-        Dim strCriteria As String
-        Dim strCriteria1 As String
-        Dim dtpratedate As Date
-        Dim intRepType As Integer
-        Dim intHoldingType As Integer
-        Dim blnOp As Boolean
-        Dim dlbinvabove As Double
-        Dim blnForPrintRep As Boolean
-        Dim blnfornavnew As Boolean
-        Dim blnUS88 As Boolean
 
 #End Region
 #Region "Holding repotrs Methods"
@@ -360,7 +343,6 @@ Namespace SolleTix.Galnelin.DataLayer
 
         End Sub
 
-        Dim blnIgnoreZero As Boolean
         Public Property IgnoreZero() As Boolean
             Get
                 Return blnIgnoreZero
