@@ -46,6 +46,26 @@ Partial Public Class clsDataLayer
         Model = 1
         User = 2
         ppMaster = 3
+        ' The names the business layer passes: the database named by the first argument ...
+        SQL_SERVER = User
+        Company = User
+        DLPP_Company = User
+        SqlServer = User
+        DotNet = User
+        SQL = User
+        AccessType = User
+        SqlDataBase = User
+        LogMaster = User
+        ERPSQLType = User
+        MSSql = User
+        AccountsDB = User
+        SqlServerType = User
+        Transactions = User
+        DBLPP = User
+        BLPP = User
+        ' ... and, for FnCreateNewModelDb, the master and the model database.
+        MasterDb = Master
+        CompanyDb = Model
     End Enum
 
     Public Property PDFPassword() As String

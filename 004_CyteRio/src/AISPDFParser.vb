@@ -1226,8 +1226,8 @@ Public Class AISPDFParser
             ' 112A/111A report
             Dim cgDetails = details.Where(Function(d) d.IT_Head = "CG").ToList()
             If cgDetails.Count > 0 Then
-                Dim ltcgCount = cgDetails.Count(Function(d) d.IT_Schedule.Contains("LTCG"))
-                Dim stcgCount = cgDetails.Count(Function(d) d.IT_Schedule.Contains("STCG"))
+                Dim ltcgCount = Enumerable.Count(cgDetails, Function(d) d.IT_Schedule.Contains("LTCG"))
+                Dim stcgCount = Enumerable.Count(cgDetails, Function(d) d.IT_Schedule.Contains("STCG"))
             End If
 
         Catch ex As Exception

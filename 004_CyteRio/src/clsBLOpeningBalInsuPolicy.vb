@@ -4,7 +4,7 @@ Imports SolleTix
 ''' instance, then calls the data-layer method of the same name. Set the properties before calling.
 ''' </summary>
 Public Class clsBLOpeningBalInsuPolicy
-    Dim Dl As Personalpack.DataLayer.clsDataLayer
+    Dim Dl As SolleTix.Galnelin.DataLayer.clsDataLayer
     Private dtpolicyReminder As DataTable
     Private strName As String
     Private intId As Integer
@@ -281,6 +281,6 @@ Public Class clsBLOpeningBalInsuPolicy
     ''' method in the class uses this one instance.
     ''' </summary>
     Public Sub New(strdbname As String)
-        Me.Dl = New Personalpack.DataLayer.clsDataLayer(strdbname, Personalpack.DataLayer.clsDataLayer.DataBaseType.DBLPP)
+        Me.Dl = New SolleTix.Galnelin.DataLayer.clsDataLayer(strdbname, SolleTix.Galnelin.DataLayer.clsDataLayer.DataBaseType.DBLPP)
     End Sub
 End Class

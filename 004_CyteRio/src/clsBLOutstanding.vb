@@ -7,7 +7,7 @@ Imports SolleTix
 Public Class clsBLOutstanding
 
 
-    Private clsDL As Personalpack.DataLayer.clsDataLayer
+    Private clsDL As SolleTix.Galnelin.DataLayer.clsDataLayer
 
     Private strCriteria As String
     Private strType As String
@@ -577,6 +577,6 @@ Public Class clsBLOutstanding
     ''' call, so assign DBName before using them.
     ''' </summary>
     Public Sub New()
-        clsDL = New Personalpack.DataLayer.clsDataLayer()
+        clsDL = New SolleTix.Galnelin.DataLayer.clsDataLayer()
     End Sub
 End Class

@@ -5,7 +5,7 @@ Imports SolleTix.Galnelin
 ''' instead, so callers must test for Nothing before use.
 ''' </summary>
 Public Class clsBLOverBelow
-    Private clsDL As Personalpack.DataLayer.clsDataLayer
+    Private clsDL As SolleTix.Galnelin.DataLayer.clsDataLayer
     Private strdbname As String
     Private dtStartDate As Date
     Private dtEndDate As Date
@@ -163,6 +163,6 @@ Public Class clsBLOverBelow
     ''' call, so DBName must be set first.
     ''' </summary>
     Public Sub New()
-        clsDL = New Personalpack.DataLayer.clsDataLayer()
+        clsDL = New SolleTix.Galnelin.DataLayer.clsDataLayer()
     End Sub
 End Class

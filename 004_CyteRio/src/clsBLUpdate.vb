@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports System.Management
 Imports System.ComponentModel
 Imports System.Xml
-Imports Ionic.Utils.Zip
+Imports Ionic.Zip
 Imports System.Runtime.InteropServices
 Imports SolleTix.Galnelin.DataLayer
 Imports System.Data.SqlClient
