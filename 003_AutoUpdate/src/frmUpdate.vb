@@ -25,9 +25,14 @@ Public Class frmUpdate
     'load event
     Private Sub frmUpdate_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        System.Configuration.ConfigurationManager.AppSettings("DBUserName") = "update_user"
-        System.Configuration.ConfigurationManager.AppSettings("DBPWD") = "YOUR_DB_PASSWORD"
-        System.Configuration.ConfigurationManager.AppSettings("DBServer") = System.Configuration.ConfigurationManager.AppSettings("Server")
+        ' The loaded appSettings are read-only: the values go into the program's config file, and
+        ' the section is read again so that clsDataLayer sees them.
+        Dim cfg As System.Configuration.Configuration = System.Configuration.ConfigurationManager.OpenExeConfiguration(System.Configuration.ConfigurationUserLevel.None)
+        cfg.AppSettings.Settings("DBUserName").Value = "update_user"
+        cfg.AppSettings.Settings("DBPWD").Value = "YOUR_DB_PASSWORD"
+        cfg.AppSettings.Settings("DBServer").Value = System.Configuration.ConfigurationManager.AppSettings("Server")
+        cfg.Save()
+        System.Configuration.ConfigurationManager.RefreshSection("appSettings")
 
         ' The paths and the model name are read once. The update workers get them through their
         ' argument arrays instead of reading the fields.
@@ -118,14 +123,14 @@ Public Class frmUpdate
 
         'This function extract file from zip file to specified location
         Try
-            Dim objZipFile As Ionic.Utils.Zip.ZipFile
-            objZipFile = Ionic.Utils.Zip.ZipFile.Read(strZipFilePath)
+            Dim objZipFile As Ionic.Zip.ZipFile
+            objZipFile = Ionic.Zip.ZipFile.Read(strZipFilePath)
 
             Dim strBasePath As String = IO.Path.GetFullPath(If(String.IsNullOrEmpty(strExtractpath), ".", strExtractpath))
             If Not strBasePath.EndsWith(IO.Path.DirectorySeparatorChar.ToString()) Then
                 strBasePath &= IO.Path.DirectorySeparatorChar
             End If
-            For Each objEntry As Ionic.Utils.Zip.ZipEntry In objZipFile
+            For Each objEntry As Ionic.Zip.ZipEntry In objZipFile
                 Dim strTargetPath As String = IO.Path.GetFullPath(IO.Path.Combine(strBasePath, objEntry.FileName))
                 If Not strTargetPath.StartsWith(strBasePath, StringComparison.OrdinalIgnoreCase) Then
                     Return False
@@ -452,7 +457,6 @@ Public Class frmUpdate
 
         Try
             Dim blnStatus As Boolean = CBool(e.Result)
-            clsModel = New clsBLUpdate(strModelName)
             If blnStatus = True Then
                 PanMessage.Visible = True
                 PanUpdate.Visible = False

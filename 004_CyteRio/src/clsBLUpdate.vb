@@ -35,6 +35,13 @@ Public Class clsBLUpdate
         DatbaseUpdate
         CheckUpdateLocal
         None
+        ' The names the update form uses (None is NONE already).
+        CHECK_UPDATE = CheckUpdate
+        CHECK_UPDATE_LOCAL = CheckUpdateLocal
+        COPY_EXTRACTED_FILES = Copy
+        DATABASE_UPDATE = DatbaseUpdate
+        DOWNLOAD_ZIP = Download
+        EXTRACT_UPDATE = Extract
     End Enum
     Private strProcessName As String
     Private blnNoUpdates As Boolean
@@ -590,13 +597,13 @@ Public Class clsBLUpdate
 
         setStatus("Checking For database user...", status.DatbaseUpdate)
         If clsDL.UpdateDBWithUser = False Then
-            bgWorker.ReportProgress(0, "Unable to Set database user...")
+            setStatus("Unable to Set database user...", updateStatus)
             blnFlag = False
         End If
 
         setStatus("Extracting update...", status.Extract)
         If Not fnExtractFromZip(strPath, strExtractionPath) Then
-            bgWorker.ReportProgress(0, "Unable to extract update...")
+            setStatus("Unable to extract update...", updateStatus)
             blnFlag = False
         End If
 
@@ -787,7 +794,7 @@ CheckForRunningApp:
             If blnFlag Then
                 setStatus("Checking For database user...", status.DatbaseUpdate)
                 If clsDL.UpdateDBWithUser = False Then
-                    bgWorker.ReportProgress(0, "Unable to Set database user...")
+                    setStatus("Unable to Set database user...", updateStatus)
                     blnFlag = False
                 End If
             End If
@@ -933,7 +940,7 @@ CheckForRunningApp:
                 Directory.Delete(strTempDirPath, True)
             End If
             Directory.CreateDirectory(strTempDirPath)
-            strTempDirPath = strTempDirPath + strZipFilePath.Substring(strZipFilePath.LastIndexOf("\"))
+            strTempDirPath = strTempDirPath + "\" + Path.GetFileName(strZipFilePath)
             File.Copy(strZipFilePath, strTempDirPath, True)
             Dim zip As ZipFile = ZipFile.Read(strTempDirPath)
             For Each entry As ZipEntry In zip
