@@ -1,5 +1,5 @@
 ' Short examples of the library parts, called the way a caller would call them.
-' Usage: mono Examples.exe messages | qr TEXT
+' Usage: mono Examples.exe messages | qr TEXT | ais FILE PAN DOB
 Module Program
     Function Main(args As String()) As Integer
         Dim job As String = If(args.Length > 0, args(0).ToLowerInvariant(), "")
@@ -17,8 +17,18 @@ Module Program
                 Call New SolleTix.QrCodeGenerator().GenerateQRCode(text, "EXAMPLE", "ExampleDb")
                 Dim appSettings As New System.Configuration.AppSettingsReader
                 Console.WriteLine(IO.Path.GetFullPath(IO.Path.Combine(appSettings.GetValue("RepPath", GetType(String)), "QRCodeImage", "ExampleDb", "EXAMPLE", "EINV_QR_EXAMPLE.jpeg")))
+            Case "ais"
+                ' 004: preview an AIS download (.json or .pdf); a JSON file's password is the PAN in
+                ' lower case followed by the date of birth as ddMMyyyy
+                If args.Length < 4 Then Console.WriteLine("usage: Examples.exe ais FILE PAN DOB(ddMMyyyy)") : Return 1
+                Dim ais As New CyteRio.clsBLAISImport With {.JSONPassword = args(2).ToLowerInvariant() & args(3)}
+                Dim preview = ais.fnPreviewAISFile(args(1))
+                If preview.ErrorMessage <> "" Then Console.WriteLine(preview.ErrorMessage) : Return 1
+                Console.WriteLine("PAN {0}, assessment year {1}: {2} records (salary {3}, capital gains {4}, other sources {5}, business {6})",
+                    preview.PAN, preview.AssessmentYear, preview.TotalRecords, preview.SalaryCount,
+                    preview.CapitalGainsCount, preview.OtherSourcesCount, preview.BusinessCount)
             Case Else
-                Console.WriteLine("usage: Examples.exe messages | qr TEXT")
+                Console.WriteLine("usage: Examples.exe messages | qr TEXT | ais FILE PAN DOB")
                 Return 1
         End Select
         Return 0

@@ -886,10 +886,10 @@ Public Class AISPDFParser
 
             ' Extract ALL amounts (numbers with commas or decimals) in order
             ' Pattern: extract all number patterns like 1,234.56 or 1234 or 20,605
-            Dim amountMatches As MatchCollection = Regex.Matches(rowText, "(?<!\d)[\d,]+\.\d{2}|\b\d{1,3}(?:,\d{3})+\b|\b\d+\b")
+            Dim amountMatches As MatchCollection = Regex.Matches(rowText.Substring(dateMatch.Index + dateMatch.Length), "(?<!\d)[\d,]+\.\d{2}|\b\d{1,3}(?:,\d{3})+\b|\b\d+\b")
 
-            ' Tokens are counted over the whole joined text, dates and trailing characters
-            ' included.
+            ' Tokens are counted from after the date (so its day, month and year are not taken as
+            ' amounts), trailing characters included.
             If amountMatches.Count < 7 Then
                 ' Not enough amounts to map fields safely - exit
                 Return False
