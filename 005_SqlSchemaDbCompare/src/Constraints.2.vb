@@ -205,7 +205,7 @@ Public Class Triggers
         Catch ex As Exception
             ' Errors are handed to write and not rethrown, so the caller cannot tell whether the
             ' drop succeeded.
-            write(ex.Message)
+            Log.write(ex.Message)
         Finally
 
             conn.Close()
