@@ -1554,7 +1554,7 @@ Public Class clsBLCompany
             .DBName = strdbname
             .ConsigneeState = strState
             .ConsigneeStateCode = strStateCode
-            Return .fnValidateState()
+            Return .fnValidateStateAndStateCode()
         End With
     End Function
 

@@ -224,7 +224,7 @@ Public Class clsBLConsigneeMaster
             .DBName = strDBName
             .ConsigneeState = strConsigneeState
             .ConsigneeStateCode = strConsigneeStateCode
-            Return .fnValidateState
+            Return .fnValidateStateAndStateCode
         End With
     End Function
 
@@ -268,7 +268,7 @@ Public Class clsBLConsigneeMaster
         Dim dtTable As New DataTable
         With clsDataLayer
             .DBName = strDBName
-            Return .fnGetAllStateForConsigneeMaster
+            Return .fnFillComboForState
         End With
     End Function
 

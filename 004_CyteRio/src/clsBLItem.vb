@@ -503,7 +503,7 @@ Public Class clsBLItem
     Public Function fnGetUnits() As DataTable
         Dim tblUnits As New DataTable
         clsDataLayer.DBName = strDBName
-        tblUnits = clsDataLayer.fnGetUnits()
+        tblUnits = clsDataLayer.fnGetTypeDtlDLUN()
         Return tblUnits
     End Function
 
@@ -694,7 +694,7 @@ Public Class clsBLItem
             .DBName = strDBName
         End With
         Dim tblForGroup As DataTable
-        tblForGroup = clsDataLayer.fnFillItemGroupMaster
+        tblForGroup = clsDataLayer.fnGetTypeDtlDLIG
         Return tblForGroup
     End Function
 

@@ -1,0 +1,59 @@
+' Master screens through their clsBL classes: item, consignee, student and the account import.
+Public Class MastersTests
+    <Fact>
+    Public Sub NewItemIsSavedWithItsFields()
+        Dim m As Long = StandIn.Mark()
+        Dim item As New CyteRio.clsBLItem With {.DBName = "Books2024", .ItemType = "P", .ItemName = "Bolt 8mm", .Unit = "Nos", .MRP = 12.5, .UserId = 7}
+        Assert.True(item.fnAddNewItem())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Books2024" & vbTab & "SQL" & vbTab & "Execute Usp_InsertItem_Master @Id, @Type, @Name,", sql)
+        Assert.Contains("@Type='P', @Name='Bolt 8mm',", sql)
+        Assert.Contains("@Unit='Nos',", sql)
+        Assert.Contains("@MRP=12.5,", sql)
+        Assert.Contains("@UserID='7',", sql)
+    End Sub
+
+    <Fact>
+    Public Sub NewConsigneeIsSavedWithItsAddress()
+        Dim m As Long = StandIn.Mark()
+        Dim consignee As New CyteRio.clsBLConsigneeMaster With {.DBName = "Books2024", .ConsigneeName = "D'Souza Traders",
+            .ConsigneeCity = "Pune", .ConsigneeState = "Maharashtra", .ConsigneeStateCode = "27", .Distance = 150}
+        Assert.True(consignee.fnAddNewConsignee())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Books2024" & vbTab & "SQL" & vbTab & "Execute USP_SaveConsigneeMaster @ConsigneeName,", sql)
+        Assert.Contains("@ConsigneeName='D''Souza Traders',", sql)
+        Assert.Contains("@City='Pune',", sql)
+        Assert.Contains("@State='Maharashtra', @StateCode='27',", sql)
+        Assert.Contains("@Distance=150,", sql)
+    End Sub
+
+    <Fact>
+    Public Sub ConsigneeStateTheServerDoesNotListIsRefused()
+        Dim m As Long = StandIn.Mark()
+        Dim consignee As New CyteRio.clsBLConsigneeMaster With {.DBName = "Books2024", .ConsigneeState = "Maharashtra", .ConsigneeStateCode = "99"}
+        Assert.False(consignee.fnValidateState())
+        Assert.Contains("Books2024" & vbTab & "BATCH" & vbTab & "Execute Usp_ValidateState '99','Maharashtra'", StandIn.LoggedSince(m))
+    End Sub
+
+    <Fact>
+    Public Sub StudentIsRegisteredForTheCompany()
+        Dim m As Long = StandIn.Mark()
+        Dim student As New CyteRio.clsBLAccountDetails With {.DBName = "Books2024", .Ac_Name = "Asha Rao", .LoggedInCompanyId = 3,
+            .FirstName = "Asha", .BirtDate = New Date(2012, 5, 14)}
+        Assert.True(student.fnSaveStudentdtls())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Books2024" & vbTab & "SQL" & vbTab & "Execute Usp_SaveStudent_Details @Ac_Name, @CompanyId, @FirstName,", sql)
+        Assert.Contains("@Ac_Name='Asha Rao', @CompanyId=3, @FirstName='Asha',", sql)
+        Assert.Contains("@ConfirmDate=NULL, @BirthDate='2012-05-14 00:00:00.000',", sql)
+    End Sub
+
+    <Fact>
+    Public Sub ImportedAccountGoesToTheMaster()
+        Dim m As Long = StandIn.Mark()
+        Dim import As New CyteRio.clsBLImportAccountMaster("Books2024") With {.TableName = "TmpImport_7", .AccountName = "Kiran Stores",
+            .ColValMaster = "Ac_Name,Group", .UserId = "7", .LoggedInCompanyId = 3}
+        Assert.True(import.fnSaveImport_AccountMaster())
+        Assert.Contains("Books2024" & vbTab & "SQL" & vbTab & "Execute Usp_SaveImport_AccountMaster @TableName, @Ac_Name, @ColValMaster, @CompanyId, @UserID" & vbTab &
+                        "@TableName='TmpImport_7', @Ac_Name='Kiran Stores', @ColValMaster='Ac_Name,Group', @CompanyId=3, @UserID='7'", StandIn.LoggedSince(m))
+    End Sub
+End Class
