@@ -31,7 +31,7 @@ Public Class clsBLInstall
         End Set
     End Property
     Public Sub PrcSetUPuser()
-        dl.PrcSetUPuser()
+        dl.UpdateDBWithUser()
     End Sub
     Public Sub prcRestoreBackupOnNewDB()
         With dl

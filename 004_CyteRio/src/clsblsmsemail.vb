@@ -191,7 +191,7 @@ Public Class clsblSmsEmail
         Dim dt As DataTable
         With clsDl
             .DBName = strdbname
-            dt = .fnGetAccountListForSMS
+            dt = .fnGetAccountListForSMSNew
         End With
         Return dt
     End Function
