@@ -161,6 +161,16 @@ Partial Public Class clsDataLayer
     End Property
     Public Function fnGetCategory() As DataTable
 
+        ' No Catch: a failure reaches the caller, which keeps its message in ErrorMessage.
+        Try
+            If conn.State = ConnectionState.Closed Then
+                fnAttachConnection(DataBaseType.User, False)
+                conn.Open()
+            End If
+            Return SqlHelper.ExecuteDataset(conn, CommandType.StoredProcedure, "usp_GetCategory").Tables(0)
+        Finally
+            conn.Close()
+        End Try
     End Function
 
 

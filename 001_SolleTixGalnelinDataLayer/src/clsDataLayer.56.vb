@@ -40,14 +40,33 @@ Partial Public Class clsDataLayer
     End Function
     Public Function fnGetItemRate() As Double
         Try
+            If conn.State = ConnectionState.Closed Then
+                fnAttachConnection(DataBaseType.User, False)
+                conn.Open()
+            End If
+            Dim objRate As Object = SqlHelper.ExecuteScalar(conn, CommandType.Text, "Execute Usp_GetRate @ItemName, @ACName", New SqlParameter("@ItemName", If(strItemName, "")), New SqlParameter("@ACName", If(strACName, "")))
+            ' No rate row reads as 0, the same as a failure.
+            Return If(objRate Is Nothing OrElse IsDBNull(objRate), 0, CDbl(objRate))
         Catch ex As Exception
+            Return 0
         Finally
+            conn.Close()
         End Try
     End Function
     Public Function fnGetItemRateOfLastBill() As DataTable
         Try
+            If conn.State = ConnectionState.Closed Then
+                fnAttachConnection(DataBaseType.User, False)
+                conn.Open()
+            End If
+            ' Date1 goes as a yyyyMMdd number and the company is CompanyId, as the caller sets them.
+            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_getRateOfLastBill @ItemName, @ACName, @Date, @CompanyID",
+                New SqlParameter("@ItemName", If(strItemName, "")), New SqlParameter("@ACName", If(strACName, "")),
+                New SqlParameter("@Date", CInt(Format(dtdate, "yyyyMMdd"))), New SqlParameter("@CompanyID", intCompanyId)).Tables(0)
         Catch ex As Exception
+            Return Nothing
         Finally
+            conn.Close()
         End Try
     End Function
     Public Function fnGetAllSalesComboData() As DataSet

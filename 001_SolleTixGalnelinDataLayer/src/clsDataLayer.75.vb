@@ -80,6 +80,18 @@ Partial Public Class clsDataLayer
 
     Public Function fnGetReportSourceForTDSCertificates() As DataSet
 
+        Try
+            If conn.State = ConnectionState.Closed Then
+                fnAttachConnection(DataBaseType.User, False)
+                conn.Open()
+            End If
+            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute USP_GetReportSourceForTDSCertificates @CompanyID, @ACName",
+                New SqlParameter("@CompanyID", intLoggedCompanyID), New SqlParameter("@ACName", If(strACName, "")))
+        Catch ex As Exception
+            Return Nothing
+        Finally
+            conn.Close()
+        End Try
     End Function
 
 

@@ -772,7 +772,7 @@ Public Class clsBLSalesForMBP
             .DBName = strDBName
             ' There is no Try here, so data-layer exceptions reach the caller. The combo and grid
             ' loaders below instead return Nothing.
-            fnGetAllDataSourcesForSales = .fnGetAllDataSourcesForSales()
+            fnGetAllDataSourcesForSales = .fnGetAllSalesComboData()
         End With
 
     End Function
@@ -1510,7 +1510,7 @@ Public Class clsBLSalesForMBP
                 ' The result starts as an empty DataSet and is replaced by the data layer's
                 ' result. Any exception returns Nothing, so callers must check for Nothing as well
                 ' as for empty tables.
-                fnGetSalesDetails = .fnGetSalesDetailsforMBP()
+                fnGetSalesDetails = .fnGetSalesDetailsForMAH()
             End With
         Catch ex As Exception
             fnGetSalesDetails = Nothing
@@ -1596,7 +1596,7 @@ Public Class clsBLSalesForMBP
             .DBName = strDBName
             .LoggedCompanyId = intLoggedInCompanyId
             ' Only DBName and the LoggedIn company id are sent.
-            fngetCashHead = .fngetCashHeadForMBP()
+            fngetCashHead = .fngetCashHeadForMAH()
         End With
     End Function
 
@@ -2429,7 +2429,7 @@ Public Class clsBLSalesForMBP
             .Ac_Name = strACName
             ' The rate depends on both ItemName and Ac_Name, so the same item can return different
             ' rates for different parties.
-            fnGetItemRate = .fnGetItemRateForMBP()
+            fnGetItemRate = .fnGetItemRateForMAH()
         End With
     End Function
     Public Function fngetDispThrough() As String

@@ -228,7 +228,7 @@ Public Class clsBLSalesmah
             .LoggedPeriodId = intPeriodID
             .LoggedCompanyId = intComID
             .Doc_ID = INTDOCID
-            Return .fnGetAllDataSourcesForSales
+            Return .fnGetAllSalesComboData
         End With
 
     End Function

@@ -1,0 +1,101 @@
+' Sales bill save and delete in the three sales variants, and the GST debit/credit note, through
+' their clsBL classes against the SQL Server stand-in. The stand-in answers with no rows, so the
+' saves that read their header's ErrMsg and number from a result row end in False.
+Public Class SalesTests
+    <Fact>
+    Public Sub SalesBillSaveSendsItsHeader()
+        Dim m As Long = StandIn.Mark()
+        Dim bl As New CyteRio.clsBLSales
+        bl.DBName = "Books2024" : bl.TransactionNo = "S/0042" : bl.Doc_ID = 10 : bl.TransactionDate = #4/15/2024#
+        bl.HdrAmt = 1180 : bl.BillNo = "INV-42" : bl.Ac_Name = "O'Hare Traders" : bl.LoggedInCompanyId = 3
+        Assert.False(bl.fnSaveInvoiceEntry())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("BATCH" & vbTab & "Execute Usp_CallSaveDayBookHdr 'S/0042', 10, '20240415', 1180, '', '', 'INV-42',", sql)
+        Assert.Contains("'O''Hare Traders', 3,", sql)
+        Assert.Contains("ROLLBACK", sql)
+    End Sub
+
+    <Fact>
+    Public Sub SalesBillDeleteSendsTheUserAndCompany()
+        Dim m As Long = StandIn.Mark()
+        Dim bl As New CyteRio.clsBLSales
+        bl.DBName = "Books2024" : bl.TransactionNo = "S/0045" : bl.Doc_ID = 10 : bl.User = "9" : bl.CompanyID = 4
+        Assert.False(bl.fnDeleteTrans())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("@TransNo='S/0045', @DocID=10, @UserID=9, @CompanyID=4", sql)
+        Assert.Contains("Usp_DeleteTrans 'S/0045',4", sql)
+    End Sub
+
+    <Fact>
+    Public Sub MahSalesBillSaveChecksTheBillNoThenSendsItsHeader()
+        Dim m As Long = StandIn.Mark()
+        Dim bl As New CyteRio.clsBLSalesmah
+        bl.DBName = "Books2024" : bl.TransactionNo = "S/0043" : bl.DocumentID = 10 : bl.TransactionDate = #4/16/2024#
+        bl.HdrAmt = 590 : bl.BillNo = "INV-43" : bl.Ac_Name = "Ravi & Co" : bl.LoggedInCompanyId = 3
+        Assert.False(bl.fnSaveInvoiceEntry())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Execute USP_IsBillNoDuplicate 3,10,'INV-43','S/0043',''", sql)
+        Assert.Contains("Execute Usp_SaveDayBookHdrforSales 'S/0043', 10, '20240416', 590, 'INV-43',", sql)
+    End Sub
+
+    <Fact>
+    Public Sub MahSalesBillDeleteRemovesItAndItsOutstanding()
+        Dim m As Long = StandIn.Mark()
+        Dim bl As New CyteRio.clsBLSalesmah
+        bl.DBName = "Books2024" : bl.TransactionNo = "S/0043" : bl.LoggedInCompanyId = 3
+        Assert.True(bl.fnDeleteTrans())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Execute Usp_DeleteTrans @TransNo, @CompanyID" & vbTab & "@TransNo='S/0043', @CompanyID=3", sql)
+        Assert.Contains("Execute Usp_DelOS @TransNo, @CompanyID" & vbTab & "@TransNo='S/0043', @CompanyID=3", sql)
+        Assert.Contains("COMMIT", sql)
+    End Sub
+
+    <Fact>
+    Public Sub MbpSalesBillSaveChecksTheBillNoThenSendsItsHeader()
+        Dim m As Long = StandIn.Mark()
+        Dim bl As New CyteRio.clsBLSalesForMBP
+        bl.DBName = "Books2024" : bl.TransactionNo = "S/0044" : bl.Doc_ID = 10 : bl.TransactionDate = #4/17/2024#
+        bl.HdrAmt = 236 : bl.BillNo = "INV-44" : bl.Ac_Name = "Ravi & Co" : bl.LoggedInCompanyId = 5
+        Assert.False(bl.fnSaveInvoiceEntry())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Execute USP_IsBillNoDuplicate 5,10,'INV-44','S/0044',''", sql)
+        Assert.Contains("Execute Usp_SaveDayBookHdrforSales 'S/0044', 10, '20240417', 236, 'INV-44',", sql)
+    End Sub
+
+    <Fact>
+    Public Sub MbpSalesBillDeleteRemovesItAndItsOutstanding()
+        Dim m As Long = StandIn.Mark()
+        Dim bl As New CyteRio.clsBLSalesForMBP
+        bl.DBName = "Books2024" : bl.TransactionNo = "S/0044" : bl.BillNo = "INV-44" : bl.LoggedInCompanyId = 5
+        Assert.True(bl.fnDeleteTrans())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Execute Usp_DeleteTrans @TransNo, @CompanyID" & vbTab & "@TransNo='S/0044', @CompanyID=5", sql)
+        Assert.Contains("Execute Usp_DelOS @TransNo, @CompanyID" & vbTab & "@TransNo='S/0044', @CompanyID=5", sql)
+    End Sub
+
+    <Fact>
+    Public Sub GstNoteSavesHeaderLinesGstAndItems()
+        Dim m As Long = StandIn.Mark()
+        Dim bl As New CyteRio.clsBLPayment
+        bl.DBName = "Books2024" : bl.TransactionNo = "DN/0005" : bl.DocumentID = 18 : bl.TransactionDate = #4/20/2024#
+        bl.Amount = 118 : bl.Ac_Name = "Ravi & Co" : bl.CompanyID = 3 : bl.ChequeNo = "DN-5" : bl.ChequeDate = ""
+        bl.TaxableAmt = 100 : bl.TaxHead1 = "Input IGST" : bl.TaxAmt1 = 18 : bl.HSNCode = "7214" : bl.RefInvNo = "PB-17" : bl.Reason = "Rate difference"
+        Dim entries As New DataTable
+        entries.Columns.Add("Dr_Cr") : entries.Columns.Add("Amount", GetType(Double)) : entries.Columns.Add("Account")
+        entries.Rows.Add("Cr", 100, "Purchase Return")
+        bl.EntryTable = entries
+        Dim items As New DataTable
+        items.Columns.Add("SrNo", GetType(Integer)) : items.Columns.Add("Item") : items.Columns.Add("Units", GetType(Double)) : items.Columns.Add("Basic", GetType(Double))
+        items.Rows.Add(1, "Steel rod", 2, 50)
+        bl.ItemDetails = items
+        Assert.True(bl.fnSaveDebitCreditNoteGST())
+        Assert.Equal("DN/0005", bl.TransactionNo)
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("@TransNo='DN/0005', @DocID=18, @TransDate='20240420', @Amount=118,", sql)
+        Assert.Contains("@DrCr='C', @Amount=100, @Account='Purchase Return', @ACName='Ravi & Co'", sql)
+        Assert.Contains("@TaxHead='Input IGST', @TaxAmt=18,", sql)
+        Assert.Contains("@TaxableAmt=100, @FinalAmount=0, @HSNCode='7214', @RefInvNo='PB-17', @RefInvDate=0, @Reason='Rate difference'", sql)
+        Assert.Contains("@Item='Steel rod', @Units=2, @Basic=50, @CompanyID=3", sql)
+        Assert.Contains("COMMIT", sql)
+    End Sub
+End Class
