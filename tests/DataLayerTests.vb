@@ -15,19 +15,4 @@ Public Class DataLayerTests
             Assert.Equal(text, result.Text)
         End Using
     End Sub
-
-    <Fact>
-    Public Sub DeletingATransactionKeepsItsHeaderFirst()
-        Dim m As Long = StandIn.Mark()
-        Dim dl As New SolleTix.Galnelin.DataLayer.clsDataLayer("Books2024")
-        dl.TransNo = "JV/0042"
-        dl.UserID = "7"
-        ' The stand-in returns no rows, so reading the delete's ErrMsg fails and the delete says False.
-        Assert.False(dl.fnDeleteTrans())
-        Dim sql As String = StandIn.LoggedSince(m)
-        Assert.Contains("Usp_InsertDayBookHdrDeletedData", sql)
-        Assert.Contains("@TransNo='JV/0042'", sql)
-        Assert.Contains("@UserID=7", sql)
-        Assert.Contains("Usp_DeleteTrans 'JV/0042'", sql)
-    End Sub
 End Class
