@@ -90,8 +90,8 @@ Partial Public Class clsDataLayer
 
     Private Const strItemMasterArgs As String = " @Id, @Type, @Name, @ShortName, @ItemGroupName, @Group, @Unit, @DecimalPoints, @Remarks, @DiscAppl, @Wt, @DP, @MRP, @TaxAc, @Zip1, @Zip2, @Zip3, @Zip4, @Zip5, @UserID, @Lock, @InventoryReq, @Person, @MinStock, @IsDiscontinued, @IsCatalog, @ChapterHead, @OpBal, @Basic, @GSTPer, @HSNCode, @MaintInvent, @ItemPackingType"
 
-    ''' <summary>Saves a new item; False when the procedure fails (logged).</summary>
-    Public Function fnAddNewItem() As Boolean
+    ''' <summary>Sends the item's fields to strProc in a transaction; False when it fails (logged as strCaller).</summary>
+    Private Function fnSaveItemMaster(ByVal strProc As String, ByVal strCaller As String) As Boolean
         Dim trn As SqlTransaction = Nothing
         Try
             If conn.State = ConnectionState.Closed Then
@@ -99,12 +99,12 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             trn = conn.BeginTransaction("Item")
-            strSql = "Execute Usp_InsertItem_Master" & strItemMasterArgs
+            strSql = "Execute " & strProc & strItemMasterArgs
             SqlHelper.ExecuteNonQuery(trn, CommandType.Text, strSql, fnItemMasterParameters())
             trn.Commit()
             Return True
         Catch ex As Exception
-            Call FnLogDlError(ex, strSql, "clsDataLayer.fnAddNewItem")
+            Call FnLogDlError(ex, strSql, strCaller)
             If trn IsNot Nothing Then trn.Rollback()
             Return False
         Finally
@@ -112,26 +112,14 @@ Partial Public Class clsDataLayer
         End Try
     End Function
 
+    ''' <summary>Saves a new item; False when the procedure fails (logged).</summary>
+    Public Function fnAddNewItem() As Boolean
+        Return fnSaveItemMaster("Usp_InsertItem_Master", "clsDataLayer.fnAddNewItem")
+    End Function
+
     ''' <summary>Updates the item in Id with the same fields as fnAddNewItem.</summary>
     Public Function fnEditItem() As Boolean
-        Dim trn As SqlTransaction = Nothing
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            trn = conn.BeginTransaction("Item")
-            strSql = "Execute Usp_UpdateItem_Master" & strItemMasterArgs
-            SqlHelper.ExecuteNonQuery(trn, CommandType.Text, strSql, fnItemMasterParameters())
-            trn.Commit()
-            Return True
-        Catch ex As Exception
-            Call FnLogDlError(ex, strSql, "clsDataLayer.fnEditItem")
-            If trn IsNot Nothing Then trn.Rollback()
-            Return False
-        Finally
-            conn.Close()
-        End Try
+        Return fnSaveItemMaster("Usp_UpdateItem_Master", "clsDataLayer.fnEditItem")
     End Function
 
     ''' <summary>Deletes the item in Id: empty text when done, else the server's message.</summary>

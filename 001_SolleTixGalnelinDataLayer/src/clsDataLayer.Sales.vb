@@ -32,6 +32,38 @@ Partial Public Class clsDataLayer
         If Not dr.Table.Columns.Contains(strColumn) OrElse IsDBNull(dr(strColumn)) Then Return objDefault
         Return dr(strColumn)
     End Function
+
+    ''' <summary>
+    ''' Deletes TransNo of the company through strHdrProc, then its rows through strDtlProc, in one
+    ''' transaction. An ErrMsg from the first stays in Message and returns False.
+    ''' </summary>
+    Private Function fnDeleteHdrThenDtl(ByVal strTranName As String, ByVal strHdrProc As String, ByVal strDtlProc As String) As Boolean
+        Dim trDelete As SqlTransaction = Nothing
+        Try
+            If conn.State = ConnectionState.Closed Then
+                fnAttachConnection(DataBaseType.User, False)
+                conn.Open()
+            End If
+            trDelete = conn.BeginTransaction(strTranName)
+            Dim dsDelete As DataSet = SqlHelper.ExecuteDataset(trDelete, CommandType.Text, "Execute " & strHdrProc & " @TransNo, @CompanyID",
+                New SqlParameter("@TransNo", If(strTransNo, "")), New SqlParameter("@CompanyID", intLoggedCompanyID))
+            StrMsg = fnFirstRowText(dsDelete, "ErrMsg")
+            If StrMsg <> "" Then
+                trDelete.Rollback()
+                Return False
+            End If
+            SqlHelper.ExecuteNonQuery(trDelete, CommandType.Text, "Execute " & strDtlProc & " @TransNo, @CompanyID",
+                New SqlParameter("@TransNo", If(strTransNo, "")), New SqlParameter("@CompanyID", intLoggedCompanyID))
+            trDelete.Commit()
+            Return True
+        Catch ex As Exception
+            StrMsg = ex.Message
+            If trDelete IsNot Nothing Then trDelete.Rollback()
+            Return False
+        Finally
+            conn.Close()
+        End Try
+    End Function
 #End Region
 
 #Region "clsBLSales"
@@ -167,31 +199,7 @@ Partial Public Class clsDataLayer
     ''' An ErrMsg from the delete stays in Message and returns False.
     ''' </summary>
     Public Function fnDeleteSalesTrans() As Boolean
-        Dim trDelete As SqlTransaction = Nothing
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            trDelete = conn.BeginTransaction("Delete Sales Transaction")
-            Dim dsDelete As DataSet = SqlHelper.ExecuteDataset(trDelete, CommandType.Text, "Execute Usp_DeleteTrans @TransNo, @CompanyID",
-                New SqlParameter("@TransNo", If(strTransNo, "")), New SqlParameter("@CompanyID", intLoggedCompanyID))
-            StrMsg = fnFirstRowText(dsDelete, "ErrMsg")
-            If StrMsg <> "" Then
-                trDelete.Rollback()
-                Return False
-            End If
-            SqlHelper.ExecuteNonQuery(trDelete, CommandType.Text, "Execute Usp_DelOS @TransNo, @CompanyID",
-                New SqlParameter("@TransNo", If(strTransNo, "")), New SqlParameter("@CompanyID", intLoggedCompanyID))
-            trDelete.Commit()
-            Return True
-        Catch ex As Exception
-            StrMsg = ex.Message
-            If trDelete IsNot Nothing Then trDelete.Rollback()
-            Return False
-        Finally
-            conn.Close()
-        End Try
+        Return fnDeleteHdrThenDtl("Delete Sales Transaction", "Usp_DeleteTrans", "Usp_DelOS")
     End Function
 #End Region
 
@@ -346,31 +354,7 @@ Partial Public Class clsDataLayer
     ''' stays in Message and returns False.
     ''' </summary>
     Public Function fnDeleteChallan() As Boolean
-        Dim trDelete As SqlTransaction = Nothing
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            trDelete = conn.BeginTransaction("Delete Challan Transaction")
-            Dim dsDelete As DataSet = SqlHelper.ExecuteDataset(trDelete, CommandType.Text, "Execute Usp_DeleteChallan @TransNo, @CompanyID",
-                New SqlParameter("@TransNo", If(strTransNo, "")), New SqlParameter("@CompanyID", intLoggedCompanyID))
-            StrMsg = fnFirstRowText(dsDelete, "ErrMsg")
-            If StrMsg <> "" Then
-                trDelete.Rollback()
-                Return False
-            End If
-            SqlHelper.ExecuteNonQuery(trDelete, CommandType.Text, "Execute Usp_DelChallanDtl @TransNo, @CompanyID",
-                New SqlParameter("@TransNo", If(strTransNo, "")), New SqlParameter("@CompanyID", intLoggedCompanyID))
-            trDelete.Commit()
-            Return True
-        Catch ex As Exception
-            StrMsg = ex.Message
-            If trDelete IsNot Nothing Then trDelete.Rollback()
-            Return False
-        Finally
-            conn.Close()
-        End Try
+        Return fnDeleteHdrThenDtl("Delete Challan Transaction", "Usp_DeleteChallan", "Usp_DelChallanDtl")
     End Function
 
     ''' <summary>The procedure's message for a clashing challan number ("" when free), or "Error.." on failure.</summary>

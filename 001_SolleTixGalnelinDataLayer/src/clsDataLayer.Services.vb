@@ -236,7 +236,23 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            Dim ds As DataSet = SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_Save_TrackingReturns @UserId, @CompanyId, @TransNo, @TrackingDate, @Party, @Type, @ReturnType, @ExReturnType, @OriginalRevise, @FromDate, @ToDate, @AmtPaid, @FileName, @Remarks", _
+            Dim ds As DataSet = SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_Save_TrackingReturns @UserId, @CompanyId, @TransNo, @TrackingDate, @Party, @Type, @ReturnType, @ExReturnType, @OriginalRevise, @FromDate, @ToDate, @AmtPaid, @FileName, @Remarks",
+                fnTrackingReturnParameters())
+            Return If(ds.Tables.Count > 0, ds.Tables(0), New DataTable("TrackingReturns"))
+        Catch ex As Exception
+            StrMsg = ex.Message
+            Return Nothing
+        Finally
+            conn.Close()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The fields of a tracked return, after the leading parameters given, for its save and edit.
+    ''' </summary>
+    Private Function fnTrackingReturnParameters(ByVal ParamArray leading As SqlParameter()) As SqlParameter()
+        Dim params As New List(Of SqlParameter)(leading)
+        params.AddRange(New SqlParameter() { _
                 New SqlParameter("@UserId", If(strUserID, "")), _
                 New SqlParameter("@CompanyId", intLoggedCompanyID), _
                 New SqlParameter("@TransNo", If(strTrackingTransNo, "")), _
@@ -250,14 +266,8 @@ Partial Public Class clsDataLayer
                 New SqlParameter("@ToDate", dtpTrackingTODate), _
                 New SqlParameter("@AmtPaid", dblTracking_AmtPaid), _
                 New SqlParameter("@FileName", If(strTracking_FileName, "")), _
-                New SqlParameter("@Remarks", If(strTracking_Remarks, "")))
-            Return If(ds.Tables.Count > 0, ds.Tables(0), New DataTable("TrackingReturns"))
-        Catch ex As Exception
-            StrMsg = ex.Message
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+                New SqlParameter("@Remarks", If(strTracking_Remarks, ""))})
+        Return params.ToArray()
     End Function
 
     ''' <summary>
@@ -270,22 +280,8 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            Dim ds As DataSet = SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_Edit_TrackingReturns @TrackingId, @UserId, @CompanyId, @TransNo, @TrackingDate, @Party, @Type, @ReturnType, @ExReturnType, @OriginalRevise, @FromDate, @ToDate, @AmtPaid, @FileName, @Remarks", _
-                New SqlParameter("@TrackingId", intTrackingid), _
-                New SqlParameter("@UserId", If(strUserID, "")), _
-                New SqlParameter("@CompanyId", intLoggedCompanyID), _
-                New SqlParameter("@TransNo", If(strTrackingTransNo, "")), _
-                New SqlParameter("@TrackingDate", dtpTrackingDate), _
-                New SqlParameter("@Party", If(strTrackingParty, "")), _
-                New SqlParameter("@Type", If(strTrackingType, "")), _
-                New SqlParameter("@ReturnType", If(strTrackingReturnType, "")), _
-                New SqlParameter("@ExReturnType", If(strExReturnType, "")), _
-                New SqlParameter("@OriginalRevise", If(strOriginalRevise, "")), _
-                New SqlParameter("@FromDate", dtpTrackingFrmDate), _
-                New SqlParameter("@ToDate", dtpTrackingTODate), _
-                New SqlParameter("@AmtPaid", dblTracking_AmtPaid), _
-                New SqlParameter("@FileName", If(strTracking_FileName, "")), _
-                New SqlParameter("@Remarks", If(strTracking_Remarks, "")))
+            Dim ds As DataSet = SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_Edit_TrackingReturns @TrackingId, @UserId, @CompanyId, @TransNo, @TrackingDate, @Party, @Type, @ReturnType, @ExReturnType, @OriginalRevise, @FromDate, @ToDate, @AmtPaid, @FileName, @Remarks",
+                fnTrackingReturnParameters(New SqlParameter("@TrackingId", intTrackingid)))
             Return If(ds.Tables.Count > 0, ds.Tables(0), New DataTable("TrackingReturns"))
         Catch ex As Exception
             StrMsg = ex.Message
