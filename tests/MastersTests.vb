@@ -28,9 +28,11 @@ Public Class MastersTests
     End Sub
 
     <Fact>
-    Public Sub ConsigneeStateTheServerDoesNotListIsRefused()
-        Dim m As Long = StandIn.Mark()
-        Dim consignee As New CyteRio.clsBLConsigneeMaster With {.DBName = "Books2024", .ConsigneeState = "Maharashtra", .ConsigneeStateCode = "99"}
+    Public Sub ConsigneeStateIsValidOnlyWhenTheServerListsIt()
+        Dim m As Long = StandIn.Mark("== Books2024 Usp_ValidateState '27','Maharashtra'" & vbLf & "StateCode" & vbTab & "State" & vbLf & "27" & vbTab & "Maharashtra")
+        Dim consignee As New CyteRio.clsBLConsigneeMaster With {.DBName = "Books2024", .ConsigneeState = "Maharashtra", .ConsigneeStateCode = "27"}
+        Assert.True(consignee.fnValidateState())
+        consignee.ConsigneeStateCode = "99"
         Assert.False(consignee.fnValidateState())
         Assert.Contains("Books2024" & vbTab & "BATCH" & vbTab & "Execute Usp_ValidateState '99','Maharashtra'", StandIn.LoggedSince(m))
     End Sub

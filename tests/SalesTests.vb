@@ -1,18 +1,28 @@
 ' Sales bill save and delete in the three sales variants, and the GST debit/credit note, through
-' their clsBL classes against the SQL Server stand-in. The stand-in answers with no rows, so the
-' saves that read their header's ErrMsg and number from a result row end in False.
+' their clsBL classes against the SQL Server stand-in. Where no rows are given, the saves that read
+' their header's ErrMsg and number from a result row end in False.
 Public Class SalesTests
     <Fact>
-    Public Sub SalesBillSaveSendsItsHeader()
-        Dim m As Long = StandIn.Mark()
+    Public Sub SalesReturnSaveTakesTheServersNumberAndSendsItsItems()
+        Dim m As Long = StandIn.Mark("== Books2024 Execute Usp_CallSaveDayBookHdr 'S/0042'" & vbLf &
+                                     "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "7" & vbTab & "SR/0042")
         Dim bl As New CyteRio.clsBLSales
-        bl.DBName = "Books2024" : bl.TransactionNo = "S/0042" : bl.Doc_ID = 10 : bl.TransactionDate = #4/15/2024#
+        bl.DBName = "Books2024" : bl.TransactionNo = "S/0042" : bl.Doc_ID = 11 : bl.TransactionDate = #4/15/2024#
         bl.HdrAmt = 1180 : bl.BillNo = "INV-42" : bl.Ac_Name = "O'Hare Traders" : bl.LoggedInCompanyId = 3
-        Assert.False(bl.fnSaveInvoiceEntry())
+        Dim items As New DataTable
+        For Each c In "SrNo,ChallanNo,Packing,ChallanDt,Item,Units,Basic,Basicfromdb,UpdateRate,HSNCode,GSTPer1,GSTPer2,TaxAmt1,TaxAmt2".Split(","c)
+            items.Columns.Add(c, GetType(Object))
+        Next
+        items.Rows.Add(1, DBNull.Value, DBNull.Value, DBNull.Value, "Steel rod", 2, 250, 250, False, "7214", 9, 9, 45, 45)
+        items.Rows.Add(2, "CH-9", "Box", #4/10/2024#, "Bolt 8mm", 100, 5, 5, True, "7318", 9, 9, 45, 45)
+        bl.ItemDetails = items
+        Assert.True(bl.fnSaveInvoiceEntry())
+        Assert.Equal("SR/0042", bl.TransactionNo)
         Dim sql As String = StandIn.LoggedSince(m)
-        Assert.Contains("BATCH" & vbTab & "Execute Usp_CallSaveDayBookHdr 'S/0042', 10, '20240415', 1180, '', '', 'INV-42',", sql)
-        Assert.Contains("'O''Hare Traders', 3,", sql)
-        Assert.Contains("ROLLBACK", sql)
+        Assert.Contains("BATCH" & vbTab & "Execute Usp_CallSaveDayBookHdr 'S/0042', 11, '20240415', 1180, '', '', 'INV-42',", sql)
+        Assert.Contains("Execute Usp_SaveDayBook_ItemDtl 'SR/0042', 1, '', Null,'Steel rod', 2, 250,3,250,0,'O''Hare Traders','P',", sql)
+        Assert.Contains("Execute Usp_SaveDayBook_ItemDtl 'SR/0042', 2, 'CH-9', 20240410,'Bolt 8mm', 100, 5,3,5,1,", sql)
+        Assert.Contains("COMMIT", sql)
     End Sub
 
     <Fact>

@@ -1,17 +1,20 @@
 ' Starts the SQL Server stand-in (stubs/SqlServerStandIn) once for the test run, on the port that
-' the tests' app.config names, and reads back the commands it logged.
+' the tests' app.config names, gives it the rows a test asks for, and reads back the commands it logged.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Module StandIn
     Private server As SqlServerStandIn.StandInServer
     Private ReadOnly logPath As String = Path.GetFullPath("standin.log")
+    Private ReadOnly rowsPath As String = Path.GetFullPath("standin.rows")
 
-    ' Starts the stand-in when it is not yet running and returns the log's length, to read from.
-    Public Function Mark() As Long
+    ' Starts the stand-in when it is not yet running, has it answer from these rows (the rows
+    ' file's text; none by default) and returns the log's length, to read from.
+    Public Function Mark(Optional ByVal rows As String = Nothing) As Long
         If server Is Nothing Then
-            server = New SqlServerStandIn.StandInServer(14331, logPath)
+            server = New SqlServerStandIn.StandInServer(14331, logPath, rowsPath)
             server.Start()
         End If
+        If rows Is Nothing Then File.Delete(rowsPath) Else File.WriteAllText(rowsPath, rows)
         Return If(File.Exists(logPath), New FileInfo(logPath).Length, 0)
     End Function
 

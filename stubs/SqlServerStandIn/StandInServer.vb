@@ -1,6 +1,7 @@
 ' A plain stand-in for SQL Server, for running this project's code without one: speaks enough TDS
-' on loopback for System.Data.SqlClient under Mono, keeps no data, answers every command as done
-' with no rows, and logs what it receives. This file: the listener, its log and the program entry.
+' on loopback for System.Data.SqlClient under Mono, keeps no data, answers a command from the rows
+' file it is given (RowsFile.vb) or else as done with no rows, and logs what it receives. This file:
+' the listener, its log and the program entry.
 
 ''' <summary>Listens on 127.0.0.1, one thread per connection; writes each command it receives as one line.</summary>
 Public Class StandInServer
@@ -8,6 +9,7 @@ Public Class StandInServer
 
     Private ReadOnly _requestedPort As Integer
     Private ReadOnly _logPath As String
+    Private ReadOnly _rowsPath As String
     Private ReadOnly _logLock As New Object
     Private ReadOnly _clients As New List(Of TcpClient)
     Private _log As TextWriter
@@ -17,10 +19,12 @@ Public Class StandInServer
 
     ''' <param name="port">Loopback port to listen on; 0 picks a free one (see <see cref="Port"/>).</param>
     ''' <param name="logPath">File the command lines are appended to; empty or Nothing = standard output.</param>
-    Public Sub New(port As Integer, logPath As String)
+    ''' <param name="rowsPath">Rows file read anew for each command (RowsFile.vb); empty, Nothing or missing = no rows.</param>
+    Public Sub New(port As Integer, logPath As String, Optional rowsPath As String = "")
         _requestedPort = port
         _port = port
         _logPath = If(logPath, "")
+        _rowsPath = rowsPath
     End Sub
 
     ''' <summary>The port actually bound once started (the requested one before).</summary>
@@ -101,12 +105,17 @@ Public Class StandInServer
         End SyncLock
     End Sub
 
+    ''' <summary>What the rows file answers to a command in this database; Nothing when no section fits.</summary>
+    Friend Function Answer(database As String, command As String) As Answer
+        Return RowsFile.Find(_rowsPath, database, command)
+    End Function
+
     Friend Shared Function OneLine(s As String) As String
         Return If(s, "").Replace(vbCrLf, " ").Replace(vbCr, " ").Replace(vbLf, " ").Replace(vbTab, " ")
     End Function
 End Class
 
-''' <summary>mono SqlServerStandIn.exe [port] [logfile] — defaults from app.config (Port, LogFile); runs until killed.</summary>
+''' <summary>mono SqlServerStandIn.exe [port] [logfile] [rowsfile] — defaults from app.config (Port, LogFile); runs until killed.</summary>
 Public Module Program
     Public Function Main(args As String()) As Integer
         Dim port = 14330
@@ -115,7 +124,7 @@ Public Module Program
         Dim logFile = If(ConfigurationManager.AppSettings("LogFile"), "")
         If args.Length > 0 Then port = Integer.Parse(args(0), CultureInfo.InvariantCulture)
         If args.Length > 1 Then logFile = args(1)
-        Using server As New StandInServer(port, logFile)
+        Using server As New StandInServer(port, logFile, If(args.Length > 2, args(2), ""))
             server.Start()
             Console.Error.WriteLine("SqlServerStandIn listening on 127.0.0.1:" & server.Port & If(logFile = "", "", ", logging to " & logFile))
             Thread.Sleep(Timeout.Infinite)

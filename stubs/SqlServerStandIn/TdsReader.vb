@@ -1,6 +1,7 @@
 ' A plain stand-in for SQL Server, for running this project's code without one: speaks enough TDS
-' on loopback for System.Data.SqlClient under Mono, keeps no data, answers every command as done
-' with no rows, and logs what it receives. This file: reading a request, and RPC parameter values as text.
+' on loopback for System.Data.SqlClient under Mono, keeps no data, answers a command from the rows
+' file it is given or else as done with no rows, and logs what it receives. This file: reading a
+' request, and RPC parameter values as text.
 
 ''' <summary>Reads little-endian TDS fields from one request; decodes a parameter's TYPE_INFO and value.</summary>
 Friend Class TdsReader

@@ -1,6 +1,7 @@
 ' A plain stand-in for SQL Server, for running this project's code without one: speaks enough TDS
-' on loopback for System.Data.SqlClient under Mono, keeps no data, answers every command as done
-' with no rows, and logs what it receives. This file: one client connection, message by message.
+' on loopback for System.Data.SqlClient under Mono, keeps no data, answers a command from the rows
+' file it is given or else as done with no rows, and logs what it receives. This file: one client
+' connection, message by message.
 
 ''' <summary>One connection: pre-login, login, then batches, RPC calls and transaction requests, each answered as done.</summary>
 Friend Class TdsSession
@@ -151,10 +152,12 @@ Friend Class TdsSession
             _db = use.Groups("db").Value
             EnvString(1, _db, old)
         End If
+        Results(_server.Answer(_db, text), &HFD)
         Done(&HFD, &H10)
     End Sub
 
-    ''' <summary>RPC calls (several may come in one message): log, RETURNSTATUS 0, output parameters echoed back, DONEPROC.</summary>
+    ''' <summary>RPC calls (several may come in one message): log, the rows file's result sets, RETURNSTATUS 0, output parameters
+    ''' echoed back or as the rows file gives them, DONEPROC.</summary>
     Private Sub Rpc(m As Byte())
         Dim r As New TdsReader(m, HeadersLength(m))
         Do
@@ -187,10 +190,18 @@ Friend Class TdsSession
                 r.Pos = m.Length
             End Try
             _server.Log(_db, If(isSql, "SQL", "PROC"), text, String.Join(", ", params))
+            Dim answer = _server.Answer(_db, text & " " & String.Join(", ", params)), given As String() = Nothing
+            Results(answer, &HFF)
             _w.Write(CByte(&H79)) : _w.Write(0) ' RETURNSTATUS 0
             For Each o In outputs ' RETURNVALUE: the value sent, as a procedure that leaves an OUTPUT parameter alone returns it
                 _w.Write(CByte(&HAC)) : _w.Write(CUShort(o(0))) : BVarChar(CStr(o(1)))
-                _w.Write(CByte(1)) : _w.Write(0UI) : _w.Write(CUShort(0)) : _w.Write(CType(o(2), Byte()))
+                _w.Write(CByte(1)) : _w.Write(0UI) : _w.Write(CUShort(0))
+                If answer IsNot Nothing AndAlso answer.Outputs.TryGetValue(CStr(o(1)), given) Then
+                    Dim scale = DecimalScale({given(1)})
+                    TypeInfo(given(0), scale) : Value(given(0), scale, given(1))
+                Else
+                    _w.Write(CType(o(2), Byte()))
+                End If
             Next
             If Not r.AtEnd Then r.U8()
             Done(&HFE, If(r.AtEnd, 0, 1))
@@ -228,6 +239,70 @@ Friend Class TdsSession
         _transaction = Interlocked.Increment(_lastTransaction)
         _transactionName = name
         EnvBytes(8, BitConverter.GetBytes(_transaction), New Byte() {})
+    End Sub
+
+    ''' <summary>Each result set: COLMETADATA, a ROW a row, then DONE (batch) or DONEINPROC (RPC) with more results to come and the row count.</summary>
+    Private Sub Results(answer As Answer, doneToken As Byte)
+        If answer Is Nothing Then Return
+        For Each rs In answer.Sets
+            Dim scales = Enumerable.Range(0, rs.Names.Count).Select(Function(c) DecimalScale(rs.Rows.Select(Function(row) If(c < row.Length, row(c), "")))).ToArray()
+            _w.Write(CByte(&H81)) : _w.Write(CUShort(rs.Names.Count))
+            For c = 0 To rs.Names.Count - 1
+                _w.Write(0UI) : _w.Write(CUShort(1)) ' user type; flags: nullable
+                TypeInfo(rs.Types(c), scales(c))
+                BVarChar(rs.Names(c))
+            Next
+            For Each row In rs.Rows
+                _w.Write(CByte(&HD1))
+                For c = 0 To rs.Names.Count - 1
+                    Value(rs.Types(c), scales(c), If(c < row.Length, row(c), ""))
+                Next
+            Next
+            _w.Write(doneToken) : _w.Write(CUShort(&H11)) : _w.Write(CUShort(&HC1)) : _w.Write(CLng(rs.Rows.Count)) ' SELECT
+        Next
+    End Sub
+
+    ''' <summary>A decimal column's scale: the most digits after the point among its values.</summary>
+    Private Shared Function DecimalScale(values As IEnumerable(Of String)) As Byte
+        Return CByte(Math.Min(38, values.Select(Function(v) If(v.Contains("."), v.Length - v.IndexOf(".") - 1, 0)).DefaultIfEmpty(0).Max()))
+    End Function
+
+    ''' <summary>TYPE_INFO of a rows-file type: INTN, BITN, FLTN, DATETIMN, DECIMALN(38, scale), else NVARCHAR(4000).</summary>
+    Private Sub TypeInfo(type As String, scale As Byte)
+        Select Case type
+            Case "int", "bigint" : _w.Write(CByte(&H26)) : _w.Write(CByte(If(type = "int", 4, 8)))
+            Case "bit" : _w.Write(CByte(&H68)) : _w.Write(CByte(1))
+            Case "float" : _w.Write(CByte(&H6D)) : _w.Write(CByte(8))
+            Case "date" : _w.Write(CByte(&H6F)) : _w.Write(CByte(8))
+            Case "decimal" : _w.Write(New Byte() {&H6A, 17, 38, scale})
+            Case Else : _w.Write(CByte(&HE7)) : _w.Write(CUShort(8000)) : _w.Write(Collation)
+        End Select
+    End Sub
+
+    ''' <summary>A value as the rows file gives it, in its type's encoding; NULL (or an empty non-text cell) is a null.</summary>
+    Private Sub Value(type As String, scale As Byte, text As String)
+        Dim inv = CultureInfo.InvariantCulture
+        If type = "text" Then
+            Dim b = Encoding.Unicode.GetBytes(text)
+            If text = "NULL" Then _w.Write(CUShort(&HFFFF)) Else _w.Write(CUShort(b.Length)) : _w.Write(b)
+            Return
+        End If
+        If text.Trim() = "" OrElse text = "NULL" Then _w.Write(CByte(0)) : Return
+        Select Case type
+            Case "int" : _w.Write(CByte(4)) : _w.Write(Integer.Parse(text, inv))
+            Case "bigint" : _w.Write(CByte(8)) : _w.Write(Long.Parse(text, inv))
+            Case "bit" : _w.Write(CByte(1)) : _w.Write(CByte(If(text.Trim() = "1" OrElse text.Trim().ToLowerInvariant() = "true", 1, 0)))
+            Case "float" : _w.Write(CByte(8)) : _w.Write(Double.Parse(text, inv))
+            Case "date" ' DATETIME: days since 1900, then three-hundredths of a second
+                Dim d = Date.Parse(text, inv)
+                _w.Write(CByte(8)) : _w.Write((d.Date - New Date(1900, 1, 1)).Days) : _w.Write(CUInt(Math.Round(d.TimeOfDay.TotalMilliseconds * 0.3)))
+            Case "decimal"
+                Dim v = SqlDecimal.ConvertToPrecScale(New SqlDecimal(Decimal.Parse(text, NumberStyles.Float, inv)), 38, scale)
+                _w.Write(CByte(17)) : _w.Write(CByte(If(v.IsPositive, 1, 0)))
+                For Each part In v.Data
+                    _w.Write(part)
+                Next
+        End Select
     End Sub
 
     ''' <summary>Length of the ALL_HEADERS block (transaction descriptor etc.) that starts batches, RPCs and TM requests.</summary>
