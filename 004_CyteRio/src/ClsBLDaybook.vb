@@ -853,7 +853,6 @@ Public Class ClsBLDaybook
     End Function
 
     Public Function fnGetReportSourceForDayBookReg() As DataSet
-        Dim dsDayBook As New DataSet
         With clsDLCash
             .LoggedCompanyId = intComID
             .LoggedPeriodId = intPeriodID
@@ -861,13 +860,12 @@ Public Class ClsBLDaybook
             .StartDate = dtStartDate
             .EndDate = dtEndDate
             .Criteria = strCriteria
-
-            Return dsDayBook
+            .DBName = strDBName
+            Return .fnGetReportSourceForDayBookReg
         End With
     End Function
 
     Public Function fnGetReportSourceForDayBookSummary() As DataSet
-        Dim dsDayBook As New DataSet
         With clsDLCash
             .LoggedCompanyId = intComID
             .LoggedPeriodId = intPeriodID
@@ -875,8 +873,8 @@ Public Class ClsBLDaybook
             .StartDate = dtStartDate
             .EndDate = dtEndDate
             .Criteria = strCriteria
-
-            Return dsDayBook
+            .DBName = strDBName
+            Return .fnGetReportSourceForDayBookSummary
         End With
     End Function
 

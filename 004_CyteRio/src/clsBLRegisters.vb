@@ -314,6 +314,8 @@ Public Class clsBLRegisters
     Public Sub fnGetAllDatasources()
         Dim d As DataSet
         clsDL.View = strView
+        clsDL.DBName = strdbname
+        d = clsDL.fnGetAllDataSourcesForRegisters()
         ' Tables are taken by position: 0 is job types, 1 is machines, 2 is the criteria builder.
         ' A reordered result set would fill the wrong properties.
         dtJobType = d.Tables(0)
@@ -322,8 +324,8 @@ Public Class clsBLRegisters
     End Sub
     Public Function fnGetDataSourceForItem() As DataSet
         clsDL.ItemType = strItemType
-        Dim d As DataSet
-        Return d
+        clsDL.DBName = strdbname
+        Return clsDL.fnGetDataSourceForSalesAnalysisItems()
     End Function
     ''' <summary>
     ''' Passes company, period, date range, item type, job type, criteria and the group flag. An
@@ -342,6 +344,8 @@ Public Class clsBLRegisters
                 .JobType = strJobType
                 .Criteria = strCriteria
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForReqRegister()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -364,6 +368,8 @@ Public Class clsBLRegisters
                 .JobType = strJobType
                 .Criteria = strCriteria
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForIFSumReg()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -385,6 +391,8 @@ Public Class clsBLRegisters
                 .JobType = strJobType
                 .Criteria = strCriteria
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForIFDetailReg()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -406,6 +414,8 @@ Public Class clsBLRegisters
                 .JobType = strJobType
                 .Criteria = strCriteria
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForBTGSumReg()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -427,6 +437,8 @@ Public Class clsBLRegisters
                 .JobType = strJobType
                 .Criteria = strCriteria
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForBTGDetailReg()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -448,6 +460,8 @@ Public Class clsBLRegisters
                 .EndDate = dtEndDate
                 .Criteria = strCriteria
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForDispatchDetailReg()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -465,6 +479,8 @@ Public Class clsBLRegisters
                 .EndDate = dtEndDate
                 .Criteria = strCriteria
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForDispatchSumReg()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -497,6 +513,8 @@ Public Class clsBLRegisters
                 .EndDate = dtEndDate
                 .Criteria = strCriteria
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForUsedDetailReg()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -519,6 +537,8 @@ Public Class clsBLRegisters
                 .Criteria = strCriteria
                 .JobType = strJobType
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForUsedSumReg()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -566,6 +586,8 @@ Public Class clsBLRegisters
                 .Criteria = strCriteria
                 .JobType = strJobType
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForRepairFG()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -586,6 +608,8 @@ Public Class clsBLRegisters
                 .Criteria = strCriteria
                 .JobType = strJobType
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForRepairOtherThanFG()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -606,6 +630,8 @@ Public Class clsBLRegisters
                 .Criteria = strCriteria
                 .JobType = strJobType
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForRepairOtherThanFGSummary()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -630,6 +656,8 @@ Public Class clsBLRegisters
                 .Criteria = strCriteria
                 .JobType = strJobType
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForStkAsOnDate()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -652,6 +680,8 @@ Public Class clsBLRegisters
                 .Criteria = strCriteria
                 .JobType = strJobType
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForStkOpening()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -672,6 +702,8 @@ Public Class clsBLRegisters
                 .Criteria = strCriteria
                 .JobType = strJobType
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForStkPeriodical()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -696,6 +728,8 @@ Public Class clsBLRegisters
                 .JobType = strJobType
                 .IsGroupCompany = blnGroupCompany
                 .FormType = strFormType
+                .DBName = strdbname
+                dt = .fnGetReportSourceForStkRegister()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -717,6 +751,8 @@ Public Class clsBLRegisters
                 .JobType = strJobType
                 .IsGroupCompany = blnGroupCompany
                 .FormType = strFormType
+                .DBName = strdbname
+                dt = .fnGetReportSourceForStkRegisterFG()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -738,6 +774,8 @@ Public Class clsBLRegisters
                 .FormType = strFormType
                 .RollNo = strRollNo
                 .Criteria = strCriteria
+                .DBName = strdbname
+                dt = .fnGetReportSourceForRollGodownRegister()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -760,6 +798,8 @@ Public Class clsBLRegisters
                 .ReportType = strType
                 .Criteria = strCriteria
                 .IsGroupCompany = blnGroupCompany
+                .DBName = strdbname
+                dt = .fnGetReportSourceForJWReport()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -779,6 +819,8 @@ Public Class clsBLRegisters
                 .StartDate = dtStartDate
                 .Criteria = strCriteria
                 .ReportType = strReportType
+                .DBName = strdbname
+                dt = .fnGetReportSourceForStockStatementReg()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -800,6 +842,8 @@ Public Class clsBLRegisters
                 .EndDate = dtEndDate
                 .Godown = strGodown
                 .Criteria = strCriteria
+                .DBName = strdbname
+                dt = .fnGetReportSourceForStockRegister()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -822,6 +866,8 @@ Public Class clsBLRegisters
                 .Type = strType
                 .ItemName = strItemName
                 .Criteria = strCriteria
+                .DBName = strdbname
+                dt = .fnGetReportSourceForStockRegisterSalePurRate()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -839,6 +885,8 @@ Public Class clsBLRegisters
                 .EndDate = dtEndDate
                 .Godown = strGodown
                 .Criteria = strCriteria
+                .DBName = strdbname
+                dt = .fnGetReportSourceForPeriodicalStockRegister()
             End With
         Catch ex As Exception
             dt = Nothing
@@ -858,6 +906,8 @@ Public Class clsBLRegisters
                 .LoggedPeriodId = intPeriodId
                 .StartDate = dtStartDate
                 .Criteria = strCriteria
+                .DBName = strdbname
+                dt = .fnGetReportSourceForStkStatement(blnIsOP, intSubGroupwise)
             End With
         Catch ex As Exception
             dt = Nothing
