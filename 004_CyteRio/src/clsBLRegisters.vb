@@ -548,8 +548,8 @@ Public Class clsBLRegisters
 
     Public Function fnGetDataSourceForItemForRepair() As DataSet
         clsDL.ItemType = strItemType
-        Dim d As DataSet
-        Return d
+        clsDL.DBName = strdbname
+        Return clsDL.fnGetDataSourceForSalesAnalysisItems()
     End Function
 
     ''' <summary>
