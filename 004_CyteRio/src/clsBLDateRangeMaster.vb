@@ -184,6 +184,7 @@ Public Class clsBLDateRangeMaster
                 .OrdNo = intOrderNo
                 .LockStatus = blnLock
                 .UserId = intUserID
+                Return .fnAddDateRange(fnDateRangeRow())
             End With
         Catch ex As Exception
             Return False
@@ -205,10 +206,25 @@ Public Class clsBLDateRangeMaster
                 .OrdNo = intOrderNo
                 .LockStatus = blnLock
                 .UserId = intUserID
+                Return .fnUpdateDateRange(fnDateRangeRow())
             End With
         Catch ex As Exception
             Return False
         End Try
+    End Function
+
+    ''' <summary>
+    ''' The fields above as one row of the date-range table that fnAddEditDateRange hands over
+    ''' (the previous type and dates included, for an update).
+    ''' </summary>
+    Private Function fnDateRangeRow() As DataRow
+        Dim dt As New DataTable
+        With dt.Columns
+            .Add("Type") : .Add("Start Date", GetType(Date)) : .Add("End Date", GetType(Date)) : .Add("Range Name")
+            .Add("Order No", GetType(Integer)) : .Add("Lock", GetType(Boolean))
+            .Add("PrevType") : .Add("PrevStartDate", GetType(Date)) : .Add("PrevEndDate", GetType(Date))
+        End With
+        Return dt.Rows.Add(strType, dtpSTDate, dtpEDDate, strRangeName, intOrderNo, blnLock, strPrevType, dtpPrevSTDate, dtpPrevEDDate)
     End Function
 
     Public Function fnAddEditDateRange() As Boolean

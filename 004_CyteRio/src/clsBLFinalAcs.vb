@@ -272,6 +272,7 @@ Public Class clsBLFinalAcs
             .AsOnDate = dtAsOnDate
             .IsSched = blnIsSchedule
 
+            ds = .fnGetDataSourceBlsIEBoth
             Return ds
 
         End With
@@ -847,6 +848,7 @@ Public Class clsBLFinalAcs
 
             With clsDL
                 .LoggedCompanyId = intCompanyID
+                ds = .fnGetDataSourcesForTrfJV
             End With
         Catch ex As Exception
             ds = Nothing
@@ -864,7 +866,7 @@ Public Class clsBLFinalAcs
                 .LoggedPeriodId = intPeriodId
 
                 .Ac_Name = strAcName
-
+                Return .fnSaveTrfJV
             End With
         Catch ex As Exception
             Return False

@@ -663,7 +663,7 @@ Public Class clsBLGroupMaster
             With clsDataLayer
                 .DBName = strdbname
                 .LoggedCompanyId = intLoggedCompanyID
-
+                dtTable = .fnGetReportSourceForGroupTree
             End With
         Catch ex As Exception
             Return Nothing

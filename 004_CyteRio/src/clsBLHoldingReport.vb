@@ -92,6 +92,7 @@ Public Class clsBlHoldingReport
             .OpeningData = OpeningData
             .InvAbove = InvAbove
             .HoldingType = HoldingType
+            dtHolding = .fnGetHoldingRepForSummary()
         End With
         Return dtHolding
     End Function

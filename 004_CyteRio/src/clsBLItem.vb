@@ -494,6 +494,8 @@ Public Class clsBLItem
 
     Public Function fnGetTaxAc() As DataTable
         Dim tblTaxAc As New DataTable
+        clsDataLayer.DBName = strDBName
+        tblTaxAc = clsDataLayer.fnGetTaxAc
         Return tblTaxAc
     End Function
 
@@ -672,6 +674,7 @@ Public Class clsBLItem
             .DBName = strDBName
         End With
         Dim tblItemsReportSource As DataTable
+        tblItemsReportSource = clsDataLayer.fnGetReportSourceForItems
         Return tblItemsReportSource
     End Function
     ''' <summary>

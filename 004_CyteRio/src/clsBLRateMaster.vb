@@ -356,6 +356,7 @@ Public Class clsBLRateMaster
             .Name = strName
             .DBName = strdbname
             .ItemType = strItemType
+            DV = .fnGetPartyWiseOPStk()
             Return DV
         End With
     End Function
@@ -377,7 +378,7 @@ Public Class clsBLRateMaster
             .UserId = strUserID
             .ItemType = strItemType
             Dim blnFlag As New Boolean
-
+            blnFlag = .fnSavePartyWiseOpStk()
             Return blnFlag
         End With
     End Function

@@ -1983,6 +1983,7 @@ Public Class clsBLSalesAnalysis
                 .ShowPer = blnShowPer
                 .FormType = strFormType
                 .IsGroupCompany = blnGroupCompany
+                dtMains = .fnGetReportSourceForPartyIGItemwiseSales
                 dtSource = dtMains(0)
                 Dim i As Integer
                 Dim j As Integer
@@ -2201,6 +2202,7 @@ Public Class clsBLSalesAnalysis
                 .DBName = strdbname
                 .LoggedCompanyId = intComID
                 .LoggedPeriodId = intPeriodID
+                ds = .fnGetDataSourceForSampleObj
             End With
         Catch ex As Exception
             ds = Nothing

@@ -902,6 +902,7 @@ Public Class clsBLSalesForMBP
             .GRNNos = strGRNNos
             .PrevAmt = dblPrevAmt
             .OrgParty = strOrgParty
+            fnSaveSales = .fnSaveSalesMAH()
             StrMsg = .Message
             strTransactionNo = .TransNo
             strBillNo = .BillNo
@@ -1129,6 +1130,7 @@ Public Class clsBLSalesForMBP
             .AgainstFormNo = strAgainstFormNo
             .GRNDetails = DtGRNDetails
             .GRNNos = strGRNNos
+            fnEditSales = .fnEditSalesMAH()
             StrMsg = .Message
             strTransactionNo = .TransNo
             strBillNo = .BillNo
@@ -2339,7 +2341,7 @@ Public Class clsBLSalesForMBP
         With clsDLPayment
             .DBName = strDBName
             .TransNo = strTransactionNo
-
+            Return .fnGetReportSourceForSalesRet
         End With
     End Function
 
