@@ -41,12 +41,17 @@ Public Class JoinsTests
 
     <Fact>
     Public Sub MbpSalesSaveAndEditGoThroughTheMahTwinsAndAnEditWithoutBillDateSendsNull()
-        Dim m As Long = StandIn.Mark()
+        Dim m As Long = StandIn.Mark("== Books2024 USP_CallSaveSaleDaybookHdr" & vbLf & "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "1" & vbTab & "S/0050")
         Dim bl As New CyteRio.clsBLSalesForMBP With {.DBName = "Books2024", .TransactionNo = "S/0050", .Doc_ID = 5, .TransactionDate = #4/15/2024#,
             .BillNo = "INV-50", .BillDate = "2024-04-15", .ChallanDate = "2024-04-15", .Amount = 1180, .Ac_Name = "Ravi & Co", .CompanyID = 3, .PeriodID = 8}
-        Assert.False(bl.fnSaveSales())
+        bl.EntryTable = New DataTable
+        For Each c In "Dr_Cr,Amount,Account,Narration,CC_Name".Split(","c)
+            bl.EntryTable.Columns.Add(c, GetType(Object))
+        Next
+        bl.EntryTable.Rows.Add("Cr", 1180, "Sales A/c", "Bill INV-50", DBNull.Value)
+        Assert.True(bl.fnSaveSales())
         bl.BillDate = ""
-        Assert.False(bl.fnEditSales())
+        Assert.True(bl.fnEditSales())
         bl.fnGetReportSourceForSalesRet()
         Dim sql As String = StandIn.LoggedSince(m)
         Assert.Contains("Books2024" & vbTab & "SQL" & vbTab & "Execute USP_CallSaveSaleDaybookHdr @p0, @p1, @p2,", sql)
@@ -55,7 +60,7 @@ Public Class JoinsTests
         Assert.Contains("@p12=3, @p13=8, @p14='Ravi & Co',", sql)
         Assert.Contains("Books2024" & vbTab & "BATCH" & vbTab & "Execute USP_CallSaveSaleDaybookHdr 'S/0050', 5, '", sql)
         Assert.Contains("1180, 'INV-50', NULL,", sql)
-        Assert.Contains("TRAN" & vbTab & "ROLLBACK", sql)
+        Assert.Contains("TRAN" & vbTab & "COMMIT", sql)
         Assert.Contains("Execute Usp_GetReportSourceForSalesRet @TransNo" & vbTab & "@TransNo='S/0050'", sql)
     End Sub
 
