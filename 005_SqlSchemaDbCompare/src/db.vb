@@ -541,7 +541,7 @@ Public Class db
         ' Each object is closed by a GO line so it runs as its own batch when the script is
         ' executed.
         strValue.Append("GO")
-        For Each fun As Functions In _Functions.Values
+        For Each fun As Functions In If(_Functions, New Hashtable).Values
             strValue.Append(ControlChars.CrLf)
             strValue.Append(fun.Value)
             strValue.Append(ControlChars.CrLf)
@@ -552,7 +552,7 @@ Public Class db
         strValue.Append("--genrating Script for View")
         strValue.Append(ControlChars.CrLf)
         strValue.Append("GO")
-        For Each fun As View In _View.Values
+        For Each fun As View In If(_View, New Hashtable).Values
             strValue.Append(ControlChars.CrLf)
             strValue.Append(fun.Value)
             strValue.Append(ControlChars.CrLf)
@@ -563,7 +563,7 @@ Public Class db
         strValue.Append("--genrating Script for Sp")
         strValue.Append(ControlChars.CrLf)
         strValue.Append("GO")
-        For Each fun As Storedprocedure In _Storedprocedure.Values
+        For Each fun As Storedprocedure In If(_Storedprocedure, New Hashtable).Values
             strValue.Append(ControlChars.CrLf)
             strValue.Append(fun.Value)
             strValue.Append(ControlChars.CrLf)
