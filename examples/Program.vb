@@ -28,7 +28,9 @@ Module Program
                     preview.PAN, preview.AssessmentYear, preview.TotalRecords, preview.SalaryCount,
                     preview.CapitalGainsCount, preview.OtherSourcesCount, preview.BusinessCount)
             Case "schema"
-                ' 005: the script that brings the second database's schema in line with the first
+                ' 005: bring the second database's schema in line with the first: the library reads both
+                ' catalogs and sends the merge scripts to the second database; then the first's functions,
+                ' views and procedures as one script
                 If args.Length < 3 Then Return Usage()
                 Dim source As New SqlSchema.DbCompare.db(args(1)), target As New SqlSchema.DbCompare.db(args(2))
                 Try
@@ -38,21 +40,9 @@ Module Program
                     Console.Error.WriteLine("could not read the schema: " & ex.Message)
                     Return 1
                 End Try
-                If source.Tables IsNot Nothing Then
-                    source.SortTable()
-                    For Each t As SqlSchema.DbCompare.Table In source.SortedTable
-                        Dim old As SqlSchema.DbCompare.Table = If(target.Tables Is Nothing, Nothing, target.Tables(t.Name))
-                        Console.WriteLine(If(old Is Nothing, t.CreateTableScript() & vbCrLf & "GO", t.getDiffScript(old)))
-                    Next
-                End If
-                If target.Tables IsNot Nothing Then
-                    For Each t As SqlSchema.DbCompare.Table In target.Tables.Values
-                        If source.Tables Is Nothing OrElse source.Tables(t.Name) Is Nothing Then Console.WriteLine(t.Drop() & vbCrLf & "GO")
-                    Next
-                End If
-                PrintCode(source, SqlSchema.DbCompare.ObjectType.Functions, source.Functions, target.Functions)
-                PrintCode(source, SqlSchema.DbCompare.ObjectType.view, source.View, target.View)
-                PrintCode(source, SqlSchema.DbCompare.ObjectType.StoredProcedure, source.Storedprocedure, target.Storedprocedure)
+                source.MeargeDB(target)
+                Console.WriteLine("merge scripts sent to database {0} on {1}", target.Conn.Database, target.Conn.DataSource)
+                Console.WriteLine(source.FnGetScript())
             Case Else
                 Return Usage()
                 Return 1
@@ -64,17 +54,4 @@ Module Program
         Console.WriteLine("usage: Examples.exe messages | qr TEXT | ais FILE PAN DOB | schema CONNSTRING1 CONNSTRING2")
         Return 1
     End Function
-
-    ' 005: a function, view or procedure missing from the target as it is stored, a changed one as ALTER.
-    Sub PrintCode(ByVal d As SqlSchema.DbCompare.db, ByVal kind As SqlSchema.DbCompare.ObjectType, ByVal src As Hashtable, ByVal dst As Hashtable)
-        If src Is Nothing Then Return
-        For Each o As Object In src.Values
-            Dim old As Object = If(dst Is Nothing, Nothing, dst(o.Name))
-            If old Is Nothing Then
-                Console.WriteLine(o.Value & vbCrLf & "GO")
-            ElseIf old.Value <> o.Value Then
-                Console.WriteLine(d.AlterScript(o.Value, kind) & vbCrLf & "GO")
-            End If
-        Next
-    End Sub
 End Module

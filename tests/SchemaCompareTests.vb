@@ -1,7 +1,8 @@
 Imports System.Reflection
 Imports SqlSchema.DbCompare
 
-' 005: hand-built DataTables with the catalog's column names stand in for what db.SetValues reads.
+' 005: the merge of two databases through db.SetValues and MeargeDB against the stand-in; for the
+' script details, hand-built DataTables with the catalog's column names stand in for what SetValues reads.
 Public Class SchemaCompareTests
     Private Const TabNames = "id,name,instrig,deltrig,updtrig"
     Private Const ColNames = "id,colid,name,typename,length,prec,scale,isidentity,isnullable"
@@ -69,14 +70,22 @@ Public Class SchemaCompareTests
         Assert.DoesNotContain("[Id]", script)
     End Sub
 
+    ' The example's rows (examples/schema.rows): the library loads both catalogs and sends the target
+    ' its merge scripts, the referenced table created before the key that references it.
     <Fact>
-    Public Sub TablesAreSortedSoReferencedTablesComeFirst()
-        Dim fks = Dt(FkNames, R(1, 11, "FK_Line_Header", 1, 2, 1, 2, 1, "Line", "Header", "HeaderId", "Id", "NO_ACTION", "CASCADE"),
-                     R(2, 12, "FK_Header_Party", 2, 3, 1, 2, 1, "Header", "Party", "PartyId", "Id", "NO_ACTION", "NO_ACTION"))
-        Dim d As New db("Server=localhost;Database=A")
-        d.Tables = Load(Dt(TabNames, R(1, "Line", 0, 0, 0), R(2, "Header", 0, 0, 0), R(3, "Party", 0, 0, 0)), Dt(ColNames), fks:=fks)
-        d.SortTable()
-        Assert.Equal(New List(Of String) From {"Party", "Header", "Line"}, d.SortedTable.ConvertAll(Function(t) t.Name))
+    Public Sub MergeSendsTheTargetTheScriptsThatBringItInLine()
+        Dim m = StandIn.Mark(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema.rows")))
+        Dim source As New db("Server=localhost,14331;Database=ShopSource;User Id=appuser;Password=placeholder")
+        Dim target As New db("Server=localhost,14331;Database=ShopTarget;User Id=appuser;Password=placeholder")
+        source.SetValues()
+        target.SetValues()
+        source.MeargeDB(target)
+        Dim sql = String.Join(vbLf, StandIn.LoggedSince(m).Split(vbLf(0)).Where(Function(l) l.Contains(vbTab & "ShopTarget" & vbTab)))
+        Assert.Contains("ALTER TABLE [Orders] ADD [Amount] [decimal](18,2) NULL", sql)
+        Dim create = sql.IndexOf("@val='CREATE TABLE [Customer]"), fk = sql.IndexOf("FOREIGN KEY  ([CustomerId]) REFERENCES  [Customer] ([Id])")
+        Assert.True(create >= 0 AndAlso create < fk, sql)
+        Assert.Contains("@val='CREATE PROCEDURE dbo.usp_CustomerOrders @CustomerId int AS", sql)
+        Assert.Contains("BATCH" & vbTab & "Drop procedure usp_OldReport", sql)
     End Sub
 
     <Theory>
