@@ -1,50 +1,63 @@
 Imports CyteRio
 
 Public Class UpdateTests
-    ' An update package as the local update reads it: Personal_Pack with Jobs.xml (its versions and
-    ' master script), the database scripts and the program files.
+    ' The update's reads, as in stubs/SqlServerStandIn/autoupdate.rows: installed versions 9.0, the
+    ' update server's 9.1 (exe) and 9.2 (database); the sbMaster login exists, appuser not, so the
+    ' users are set up in the company database data_Master names. The serial read stays unanswered.
+    Private Const Rows As String =
+        "== sbsupport exec Brarevo.Usp_GetVersion 1" & vbLf & "Value" & vbLf & "9.1" & vbLf &
+        "== sbsupport exec Brarevo.Usp_GetVersion 0" & vbLf & "Value" & vbLf & "9.2" & vbLf &
+        "== * exec Usp_GetVersion" & vbLf & "Value" & vbLf & "9.0" & vbLf &
+        "== master ='sbMaster'" & vbLf & "Cnt:int" & vbLf & "1" & vbLf &
+        "== master ='Appuser'" & vbLf & "Cnt:int" & vbLf & "0" & vbLf &
+        "== sbyMaster sbMaster.Usp_DeleteDataBase')" & vbLf & "Name" & vbLf & "Usp_DeleteDataBase" & vbLf &
+        "== sbyMaster sbMaster.data_Master" & vbLf & "DM_Name" & vbLf & "Books2024"
+
+    ' A folder holding the update package 9.1.zip: Personal_Pack with Jobs.xml (its versions and
+    ' master script), the PP_Database scripts and a program file.
     Private Shared Function MakePackage(ByVal withJobs As Boolean) As String
         Dim root As String = Path.Combine(Path.GetTempPath(), "upd" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(root)
         Using zip As New Ionic.Zip.ZipFile
-            If withJobs Then zip.AddEntry("Personal_Pack/Jobs.xml", "<jobs><exeVer>9.1</exeVer><databaseVer>9.2</databaseVer><script>master1.sql</script></jobs>")
-            zip.AddEntry("Personal_Pack/master1.sql", "UPDATE Settings SET Value = 'from-master1'" & vbCrLf & "GO" & vbCrLf)
-            zip.AddEntry("Personal_Pack/PP_Database/Master_DB.sql", "CREATE TABLE FromMasterDb (a int)")
-            zip.AddEntry("Personal_Pack/Bin/readme.txt", "version 9.1")
-            zip.Save(Path.Combine(root, "update.zip"))
+            If withJobs Then zip.AddEntry("Personal_Pack/Jobs.xml", "<jobs><exeVer>9.1</exeVer><databaseVer>9.2</databaseVer><script>PP_Database\Job.sql</script></jobs>")
+            For Each s In {"Master_DB", "MasterSchemaChanges", "Copy_DB", "Job"}
+                zip.AddEntry("Personal_Pack/PP_Database/" & s & ".sql", "PRINT 'from " & s & "'" & vbCrLf & "GO" & vbCrLf)
+            Next
+            zip.AddEntry("Personal_Pack/PersonalPack.exe", "version 9.1")
+            zip.Save(Path.Combine(root, "9.1.zip"))
         End Using
         Return root
     End Function
 
-    ' The form's local update, without the form: the package is extracted, then the database user
-    ' is set up; the stand-in returns no rows, so the update stops there and restores the versions.
-    <Fact>
-    Public Sub LocalUpdateExtractsThePackageAndStopsWhereTheServerGivesNoRows()
+    ' Runs the update, local from the zip or through the web from its folder, and checks its end.
+    Private Shared Sub UpdateEnds(ByVal web As Boolean)
         Dim root As String = MakePackage(True)
-        Dim m As Long = StandIn.Mark()
+        Dim m As Long = StandIn.Mark(Rows)
         Dim upd As New clsBLUpdate("SelsaraModel")
         upd.Worker = New ComponentModel.BackgroundWorker With {.WorkerReportsProgress = True}
-        Dim extract As String = Path.Combine(root, "extract")
-        Assert.False(upd.UpdateApplicationThroughLocal(Path.Combine(root, "update.zip"), extract, Path.Combine(root, "app") & Path.DirectorySeparatorChar))
-        Assert.True(File.Exists(Path.Combine(extract, "Personal_Pack", "Bin", "readme.txt")))
+        Dim extract As String = Path.Combine(root, "extract"), app As String = Path.Combine(root, "app") & Path.DirectorySeparatorChar
+        If web Then
+            Assert.True(upd.UpdateApplicationThroughWeb("file://" & root & "/", Path.Combine(root, "dl") & Path.DirectorySeparatorChar, extract, app))
+        Else
+            Assert.True(upd.UpdateApplicationThroughLocal(Path.Combine(root, "9.1.zip"), extract, app))
+        End If
+        Assert.Equal("version 9.1", File.ReadAllText(Path.Combine(app, "Personal_Pack", "PersonalPack.exe")))
         Dim sql As String = StandIn.LoggedSince(m)
-        Assert.Contains("sys.sql_logins Where [Name] ='sbMaster'", sql)
-        Assert.Contains("SelsaraModel" & vbTab & "SQL" & vbTab & "exec Usp_updateVersion @IsExe, @Value", sql)
+        For Each s In {"Master_DB", "MasterSchemaChanges", "Copy_DB", "Job"}
+            Assert.Contains("PRINT 'from " & s & "'", sql)
+        Next
+        Assert.Contains("SelsaraModel" & vbTab & "SQL" & vbTab & "exec Usp_updateVersion @IsExe, @Value" & vbTab & "@IsExe=0, @Value='9.2'", sql)
+        Assert.Contains("exec  Usp_updateMasterVersion   1,'9.1'", sql)
     End Sub
 
-    ' The extracted package's job file gives the versions, and its master script goes to sbyMaster.
     <Fact>
-    Public Sub JobFileGivesTheVersionsAndSendsItsMasterScript()
-        Dim root As String = MakePackage(True)
-        Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(Path.Combine(root, "update.zip"))
-            zip.ExtractAll(root)
-        End Using
-        Dim m As Long = StandIn.Mark()
-        Dim job As New clsBLJob(root & "\Personal_Pack\Jobs.xml", Nothing)
-        Assert.Equal("9.1", job.ExeVersion)
-        Assert.Equal("9.2", job.DatabaseVersion)
-        Assert.True(job.fnRunMasterScript())
-        Assert.Contains("sbyMaster" & vbTab & "BATCH" & vbTab & "UPDATE Settings SET Value = 'from-master1'", StandIn.LoggedSince(m))
+    Public Sub LocalUpdateFromAZipEnds()
+        UpdateEnds(False)
+    End Sub
+
+    <Fact>
+    Public Sub WebUpdateFromAFolderEnds()
+        UpdateEnds(True)
     End Sub
 
     <Fact>
