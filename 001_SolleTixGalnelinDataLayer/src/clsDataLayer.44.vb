@@ -165,7 +165,7 @@ Partial Public Class clsDataLayer
 
 
                         If strTransNoJv <> "" Then
-                            strSql = "USP_DeletePaymentEntryDtl " & " @TransNoJv," & intLoggedCompanyID & ""
+                            strSql = "USP_DeletePaymentEntryDtl " & " @TransNoJv," & intCompanyId & ""
                             libDAAB.SqlHelper.ExecuteNonQuery(tn, CommandType.Text, strSql, fnTextParam("@TransNoJv", strTransNoJv))
                             strSql = "Usp_SavePaymentDtl " & " @TransNoJv, '" & strinfld & "', "
 

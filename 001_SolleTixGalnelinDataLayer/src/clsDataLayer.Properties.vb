@@ -920,6 +920,15 @@ Partial Public Class clsDataLayer
         End Set
     End Property
 
+    Public Property pLoginWebsiteDate() As Date
+        Get
+            Return dtpLoginWebsiteDate
+        End Get
+        Set(ByVal Value As Date)
+            dtpLoginWebsiteDate = Value
+        End Set
+    End Property
+
     Public Property VisitId() As Integer
         Get
             Return intVisitId

@@ -140,7 +140,7 @@ Partial Public Class clsDataLayer
     End Function
 
     ''' <summary>
-    ''' Records that the user logged in to the website for the account, with Remark.
+    ''' Records the user's website login for the account on pLoginWebsiteDate, with Remark.
     ''' </summary>
     Public Function fn_SaveLoginToWebsiteDtls() As Boolean
         Try
@@ -148,12 +148,13 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            SqlHelper.ExecuteNonQuery(conn, CommandType.Text, "Execute Usp_SaveLoginToWebsiteDtls @UserId, @AcName, @ServiceExcise, @CompanyId, @Remark", _
+            SqlHelper.ExecuteNonQuery(conn, CommandType.Text, "Execute Usp_SaveLoginToWebsiteDtls @UserId, @AcName, @ServiceExcise, @CompanyId, @Remark, @LoginDate", _
                 New SqlParameter("@UserId", If(strUserID, "")), _
                 New SqlParameter("@AcName", If(strACName, "")), _
                 New SqlParameter("@ServiceExcise", CStr(strServiceExcise)), _
                 New SqlParameter("@CompanyId", intLoggedCompanyID), _
-                New SqlParameter("@Remark", If(strremark, "")))
+                New SqlParameter("@Remark", If(strremark, "")), _
+                New SqlParameter("@LoginDate", dtpLoginWebsiteDate))
             Return True
         Catch ex As Exception
             StrMsg = ex.Message

@@ -487,7 +487,7 @@ Public Class ClsBLOrder
     End Function
 
     ''' <summary>
-    ''' Deletes by TransNo and Doc_ID. No company id is passed on this call. Message is copied back
+    ''' Deletes by TransNo and Doc_ID in the logged company. Message is copied back
     ''' afterwards so the caller can show the data layer's text, whether or not the delete
     ''' succeeded.
     ''' </summary>
@@ -495,6 +495,7 @@ Public Class ClsBLOrder
         With clsDLOrder
             .TransNo = strTransNo
             .Doc_ID = INTDOCID
+            .LoggedCompanyId = intComID
             .DBName = strDBname
             fnDeleteOrder = .fnDeleteOrder()
             StrMsg = .Message

@@ -170,6 +170,8 @@ Public Class clsBLAISImport
     Public Function fnGetAISImportDetails(ByVal importID As Integer) As DataTable
         With Dl
             .DBName = strdbname
+            .CompanyId = intComId
+            .Asst_Year = strAsstYear
             Return .fnGetAISImportDetails()
         End With
     End Function

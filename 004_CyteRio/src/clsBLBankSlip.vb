@@ -104,9 +104,8 @@ Public Class clsBLBankSlip
     End Property
 
     ''' <summary>
-    ''' No DB name is set here, so this uses whatever the shared object already holds. SlipDate goes
-    ''' across as Edate, the same property fnGetChequeDetails fills from Edate, so the last call
-    ''' decides its value.
+    ''' SlipDate goes across as Edate, the same property fnGetChequeDetails fills from Edate, so the
+    ''' last call decides its value.
     ''' </summary>
     Public Function fnGetReportSourceForBankSlip() As DataTable
         With dl
@@ -114,6 +113,7 @@ Public Class clsBLBankSlip
             .LoggedPeriodId = intPeriodId
             .Ac_Name = strBankName
             .Edate = BankSlipDate
+            .DBName = strDBName
             fnGetReportSourceForBankSlip = .fnGetReportSourceForBankSlip
         End With
     End Function

@@ -105,13 +105,14 @@ Public Class clsBLCashFlow
     End Function
 
     ''' <summary>
-    ''' Sends only company and selMonth. Period and DBName are not sent, and selMonth is passed as
+    ''' Sends only company, selMonth and DBName. Period is not sent, and selMonth is passed as
     ''' unchanged text.
     ''' </summary>
     Public Function fngerGrpwisecashflow() As DataSet
         Dim dlcashflow As clsDataLayer = clsDataLayer
         dlcashflow.LoggedCompanyId = intLoggedCompanyID
         dlcashflow.selMonth = strMonth
+        dlcashflow.DBName = strdbname
         Return dlcashflow.fngerGrpwisecashflow
     End Function
 
@@ -123,6 +124,7 @@ Public Class clsBLCashFlow
         dlcashflow.LoggedCompanyId = intLoggedCompanyID
         dlcashflow.selMonth = strMonth
         dlcashflow.Group = strGroup
+        dlcashflow.DBName = strdbname
         Return dlcashflow.fngerAcwisecashflow
     End Function
 #End Region

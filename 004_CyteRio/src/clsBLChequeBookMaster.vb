@@ -155,8 +155,8 @@ Public Class clsBLChequeBookMaster
     End Function
 
     ''' <summary>
-    ''' Save and edit send the same nine values, including the Chequedetails table. Keep the two
-    ''' lists in step when a field is added.
+    ''' Save and edit send the same nine values, including the Chequedetails table; save also sends
+    ''' Remark, which edit takes from each row. Keep the two lists in step when a field is added.
     ''' </summary>
     Public Function fnSaveChequebookdetails() As Boolean
         With clsDL
@@ -169,6 +169,7 @@ Public Class clsBLChequeBookMaster
             .Id = Me.intId
             .UserId = Me.struserid
             .Chequedetails = Me.dtchequenos
+            .Remark = Me.strremark
             Return .fnSaveChequebookdetails()
         End With
     End Function

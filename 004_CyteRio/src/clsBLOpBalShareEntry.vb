@@ -357,6 +357,8 @@ Public Class clsBlOpBalShareEntry
             .Shh_Amount = dblShh_Amount
             .Shh_Allotted = blnShh_Allotted
             .Shh_MaturityDt = dtShh_MaturityDt
+            .Shh_RePurchaseDt = dtShh_RePurchaseDt
+            .Shh_RefTransNo = strShh_RefTransNo
             .Shh_SettNo = strShh_SettNo
             ' Reads through the Shh_BrokerName property rather than the field. Both return
             ' strShh_BrokerName.
@@ -505,6 +507,8 @@ Public Class clsBlOpBalShareEntry
             .Shh_Amount = dblShh_Amount
             .Shh_Allotted = blnShh_Allotted
             .Shh_MaturityDt = dtShh_MaturityDt
+            .Shh_RePurchaseDt = dtShh_RePurchaseDt
+            .Shh_RefTransNo = strShh_RefTransNo
             .Shh_SettNo = strShh_SettNo
             .Shh_BrokerName = Shh_BrokerName
             .Shh_LyingWith = strShh_LyingWith

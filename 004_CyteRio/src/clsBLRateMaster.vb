@@ -292,8 +292,9 @@ Public Class clsBLRateMaster
     ''' </history>  
     Public Function fnSaveOMRate() As Boolean
         With clsdl
-            ' Unlike the party-wise save, this one sends neither Name, ItemType nor DBName. Only
-            ' the table, company, lock state and user go across.
+            ' Unlike the party-wise save, this one sends neither Name nor ItemType. Only the
+            ' database, table, company, lock state and user go across.
+            .DBName = strdbname
             .SalesAll = dtSalesAll
             .LoggedCompanyId = intLoggedCompanyID
             .Lock_Status = blnLock_Status

@@ -870,6 +870,7 @@ Public Class clsBLRegisters
     ''' caller.
     ''' </summary>
     Public Function fnGetItemPerson() As DataTable
+        clsDL.DBName = strdbname
         Return clsDL.fnGetItemPerson
     End Function
 End Class

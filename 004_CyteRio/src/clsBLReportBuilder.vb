@@ -1,6 +1,15 @@
 Imports SolleTix.Galnelin
 Public Class clsBLReportBuilder
     Private clsDL As New DataLayer.clsDataLayer
+    Private strdbname As String
+    Public Property DBName() As String
+        Get
+            Return strdbname
+        End Get
+        Set(ByVal Value As String)
+            strdbname = Value
+        End Set
+    End Property
     Private intComId As Integer
     Public Property CompanyID() As Integer
         Get
@@ -100,6 +109,7 @@ Public Class clsBLReportBuilder
             ' integers and are added without quotes.
             strQry &= " Execute " & fnQuoteProcName(strUSPName) & " " & intComId & "," & intPeriodId & ",'" & Replace(strCriteria, "'", "''") & "'"
             .Query = strQry
+            .databasename = strdbname
             dsdata = .fnRetrieveData()
         End With
         Return dsdata
@@ -128,6 +138,7 @@ Public Class clsBLReportBuilder
         Dim dtData As DataTable
         With clsDL
             .Criteria = strCriteria
+            .databasename = strdbname
             dtData = .fnGetTemplates
         End With
         Return dtData
@@ -137,6 +148,7 @@ Public Class clsBLReportBuilder
         Dim dtData As DataTable
         With clsDL
             .TemplateName = strTemplateName
+            .databasename = strdbname
             dtData = .fnGetColumns
         End With
         Return dtData

@@ -389,7 +389,7 @@ Public Class clsBLTaxComputation
                 .LTCG_Loss_CarryForward = result.LTCG_Loss_CarryForward
                 .STCG_Loss_CarryForward = result.STCG_Loss_CarryForward
 
-                .UserId = strUserId
+                .User_ID = strUserId
                 .Remarks = strRemarks
 
                 ' The current CompID goes to the data layer and is replaced by the id it returns.

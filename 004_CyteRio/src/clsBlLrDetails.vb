@@ -139,13 +139,14 @@ Public Class clsBlLrDetails
         End Set
     End Property
     ''' <summary>
-    ''' Sends the database, company, date range, DocId and IsJson. LoggedPeriodId, Criteria, TransNo
+    ''' Sends the database, company, period, date range, DocId and IsJson. Criteria, TransNo
     ''' and the tables are not sent.
     ''' </summary>
     Public Function getDataSouceforEInvoiceDetails() As DataSet
         With dl
             .DBName = strDBName
             .LoggedCompanyId = intLoggedCompanyID
+            .LoggedPeriodId = intLoggedPeroidID
             .Sdate = dtpSdate
             .Edate = dtpEDate
             .Doc_ID = intDocId
@@ -171,9 +172,10 @@ Public Class clsBlLrDetails
     End Sub
 
     ''' <summary>
-    ''' Sets no DBName or other field before the call. Only the report name is passed.
+    ''' Sets the database before the call. Only the report name is passed.
     ''' </summary>
     Public Function fnRetrieveJSonStruct(ByVal strReportName As String) As Object
+        dl.DBName = strDBName
         Return dl.fnRetrieveJSonStruct(strReportName)
     End Function
 

@@ -166,8 +166,8 @@ Public Class clsBlService_ExciseDtl
         End With
     End Function
     ''' <summary>
-    ''' Sends user, account name, ServiceExcise, company and Remark. Set Remark first, or the value
-    ''' left from an earlier save goes out again.
+    ''' Sends user, account name, ServiceExcise, company, Remark and pLoginWebsiteDate. Set Remark
+    ''' first, or the value left from an earlier save goes out again.
     ''' </summary>
     Public Function fn_SaveLoginToWebsiteDtls() As Boolean
         With clsDataLayer
@@ -177,6 +177,7 @@ Public Class clsBlService_ExciseDtl
             .ServiceExcise = strServiceExcise
             .LoggedCompanyId = intCompanyId
             .Remark = strremark
+            .pLoginWebsiteDate = dtpLoginWebsiteDate
             Return .fn_SaveLoginToWebsiteDtls
         End With
     End Function

@@ -229,6 +229,8 @@ Public Class clsBLServiceTax_Challan
             .SChallan = strSChallan
             .SOldChallan = strSOldChallan
             .SChDate = dtpSChDate
+            .Sdate = dtpSdate
+            .Edate = dtpEDate
             .SChqDate = dtpSChqDate
             .SChqNo = strSChqNo
             .SDrawnBank = strSDrawnBank

@@ -4,8 +4,8 @@ Imports SolleTix.Galnelin.DataLayer
 
 ''' <summary>
 ''' Only the broker filter lookup lives here. The data layer is made without a database name, so
-''' DBName must be set before fnGetBrokerForFilter, which copies it in on each call. Sdate and Edate
-''' are not sent.
+''' DBName and LoggedCompanyId must be set before fnGetBrokerForFilter, which copies them in on each
+''' call. Sdate and Edate are not sent.
 ''' </summary>
 Public Class clsBLShareBill
     Private clsdl As New clsDataLayer()
@@ -16,6 +16,15 @@ Public Class clsBLShareBill
         End Get
         Set(ByVal Value As String)
             strdbname = Value
+        End Set
+    End Property
+    Private intLoggedCompanyID As Integer
+    Public Property LoggedCompanyId() As Integer
+        Get
+            Return intLoggedCompanyID
+        End Get
+        Set(ByVal Value As Integer)
+            intLoggedCompanyID = Value
         End Set
     End Property
     Private dtpSdate As DateTime
@@ -39,6 +48,7 @@ Public Class clsBLShareBill
     Public Function fnGetBrokerForFilter() As DataSet
         With clsdl
             .DBName = strdbname
+            .LoggedCompanyId = intLoggedCompanyID
             Return .fnGetBrokerForFilter()
         End With
     End Function
