@@ -133,7 +133,7 @@ Partial Public Class clsDataLayer
             ' On failure the error is shown in a message box and the empty DataSet created
             ' above is returned, not Nothing. Callers must check for missing tables rather
             ' than for Nothing.
-            MsgBox(ex)
+            MsgBox(ex.Message)
         Finally
             Me.conn.Close()
         End Try
@@ -157,7 +157,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             ' As in the trial balance, a failure shows a message box and returns the empty
             ' DataSet, not Nothing.
-            MsgBox(ex)
+            MsgBox(ex.Message)
         Finally
             Me.conn.Close()
         End Try
@@ -299,7 +299,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             ' On failure the error is shown and the empty DataTable created above is returned,
             ' not Nothing.
-            MsgBox(ex)
+            MsgBox(ex.Message)
         Finally
             Me.conn.Close()
         End Try

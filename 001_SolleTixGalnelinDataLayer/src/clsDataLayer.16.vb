@@ -13,7 +13,7 @@ Partial Public Class clsDataLayer
         Dim transaction As SqlTransaction
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()                                    ' open connection
             End If
             ' Every write below runs on this one transaction, so the account update, dividend
@@ -179,7 +179,7 @@ Partial Public Class clsDataLayer
         Try
 
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()                                    ' open connection
             End If
             transaction = conn.BeginTransaction("Sector")
@@ -210,7 +210,7 @@ Partial Public Class clsDataLayer
     Public Function fncheckAccountUsed() As DataSet
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()                                    ' open connection
             End If
 
@@ -234,7 +234,7 @@ Partial Public Class clsDataLayer
 
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()                                    ' open connection
             End If
 
@@ -254,7 +254,7 @@ Partial Public Class clsDataLayer
 
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()                                    ' open connection
             End If
 
@@ -274,7 +274,7 @@ Partial Public Class clsDataLayer
 
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()                                    ' open connection
             End If
 
@@ -298,7 +298,7 @@ Partial Public Class clsDataLayer
 
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()                                    ' open connection
             End If
 
@@ -323,7 +323,7 @@ Partial Public Class clsDataLayer
 
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()                                    ' open connection
             End If
 
@@ -347,7 +347,7 @@ Partial Public Class clsDataLayer
 
         Try
             If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(User, False)
+                fnAttachConnection(DataBaseType.User, False)
                 conn.Open()                                    ' open connection
             End If
 

@@ -191,6 +191,7 @@ Partial Public Class clsDataLayer
         Dim newConn As New SqlConnection(conn.ConnectionString)
         Dim strUser As String
         Dim strScriptPath As String
+        Dim blnCreated As Boolean = False
         Try
             Dim ts As SqlTransaction
             Dim Result As Boolean
@@ -233,6 +234,8 @@ Partial Public Class clsDataLayer
                 strSql = "Create Database " & fnQuoteName(strNewDbName) & vbCrLf & "COLLATE SQL_Latin1_General_CP1_CI_AS"
                 SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
             End If
+            ' Set only once CREATE DATABASE succeeded, so a failure before it drops nothing.
+            blnCreated = True
             If conn.State = ConnectionState.Open Then conn.Close()
 
             ' Points the same sa connection at the new database so the users and schemas are
@@ -394,10 +397,10 @@ Partial Public Class clsDataLayer
             Return Result
 
         Catch ex As Exception
-            ' Any other failure passes the new database name to prcCleanUpDatabase.
+            ' Any other failure after the create passes the new database name to prcCleanUpDatabase.
             StrMsg = ex.Message
             fnCreateNewDataBase = False
-            prcCleanUpDatabase(strNewDbName)
+            If blnCreated Then prcCleanUpDatabase(strNewDbName)
             Exit Function
 
         Finally

@@ -249,7 +249,7 @@ Partial Public Class clsDataLayer
             ' StartIndex is, so the table needs at least one row. IIf turns each Boolean into
             ' a 1/0 bit value.
             strSQL = strSQL & "'" & Replace(dtEntryDetails.Rows(0)("Narration"), "'", "''") & "', '" & Replace(strPaidTo, "'", "''") & "', " _
-            & "" & IIf(blnMemo = True, 1, 0) & ", '" & Replace(strAuditRemark, "'", "''") & "', '" & Replace(strPrevAcName, "'", "''") & "'," & intLoggedCompanyID & ", " & intGrpCompanyId & ", " & IIf(blnLock_Status = True, 1, 0) & ",0, '" & Replace(strUserID, "'", "''") & "',' " & Replace(strGrTransNo, "'", "''") & "'," & IIf(blnACPayeeOnly = False, 0, 1) & ",'" & Replace(strSupportDoc, "'", "''") & "' " _
+            & "" & IIf(blnMemo = True, 1, 0) & ", '" & Replace(strAuditRemark, "'", "''") & "', '" & Replace(strPrevAcName, "'", "''") & "'," & intLoggedCompanyID & ", " & intGrpCompanyId & ", " & IIf(blnLock_Status = True, 1, 0) & ",0, '" & Replace(strUserID, "'", "''") & "','" & Replace(strGrTransNo, "'", "''") & "'," & IIf(blnACPayeeOnly = False, 0, 1) & ",'" & Replace(strSupportDoc, "'", "''") & "' " _
             & "" & ""
             ' Service party is the last argument. The argument order must match the
             ' procedure's parameter list.

@@ -180,7 +180,7 @@ Public Class clblIT_BusinessIncome
                 ' The result is whatever the data layer returns; the header documents 0 or the new
                 ' Business_ID. CoID and AsstYear come from this object, so they must be set before
                 ' the call.
-                intReturn = .fnInsertBusinessIncome(intCoID, strAsstYear, strBusinessNature, strBusinessCode, strIncomeType, decGrossReceipts, decPresumptiveRate, decGrossProfit, decNetProfit, decIncomeFromBusiness, strRemarks, 0, "")
+                intReturn = .fnInsertBusinessIncome(intCoID, strAsstYear, strBusinessNature, strBusinessCode, strIncomeType, decGrossReceipts, decPresumptiveRate, decGrossProfit, decNetProfit, decIncomeFromBusiness, strSourceType, intAISDetailID, strRemarks)
             End With
         Catch ex As Exception
             ' Callers get a plain Exception whose message is this prefix plus the original

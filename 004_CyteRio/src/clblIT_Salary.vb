@@ -396,7 +396,7 @@ Public Class clblIT_Salary
                     decLTA, decLTAExempt, decOtherAllowances, decPerquisitesValue, decProfitsInLieu,
                     decTotalSec17, decEntertainmentAllow, decProfessionalTax, decStdDeduction,
                     decGrossSalary, decTotalDeductions16, decNetSalary,
-                    strForm16Number, dtForm16Date, blnIsPrimaryEmployer, strRemarks, 0, "")
+                    strForm16Number, dtForm16Date, blnIsPrimaryEmployer, strSourceType, intAISDetailID, strRemarks)
             End With
         Catch ex As Exception
             ' Only the message text is carried over, not the original exception type or stack

@@ -264,6 +264,7 @@ Public Class clsBLScriptMaster
     Dim rbtEquity As Boolean
 
     Public Function fnGetScriptOnEdit() As DataTable
+        Dl = New clsDataLayer(strdbname, clsDataLayer.DataBaseType.Company)
         With Dl
             .Id = intId
             Return .fnGetScriptOnEdit()
@@ -272,6 +273,7 @@ Public Class clsBLScriptMaster
     End Function
 
     Public Function fnGetIdOfScriptName() As DataTable
+        Dl = New clsDataLayer(strdbname, clsDataLayer.DataBaseType.Company)
         With Dl
             .Name = strname
             Return .fnGetIdOfScriptName()

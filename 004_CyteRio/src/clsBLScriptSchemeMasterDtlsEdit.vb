@@ -311,9 +311,10 @@ Public Class clsBLScriptSchemeMasterDtlsEdit
 
 
     ''' <summary>
-    ''' Looks up the script by Id on the existing instance. No new instance is created here.
+    ''' Looks up the script by Id.
     ''' </summary>
     Function fnGetScriptOnEdit() As DataTable
+        Dl = New clsDataLayer(strdbname, clsDataLayer.DataBaseType.DLPP_Company)
         With Dl
             .Id = intId
             fnGetScriptOnEdit = .fnGetScriptOnEdit()
@@ -321,9 +322,10 @@ Public Class clsBLScriptSchemeMasterDtlsEdit
     End Function
 
     ''' <summary>
-    ''' Name lookup on the existing instance, like fnGetScriptOnEdit.
+    ''' Name lookup, like fnGetScriptOnEdit.
     ''' </summary>
     Function fnGetIdOfScriptName() As DataTable
+        Dl = New clsDataLayer(strdbname, clsDataLayer.DataBaseType.DLPP_Company)
         With Dl
             .Name = strName
             fnGetIdOfScriptName = .fnGetIdOfScriptName
@@ -572,11 +574,10 @@ Public Class clsBLScriptSchemeMasterDtlsEdit
     End Function
 
     ''' <summary>
-    ''' Uses the existing instance rather than creating one. Table must already be set, and an
-    ''' earlier method call must have created the instance.
+    ''' Table must already be set.
     ''' </summary>
     Function fnSaveDetailsForScriptSchemeMasterDtlsEdit() As Boolean
-
+        Dl = New clsDataLayer(strdbname, clsDataLayer.DataBaseType.DLPP_Company)
         With Dl
             .EntryTable = dtTable
             fnSaveDetailsForScriptSchemeMasterDtlsEdit = .fnSaveDetailsForScriptSchemeMasterDtlsEdit()
