@@ -907,8 +907,9 @@ Public Class AISJSONParser
 
     ''' <summary>
     ''' Extracts Source_Name, Source_PAN, and Source_TAN from the L2 info source string.
-    ''' AIS format: "COMPANY NAME (IDENTIFIER)". A 10-character identifier is stored
-    ''' in Source_PAN, any other identifier in Source_TAN.
+    ''' AIS format: "COMPANY NAME (IDENTIFIER)". An identifier shaped like a PAN (five letters,
+    ''' four digits, a letter) is stored in Source_PAN, any other identifier, a TAN included, in
+    ''' Source_TAN.
     ''' </summary>
     Private Shared Sub ExtractSourceFromL2(infoSource As String, detail As AISImportDetail)
         If String.IsNullOrEmpty(infoSource) Then Return
@@ -921,7 +922,7 @@ Public Class AISJSONParser
         If lastParen > 0 Then
             detail.Source_Name = infoSource.Substring(0, lastParen).Trim()
             Dim identifier As String = infoSource.Substring(lastParen + 1).TrimEnd(")"c).Trim()
-            If identifier.Length = 10 Then
+            If System.Text.RegularExpressions.Regex.IsMatch(identifier, "^[A-Z]{5}\d{4}[A-Z]$") Then
                 detail.Source_PAN = identifier
             Else
                 detail.Source_TAN = identifier

@@ -213,10 +213,10 @@ Public Class AISPDFParser
                             .IT_Schedule = schedule,
                             .Source_Type = "TDS",
                             .Source_Name = deductorName,
-                            .Source_TAN = If(tanPan.Length > 10, tanPan, ""),
-                            .Source_PAN = If(tanPan.Length = 10, tanPan, ""),
+                            .Source_TAN = If(Regex.IsMatch(tanPan, "^[A-Z]{4}\d{5}[A-Z]$"), tanPan, ""),
+                            .Source_PAN = If(Regex.IsMatch(tanPan, "^[A-Z]{5}\d{4}[A-Z]$"), tanPan, ""),
                             .Deductor_Name = deductorName,
-                            .Deductor_TAN = If(tanPan.Length > 10, tanPan, ""),
+                            .Deductor_TAN = If(Regex.IsMatch(tanPan, "^[A-Z]{4}\d{5}[A-Z]$"), tanPan, ""),
                             .Amount = totalAmount,
                             .Gross_Amount = totalAmount,
                             .Section_Code = sectionCode,
@@ -254,10 +254,10 @@ Public Class AISPDFParser
         Try
             ' Get up to 3000 characters of text after the header match
             Dim startPos As Integer = headerMatch.Index + headerMatch.Length
-            ' The window is a fixed 3000 characters from the end of the header and is not cut at
-            ' the next header. Quarter rows printed under a following header within that span also
-            ' match here.
-            Dim endPos As Integer = Math.Min(startPos + 3000, text.Length)
+            ' The window is at most 3000 characters from the end of the header and is cut at the
+            ' next header, so quarter rows printed under a following header are left to it.
+            Dim nextHeader As Match = headerMatch.NextMatch()
+            Dim endPos As Integer = Math.Min(startPos + 3000, If(nextHeader.Success, nextHeader.Index, text.Length))
 
             Dim quarterText As String = text.Substring(startPos, endPos - startPos)
 
@@ -296,10 +296,10 @@ Public Class AISPDFParser
                         .IT_Schedule = schedule,
                         .Source_Type = "TDS",
                         .Source_Name = sourceName,
-                        .Source_TAN = If(tanPan.Length > 10, tanPan, ""),
-                        .Source_PAN = If(tanPan.Length = 10, tanPan, ""),
+                        .Source_TAN = If(Regex.IsMatch(tanPan, "^[A-Z]{4}\d{5}[A-Z]$"), tanPan, ""),
+                        .Source_PAN = If(Regex.IsMatch(tanPan, "^[A-Z]{5}\d{4}[A-Z]$"), tanPan, ""),
                         .Deductor_Name = sourceName,
-                        .Deductor_TAN = If(tanPan.Length > 10, tanPan, ""),
+                        .Deductor_TAN = If(Regex.IsMatch(tanPan, "^[A-Z]{4}\d{5}[A-Z]$"), tanPan, ""),
                         .Transaction_Date = ParseDate(dateStr),
                         .Date_Of_Deduction = ParseDate(dateStr),
                         .Amount = amount,
@@ -313,9 +313,9 @@ Public Class AISPDFParser
                         .Status = "Active"
                     }
 
-                    ' tanPan is split by length: exactly 10 characters fills Source_PAN, longer
-                    ' fills both TAN fields, and shorter fills neither. The summary record in
-                    ' ParsePartB1_TDS uses the same rule.
+                    ' tanPan is split by pattern: a PAN (five letters, four digits, a letter) fills
+                    ' Source_PAN, a TAN (four letters, five digits, a letter) both TAN fields, and
+                    ' anything else neither. The summary record in ParsePartB1_TDS uses the same rule.
                     details.Add(detail)
 
                 Catch ex As Exception
@@ -794,9 +794,10 @@ Public Class AISPDFParser
 
                     ' Add extra text after "Active" to handle layout variations
                     Dim afterActivePos As Integer = dateActiveMatches(i).Index + dateActiveMatches(i).Length
-                    ' Up to 200 characters after "Active" are appended, and these can include the
-                    ' start of the next row. ProcessCGTransaction works on the joined text.
-                    Dim extraLength As Integer = Math.Min(200, cgSectionText.Length - afterActivePos)
+                    ' Up to 200 characters after "Active" are appended, cut where the next row's date
+                    ' starts. ProcessCGTransaction works on the joined text.
+                    Dim rowEnd As Integer = If(i + 1 < dateActiveMatches.Count, dateActiveMatches(i + 1).Index, cgSectionText.Length)
+                    Dim extraLength As Integer = Math.Min(200, rowEnd - afterActivePos)
                     Dim extraText As String = If(extraLength > 0, cgSectionText.Substring(afterActivePos, extraLength), "")
 
                     ' Process the transaction
