@@ -1,0 +1,132 @@
+' Jobs that lost a value the caller set, ran in no named database, or gave a wrong result, through
+' their clsBL classes against the SQL Server stand-in, and the AIS parsers on files made here.
+Public Class FixesTests
+    ' The stand-in gives no rows, so jobs that read a result row throw after their SQL is logged.
+    Private Shared Sub Quietly(ByVal job As Action)
+        Try
+            job()
+        Catch
+        End Try
+    End Sub
+
+    ' A logged line of the command in the database.
+    Private Shared Sub AssertRanIn(ByVal sql As String, ByVal db As String, ByVal command As String)
+        Assert.Contains(sql.Split(ChrW(10)), Function(l) l.Contains(vbTab & db & vbTab) AndAlso l.Contains(command))
+    End Sub
+
+    <Fact>
+    Public Sub SetValuesReachTheSql()
+        Dim m As Long = StandIn.Mark()
+        Call New ClsBLOrder With {.DBName = "Books2024", .TransNo = "SO/0088", .CompanyID = 3}.fnDeleteOrder()
+        Call New clsBlLrDetails With {.DBName = "Books2024", .LoggedCompanyId = 3, .LoggedPeriodId = 8}.getDataSouceforEInvoiceDetails()
+        Call New clsBLServiceTax_Challan("Books2024") With {.LoggedCompanyId = 3, .SChallan = "CH/1", .SChDate = #7/5/2024#,
+            .Sdate = #4/1/2024#, .Edate = #6/30/2024#, .ChallanDtl = New DataTable}.fnSaveServiceTax_Challan()
+        Dim cheques As New DataTable
+        cheques.Columns.Add("ChequeNos") : cheques.Columns.Add("Used", GetType(Boolean)) : cheques.Columns.Add("Cancelled", GetType(Boolean))
+        cheques.Rows.Add("000101", False, False)
+        Call New clsBLChequeBookMaster("Books2024") With {.CompanyId = 3, .Bank = "State Bank", .Remark = "Torn", .Chequedetails = cheques}.fnSaveChequebookdetails()
+        Call New clsBLOpBalShareEntry("Books2024") With {.ComId = 3, .Shh_RePurchaseDt = #3/1/2024#, .Shh_RefTransNo = "SH/0007"}.fnSaveOpBalShareEntry()
+        Call New clsBlService_ExciseDtl("Books2024") With {.pLoginWebsiteDate = #11/4/2024#}.fn_SaveLoginToWebsiteDtls()
+        Call New clsBLTaxComputation With {.DBName = "Books2024", .ComId = 3, .AssessmentYear = "2025-26", .UserId = "7"}.fnSaveTaxComputation(New TaxComputationResult)
+        Quietly(Sub() Call New clsBLAISImport With {.DBName = "Books2024", .ComId = 3, .AssessmentYear = "2025-26"}.fnGetAISImportDetails(12))
+        Call New clsBLShareBill With {.DBName = "Books2024", .LoggedCompanyId = 3}.fnGetBrokerForFilter()
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Usp_DeleteOrder 'SO/0088',3", sql)
+        Assert.Contains("USP_GetEinvoiceDetailsForJson 3,8,", sql)
+        Assert.Contains("USP_SaveChallanHdr  '','CH/1', 3, 20240705,20240401,20240630,", sql)
+        Assert.Contains("Usp_SaveChequenos 0, @ChequeNo, 0,0, 'Torn' ", sql)
+        Assert.Contains(",'20240301',NULL,'SH/0007',", sql)
+        Assert.Contains("@LoginDate='2024-11-04 00:00:00.000'", sql)
+        Assert.Contains("@User_ID = '7'", sql)
+        Assert.Contains("WHERE H.Co_ID = 3 AND H.Asst_Year = '2025-26'", sql)
+        Assert.Contains("Usp_GetBrokerForFilter 3", sql)
+    End Sub
+
+    <Fact>
+    Public Sub DatabaseNameIsHandedOn()
+        Dim m As Long = StandIn.Mark()
+        Call New clsBlLrDetails With {.DBName = "Books2024"}.fnRetrieveJSonStruct("GSTR1")
+        Call New clsBLBankSlip With {.DBName = "Books2024", .BankName = "State Bank", .SlipDate = #5/2/2024#}.fnGetReportSourceForBankSlip()
+        Dim flow As New clsBLCashFlow With {.DBName = "Books2024", .LoggedCompanyId = 3, .selMonth = "Apr", .Group = "Expenses"}
+        flow.fngerGrpwisecashflow() : flow.fngerAcwisecashflow()
+        Call New clsBLRegisters With {.DBName = "Books2024"}.fnGetItemPerson()
+        Dim rates As New DataTable
+        rates.Columns.Add("Name") : rates.Columns.Add("Rate", GetType(Double)) : rates.Columns.Add("Lock", GetType(Boolean))
+        rates.Rows.Add("Gold", 6200.5, False)
+        Call New clsBLRateMaster With {.DBName = "Books2024", .UserId = "7", .SalesAll = rates}.fnSaveOMRate()
+        Dim builder As New clsBLReportBuilder With {.DBName = "Books2024", .Criteria = "", .TemplateName = "Stock", .USPName = "Usp_XLRptSrcFor_Stock"}
+        builder.fnGetTemplates() : builder.fnGetColumns() : builder.fnRetrieveData()
+        Dim sql As String = StandIn.LoggedSince(m)
+        For Each cmd As String In {"Usp_LoadJsonStruct 'GSTR1'", "Usp_GetReportSourceForBankSlip", "Usp_getLedgerGrpWise 3, 'Apr'", "Usp_getLedgerAcWise 3, 'Apr','Expenses'",
+                             "Usp_GetItemPerson", "Usp_SaveOMRate", "Usp_GetAllReportTemplates ''", "Usp_GetColsForTemplate 'Stock'", "Usp_CreateProcedure"}
+            AssertRanIn(sql, "Books2024", cmd)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SlipsNoLongerGiveAWrongResult()
+        Dim m As Long = StandIn.Mark()
+        ' The account check runs in the company's database, not the master one.
+        Call New clsBLAccountMaster With {.DBName = "Books2024", .Name = "Cash", .ComId = 3}.fncheckDetailsUsed()
+        ' The AIS link and remarks go to their own parameters.
+        Quietly(Sub() Call New clblIT_Salary With {.DBName = "Books2024", .CoID = 3, .AsstYear = "2025-26", .EmployerName = "Acme",
+            .SourceType = "AIS", .AISDetailID = 41, .Remarks = "From AIS"}.fnInsertSalary())
+        Quietly(Sub() Call New clblIT_BusinessIncome With {.DBName = "Books2024", .CoID = 3, .AsstYear = "2025-26", .BusinessNature = "Trading",
+            .SourceType = "AIS", .AISDetailID = 42, .Remarks = "From AIS"}.fnInsertBusinessIncome())
+        Dim entries As New DataTable
+        entries.Columns.Add("Narration") : entries.Rows.Add("Fuel")
+        Call New clsBLAutoExpenseMod With {.DBName = "Books2024", .DocID = 2, .GrTransNo = "GR/5", .EntryTable = entries}.fnSaveTrans()
+        ' A create that fails before CREATE DATABASE drops nothing.
+        Assert.False(New clsBLPeriod With {.NewDbName = "Books2025"}.fnCreateNewDataBase())
+        ' The script lookups make their own data layer.
+        Call New clsBLScriptMaster("Books2024") With {.Name = "Acme Ltd"}.fnGetIdOfScriptName()
+        Call New clsBLScriptSchemeMasterDtlsEdit("Books2024") With {.Id = 5}.fnGetScriptOnEdit()
+        Dim sql As String = StandIn.LoggedSince(m)
+        AssertRanIn(sql, "Books2024", "Execute Usp_CheckAccountUsed    'Cash',3")
+        Assert.Contains("@Source_Type='AIS', @AIS_Detail_ID=41, @Remarks='From AIS'", sql)
+        Assert.Contains("@Source_Type='AIS', @AIS_Detail_ID=42, @Remarks='From AIS'", sql)
+        Assert.Contains(",'GR/5',", sql)
+        Assert.DoesNotContain("Books2025", sql)
+        Assert.Contains("Execute Usp_GetIdOfScriptName 'Acme Ltd'", sql)
+        Assert.Contains("Execute Usp_GetDetailsOfScriptinEdit  '5'", sql)
+    End Sub
+
+    <Fact>
+    Public Sub AisParsersKeepRowsHeadersAndTansApart()
+        Dim lines = {"Part B1 - Information relating to tax deducted or collected at source",
+            "1 TDS-192 Salary received (Section 192) SAMPLE EMPLOYER LTD (MUMS12345A) 1 150,000",
+            "1 Q1(Apr-Jun) 30/06/2024 150,000 15,000 15,000 Active",
+            "2 TDS-194A Interest other than Interest on securities (Section 194A) SAMPLE BANK LTD (MUMS54321B) 1 8,000",
+            "1 Q3(Oct-Dec) 31/12/2024 8,000 800 800 Active",
+            "Part B2 - Information relating to specified financial transactions", "Sale of securities and units of mutual fund",
+            "01/08/2024 SAMPLE IND (INE000A01011) Listed Equity Share Short term 100 1,000.00 100,000.00 1,500.00 150,000.00 120,000.00 100,000.00 Active",
+            "05/09/2024 OTHER IND (INE000B01012) Listed Equity Share Long term 50 400.00 20,000.00 500.00 25,000.00 22,000.00 20,000.00 Active"}
+        Dim builder As New PdfDocumentBuilder
+        Dim page = builder.AddPage(UglyToad.PdfPig.Content.PageSize.A4)
+        Dim font = builder.AddStandard14Font(UglyToad.PdfPig.Fonts.Standard14Fonts.Standard14Font.Helvetica)
+        For i = 0 To lines.Length - 1
+            page.AddText(lines(i), 6, New UglyToad.PdfPig.Core.PdfPoint(20, 800 - 12 * i), font)
+        Next
+        Dim pdf = Path.Combine(Path.GetTempPath(), "FixesTest.pdf")
+        File.WriteAllBytes(pdf, builder.Build())
+        Dim details = AISPDFParser.ParseAISPDF(pdf, Nothing)
+        Dim sal = details.Single(Function(d) d.IT_Head = "SAL")
+        Assert.Equal((150000D, "MUMS12345A", "MUMS12345A", ""), (sal.Amount, sal.Deductor_TAN, sal.Source_TAN, sal.Source_PAN))
+        Assert.Equal(8000D, details.Single(Function(d) d.Section_Code = "194A").Amount)
+        Assert.Equal({"111A - STCG", "112A - LTCG"}, details.Where(Function(d) d.IT_Head = "CG").OrderBy(Function(d) d.Sale_Date).Select(Function(d) d.IT_Schedule))
+
+        ' The JSON download, encrypted as AISJSONParser decrypts it (see AisTests).
+        Const Password As String = "abcde1234f01011990"
+        Dim plain = Encoding.UTF8.GetBytes("{userDetails:{panNumber:'abcde1234f',financialYear:'2024-25'},aisPartBDetails:[{sectionKey:'tdsTcs',elements:[" &
+            "{l2:{columnData:[['Salary','TDS-192','Salary','SAMPLE EMPLOYER LTD (MUMS12345A)']]},l1:{columnLabel:[{field:'tsnId'},{field:'amtPaid'}],columnData:[['T1','150,000']]}}]}]}")
+        Dim iv = Enumerable.Range(1, 16).Select(Function(i) CByte(i)).ToArray(), salt = Enumerable.Range(101, 16).Select(Function(i) CByte(i)).ToArray()
+        Dim json = Path.Combine(Path.GetTempPath(), "FixesTest.json")
+        Using kdf As New Rfc2898DeriveBytes(Encoding.UTF8.GetBytes(Password.Substring(0, 10) & "GQ39%*g" & Password.Substring(10)), salt, 1000, HashAlgorithmName.SHA256), aes As Aes = Aes.Create()
+            aes.Key = kdf.GetBytes(32) : aes.IV = iv
+            File.WriteAllText(json, BitConverter.ToString(iv).Replace("-", "") & BitConverter.ToString(salt).Replace("-", "") &
+                Convert.ToBase64String(aes.CreateEncryptor().TransformFinalBlock(plain, 0, plain.Length)))
+        End Using
+        Dim tds = AISJSONParser.ParseAISJSON(json, Password).Single()
+        Assert.Equal(("MUMS12345A", "MUMS12345A"), (tds.Deductor_TAN, tds.Source_TAN))
+    End Sub
+End Class
