@@ -548,7 +548,7 @@ Partial Public Class clsDataLayer
             ds = ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
             'error
-            MsgBox(ex)
+            MsgBox(ex.Message)
         Finally
             conn.Close()
         End Try

@@ -467,7 +467,7 @@ Partial Public Class clsDataLayer
                 End Try
             Next
         Catch ex As Exception
-            MsgBox(ex)
+            MsgBox(ex.Message)
         Finally
             conn.Close()
         End Try

@@ -178,7 +178,7 @@ Partial Public Class clsDataLayer
 
             dsTData = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQL)
         Catch ex As Exception
-            MsgBox(ex)
+            MsgBox(ex.Message)
         Finally
             conn.Close()
 
@@ -208,7 +208,7 @@ Partial Public Class clsDataLayer
 
             dsTData = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQL)
         Catch ex As Exception
-            MsgBox(ex)
+            MsgBox(ex.Message)
         Finally
             conn.Close()
 
@@ -279,7 +279,7 @@ Partial Public Class clsDataLayer
 
             dsTData = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQL)
         Catch ex As Exception
-            MsgBox(ex)
+            MsgBox(ex.Message)
         Finally
             conn.Close()
 
@@ -302,7 +302,7 @@ Partial Public Class clsDataLayer
 
             dsTData = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQL)
         Catch ex As Exception
-            MsgBox(ex)
+            MsgBox(ex.Message)
         Finally
             conn.Close()
 

@@ -452,7 +452,7 @@ Partial Public Class clsDataLayer
             conn.Open()
          End If
       Catch ex As Exception
-         MsgBox(ex)
+         MsgBox(ex.Message)
       Finally
          conn.Close()
       End Try

@@ -327,7 +327,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             ' Errors are shown to the user instead of being rethrown. Because ds starts as a
             ' new DataSet, a failure returns an empty DataSet rather than Nothing.
-            MsgBox(ex)
+            MsgBox(ex.Message)
         Finally
             conn.Close()
         End Try
@@ -352,7 +352,7 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
             ' As above, a failure shows a message box and returns an empty DataSet.
-            MsgBox(ex)
+            MsgBox(ex.Message)
         Finally
             conn.Close()
         End Try

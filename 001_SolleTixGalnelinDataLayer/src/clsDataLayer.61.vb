@@ -345,7 +345,7 @@ Partial Public Class clsDataLayer
             End If
             ds = SqlHelper.ExecuteDataset(Me.conn, CommandType.Text, strQuery)
         Catch ex As Exception
-            MsgBox(ex)
+            MsgBox(ex.Message)
 
         Finally
             Me.conn.Close()
