@@ -728,6 +728,7 @@ Public Class clsBLSalesForMBP
             .TransactionDate = dtTransDate
             .JobType = strJobType
             .Ac_Name = strACName
+            dtbl = .fnGetPendingOrderDataSourceMAH()
         End With
         Return dtbl
     End Function
@@ -761,6 +762,7 @@ Public Class clsBLSalesForMBP
     Public Function fnGetTDSNatures() As DataTable
         Dim dtbl As New DataTable
         clsDLPayment.DBName = strDBName
+        dtbl = clsDLPayment.fnGetTDSNaturesMAH()
         Return dtbl
     End Function
 
@@ -782,6 +784,7 @@ Public Class clsBLSalesForMBP
             .LoggedCompanyId = intComID
             .LoggedPeriodId = intPeriodID
             .TransNo = strTransactionNo
+            fnGetSingleInvoice = .fnGetSingleInvoiceMAH()
         End With
     End Function
     Public Function fnCalculateBalance() As Double
@@ -820,11 +823,13 @@ Public Class clsBLSalesForMBP
             .Ac_Name = strACName
             .LoggedCompanyId = intLoggedInCompanyId
             .LoggedPeriodId = intLoggedInPeriodId
+            fnDuplicateBillNo = .fnDuplicateBillNoMAH()
         End With
     End Function
     Public Function fnCCApplicable() As DataTable
         clsDLPayment.DBName = strDBName
         clsDLPayment.Ac_Name = strACName
+        fnCCApplicable = clsDLPayment.fnCCApplicableTdsPer()
     End Function
     Public Function fnDeleteTrans() As Boolean
         With clsDLPayment
@@ -914,6 +919,7 @@ Public Class clsBLSalesForMBP
         fnGetExpenceDetails = New DataSet()
         clsDLPayment.TransNo = strTransactionNo
         clsDLPayment.DBName = strDBName
+        fnGetExpenceDetails = clsDLPayment.fnGetExpenceDetailsForMBP()
     End Function
     Public Function fnGetFields() As DataTable
         Dim dstemp As New DataSet()
@@ -937,6 +943,7 @@ Public Class clsBLSalesForMBP
             .ItemType = strItemType
             .Doc_ID = intDocID
             .View = "vwSaleEntry"
+            dtbl = .fnGetAllSalesTransactionsMAH()
         End With
         Return dtbl
     End Function
@@ -991,6 +998,7 @@ Public Class clsBLSalesForMBP
                 .DBName = strDBName
 
                 .TransNo = strTransactionNo
+                fnGetSingleVoucher = .fnGetSingleVoucherMAH()
             End With
         Catch ex As Exception
 
@@ -1004,6 +1012,7 @@ Public Class clsBLSalesForMBP
             .DBName = strDBName
             .LoggedCompanyId = Me.intComID
             .LoggedPeriodId = Me.intPeriodID
+            fnGetPendingOrderDataSource = .fnGetPendingOrderDataSourceMAH()
         End With
     End Function
 
@@ -1017,6 +1026,7 @@ Public Class clsBLSalesForMBP
             .ItemType = strItemType
             .JobType = strJobType
             .TransNo = strTransactionNo
+            fnGetStockinHandItemRolls = .fnGetStockinHandItemRollsMAH()
         End With
     End Function
 
@@ -1029,6 +1039,7 @@ Public Class clsBLSalesForMBP
             .TransactionDate = dtTransDate
             .ItemType = strItemType
             .JobType = strJobType
+            fnGetItemsForSale = .fnGetItemsForSaleMAH()
 
 
         End With
@@ -1040,6 +1051,7 @@ Public Class clsBLSalesForMBP
             .DBName = strDBName
             .LoggedCompanyId = intComID
             .LoggedPeriodId = intPeriodID
+            fnGetItemMasterData = .fnGetItemMasterDataMAH()
         End With
     End Function
 
@@ -1052,6 +1064,7 @@ Public Class clsBLSalesForMBP
             .LoggedPeriodId = intPeriodID
             .SalesHead = strSalesHead
             .TransactionDate = dtTransDate
+            fnSuggestChallanAndBillNo = .fnSuggestChallanAndBillNoMAH()
 
         End With
     End Function
@@ -1062,6 +1075,7 @@ Public Class clsBLSalesForMBP
             .DBName = strDBName
             .TransNo = strTransactionNo
             .ItemType = strItemType
+            fnGetSales = .fnGetSalesMAH()
         End With
     End Function
 
@@ -1074,6 +1088,7 @@ Public Class clsBLSalesForMBP
             .TransNo = strTransactionNo
             .TransactionDate = dtTransDate
             .Ac_Name = strACName
+            fnGetPendingOrderForEdit = .fnGetPendingOrderForEditMAH()
         End With
     End Function
     Public Function fnEditSales() As Boolean
@@ -1140,6 +1155,8 @@ Public Class clsBLSalesForMBP
 
     Public Function fnChkSalesDelete() As String
         clsDLPayment.DBName = strDBName
+        clsDLPayment.InvoiceNo = strBillNo
+        fnChkSalesDelete = clsDLPayment.fnChkSalesDeleteMAH()
     End Function
 
     Public Function fnGetDispatchThro() As DataTable
@@ -1149,6 +1166,7 @@ Public Class clsBLSalesForMBP
                 .DBName = strDBName
                 .LoggedCompanyId = intLoggedInCompanyId
                 .LoggedPeriodId = intLoggedInPeriodId
+                fnGetDispatchThro = .fnGetDispatchThroForMBP()
             End With
         Catch ex As Exception
 
@@ -1177,6 +1195,7 @@ Public Class clsBLSalesForMBP
             .LoggedCompanyId = intLoggedInCompanyId
             .TransNo = strTransactionNo
             .Compnay = strCompany
+            fnDeleteEntry = .fnDeleteEntryMAH()
             StrMsg = .Message
         End With
     End Function
@@ -1187,6 +1206,7 @@ Public Class clsBLSalesForMBP
             .DBName = strDBName
             .Ac_Name = strACName
             .LoggedCompanyId = intLoggedInCompanyId
+            fnGetCrDays = .fnGetCrDays()
 
         End With
 
@@ -1368,6 +1388,7 @@ Public Class clsBLSalesForMBP
             .DBName = strDBName
             .LoggedPeriodId = intLoggedInPeriodId
             .LoggedCompanyId = intLoggedInCompanyId
+            fnGetSampleForImport = .fnGetSampleForImportForMBP()
         End With
     End Function
     Public Function fnGetSalesInvoice() As DataSet
@@ -1381,6 +1402,7 @@ Public Class clsBLSalesForMBP
             .Ac_Name = strACName
             .Criteria = strCriteria
             .FormType = StrFormType
+            fnGetSalesInvoice = .fnGetSalesInvoiceForMBP()
         End With
     End Function
     Public Function fnGetItemDtl() As DataSet
@@ -1388,6 +1410,7 @@ Public Class clsBLSalesForMBP
         With clsDLPayment
             .DBName = strDBName
             .Type = strType
+            dstemp = .fnGetItemDtlForMBP()
         End With
         Return dstemp
     End Function
@@ -1409,6 +1432,7 @@ Public Class clsBLSalesForMBP
         With clsDLPayment
             .DBName = strDBName
             .Ac_Name = strACName
+            fnGetDispatchDocument = .fnGetDispatchDocumentForMBP()
         End With
     End Function
 
@@ -1421,6 +1445,7 @@ Public Class clsBLSalesForMBP
                 .LoggedPeriodId = intPeriodID
                 .Type = strType
                 .TransNo = strTransactionNo
+                fnGetOrderNo = .fnGetOrderNoForMBP()
             End With
         Catch ex As Exception
             fnGetOrderNo = Nothing
@@ -1431,6 +1456,7 @@ Public Class clsBLSalesForMBP
         With clsDLPayment
             .DBName = strDBName
             .TransNo = strTransactionNo
+            fnGetInvOrderNo = .fnGetInvOrderNoForMBP()
         End With
     End Function
 
@@ -1442,6 +1468,7 @@ Public Class clsBLSalesForMBP
                 .LoggedPeriodId = intPeriodID
                 .TransNo = strTransactionNo
                 .TransactionDate = dtTransDate
+                fnGetOrderItemDtl = .fnGetOrderItemDtlForMBP()
             End With
         Catch ex As Exception
             fnGetOrderItemDtl = Nothing
@@ -1453,6 +1480,7 @@ Public Class clsBLSalesForMBP
             With clsDLPayment
                 .DBName = strDBName
                 .Scheme = strScheme
+                fnIsItemUnderSCHEME = .fnIsItemUnderSchemeForMBP()
             End With
         Catch ex As Exception
             fnIsItemUnderSCHEME = Nothing
@@ -1525,6 +1553,7 @@ Public Class clsBLSalesForMBP
             With clsDLPayment
                 .DBName = strDBName
                 .TransNo = strTransactionNo
+                fnGetSalesRetDetails = .fnGetSalesRetDetailsForMBP()
             End With
         Catch ex As Exception
             fnGetSalesRetDetails = Nothing
@@ -1539,6 +1568,7 @@ Public Class clsBLSalesForMBP
                 .LoggedCompanyId = intComID
                 .LoggedPeriodId = intPeriodID
                 .TransNo = strTransactionNo
+                fnGetReportSourceForSingleInvoice = .fnGetReportSourceForSingleInvoiceForMBP()
             End With
         Catch ex As Exception
             fnGetReportSourceForSingleInvoice = Nothing
@@ -1550,6 +1580,7 @@ Public Class clsBLSalesForMBP
             With clsDLPayment
                 .DBName = strDBName
                 .Doc_ID = intDocID
+                fnIsPrintVouchAfterSave = .fnIsPrintVouchAfterSaveForMBP()
             End With
         Catch ex As Exception
             fnIsPrintVouchAfterSave = False
@@ -1561,6 +1592,7 @@ Public Class clsBLSalesForMBP
         With clsDLPayment
             .DBName = strDBName
             .Doc_ID = intDocID
+            fnGetRefBillNo = .fnGetRefBillNoForMBP()
         End With
     End Function
 
@@ -1571,6 +1603,7 @@ Public Class clsBLSalesForMBP
                 .ItemName = strItemName
                 .IsOMS = blnIsOMS
                 .Ac_Name = strACName
+                fnGetTaxACForItem = .fnGetTaxACForItemForMBP()
             End With
         Catch ex As Exception
             fnGetTaxACForItem = Nothing
@@ -2313,13 +2346,14 @@ Public Class clsBLSalesForMBP
             .DBName = strDBName
             .LoggedCompanyId = intLoggedInCompanyId
             .LoggedPeriodId = intLoggedInPeriodId
+            fnGetBillForSaleRet = .fnGetBillForSaleRetForMBP()
         End With
     End Function
     Public Function fnValidateSROnDelete() As String
         With clsDLPayment
             .DBName = strDBName
             .TransNo = strTransactionNo
-
+            fnValidateSROnDelete = .fnValidateSROnDeleteForMBP()
         End With
     End Function
     Public Function fnValidSrOnDel() As String
@@ -2330,6 +2364,7 @@ Public Class clsBLSalesForMBP
             .TransNo = strTransactionNo
             ' SDate is part of the delete validation, so it must be set along with TransNo.
             .Sdate = dtpSDate
+            fnValidSrOnDel = .fnValidSrOnDelForMBP()
         End With
     End Function
 
@@ -2408,6 +2443,7 @@ Public Class clsBLSalesForMBP
             .TransNo = strTransactionNo
             .Ac_Name = strACName
             .LoggedCompanyId = intLoggedInCompanyId
+            fnDeleteTransAging = .fnDeleteTransAgingMAH()
         End With
     End Function
     Public Function fnIsDuplicateBill() As String
