@@ -364,6 +364,7 @@ Public Class ClsBLInvoice
             clsDL.Sdate = dtpSdate
             clsDL.Edate = dtpEDate
             clsDL.Criteria = strCriteria
+            ds = clsDL.fnGetReportsourceforDeliveryChallan
             Return ds
 
         End With
@@ -377,6 +378,7 @@ Public Class ClsBLInvoice
             clsDL.Sdate = dtpSdate
             clsDL.Edate = dtpEDate
             clsDL.Criteria = strCriteria
+            ds = clsDL.fnGetReportsourceforSampleInvoice
             Return ds
 
         End With
@@ -445,6 +447,7 @@ Public Class ClsBLInvoice
         Dim ds As New DataSet
         With Me
             clsDL.Criteria = strCriteria
+            ds = clsDL.fnGetReportSourceForGRN
             Return ds.Tables(0)
         End With
     End Function
@@ -453,6 +456,7 @@ Public Class ClsBLInvoice
         Dim ds As New DataSet
         With Me
             clsDL.Criteria = strCriteria
+            ds = clsDL.fnGetReportSourceForPurchaseOrder
             Return ds.Tables(0)
         End With
     End Function
@@ -520,6 +524,7 @@ Public Class ClsBLInvoice
             clsDL.LoggedCompanyId = intCompanyID
             clsDL.LoggedPeriodId = intPeriodId
             clsDL.Type = strType
+            ds = clsDL.fnGetInvoiceNumber
             Return ds
 
         End With
@@ -534,6 +539,7 @@ Public Class ClsBLInvoice
             clsDL.Sdate = dtpSdate
             clsDL.Edate = dtpEDate
             clsDL.Criteria = strCriteria
+            ds = clsDL.fnGetReportsourceforCustomInvoice
             Return ds
 
         End With
@@ -548,6 +554,7 @@ Public Class ClsBLInvoice
             clsDL.Sdate = dtpSdate
             clsDL.Edate = dtpEDate
             clsDL.Criteria = strCriteria
+            ds = clsDL.fnGetReportsourceforLocalInvoice
             Return ds
 
         End With

@@ -476,6 +476,7 @@ Public Class clsBLFinalAcs
                 .LoggedCompanyId = intCompanyID
                 .LoggedPeriodId = intPeriodId
                 .EndDate = dtEndDate
+                ds = .fnGetDataSourceForRelationalGridPnl
             End With
         Catch ex As Exception
             ds = Nothing
@@ -492,6 +493,7 @@ Public Class clsBLFinalAcs
                 .LoggedCompanyId = intCompanyID
                 .LoggedPeriodId = intPeriodId
                 .EndDate = dtEndDate
+                ds = .fnGetDataSourceForRelationalGrid
             End With
         Catch ex As Exception
             ds = Nothing
@@ -508,6 +510,7 @@ Public Class clsBLFinalAcs
                 .LoggedCompanyId = intCompanyID
                 .LoggedPeriodId = intPeriodId
                 .EndDate = dtEndDate
+                ds = .fnGetDataSourceForIEMainGroupTBal
             End With
         Catch ex As Exception
             ds = Nothing
@@ -522,6 +525,7 @@ Public Class clsBLFinalAcs
                 .LoggedCompanyId = intCompanyID
                 .LoggedPeriodId = intPeriodId
                 .EndDate = dtEndDate
+                ds = .fnGetDataSourceForIEGroupTBal
             End With
         Catch ex As Exception
             ds = Nothing
@@ -537,6 +541,7 @@ Public Class clsBLFinalAcs
                 .LoggedCompanyId = intCompanyID
                 .LoggedPeriodId = intPeriodId
                 .EndDate = dtEndDate
+                ds = .fnGetDataSourceForIETBal
             End With
         Catch ex As Exception
             ds = Nothing
@@ -555,6 +560,7 @@ Public Class clsBLFinalAcs
                 .Ac_Name = strAcName
                 .StartDate = dtStartDate
                 .EndDate = dtEndDate
+                dtLedger = .fnGetDataSourceForLedgerGrid
             End With
         Catch ex As Exception
             dtLedger = Nothing
@@ -571,6 +577,7 @@ Public Class clsBLFinalAcs
                 .Ac_Name = strAcName
                 .StartDate = dtStartDate
                 .EndDate = dtEndDate
+                dtLedger = .fnGetDataSourceForLedgerGridBoth
             End With
         Catch ex As Exception
             dtLedger = Nothing
@@ -588,6 +595,7 @@ Public Class clsBLFinalAcs
                 .LoggedPeriodId = intPeriodId
                 .Ac_Name = strAcName
                 .StartDate = dtStartDate
+                dtLedger = .fnGetOpBalForLedgerGrid
             End With
         Catch ex As Exception
             dtLedger = Nothing
@@ -604,6 +612,7 @@ Public Class clsBLFinalAcs
                 .LoggedPeriodId = intPeriodId
                 .Ac_Name = strAcName
                 .StartDate = dtStartDate
+                dtLedger = .fnGetOpBalForLedgerGridBoth
             End With
         Catch ex As Exception
             dtLedger = Nothing
@@ -616,6 +625,7 @@ Public Class clsBLFinalAcs
         With clsDL
             .DBName = strDBName
             .LoggedCompanyId = intCompanyID
+            dt = .fnGetCompaniesInGroup
         End With
         Return dt
     End Function
@@ -625,6 +635,7 @@ Public Class clsBLFinalAcs
         With clsDL
             .DBName = strDBName
             .TransNo = strTransNo
+            strSaleType = .fnGetItemTypeForSale
         End With
         Return strSaleType
     End Function

@@ -1721,8 +1721,11 @@ Public Class clsBLPayment
 
     Public Function fnDeleteTransAging() As Boolean
         With clsDLPayment
+            .DBName = Me.strdbname
             .TransNo = Me.strTransactionNo
             .Ac_Name = Me.strACName
+            .LoggedCompanyId = Me.intComID
+            Return .fnDeleteTransAgingMAH
         End With
     End Function
     Public Function fnGetTotAmtFrmOSForServTax() As DataTable
