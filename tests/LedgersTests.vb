@@ -1,6 +1,6 @@
 ' Business-layer jobs that set their fields and then called nothing (clsBLFinalAcs's grids and
 ' ledgers, ClsBLInvoice's report sources, clsBLPayment's ageing delete), now joined to the data
-' layer; through the stand-in.
+' layer, and two values set under one name and read under another; through the stand-in.
 Public Class LedgersTests
     <Fact>
     Public Sub FinalAcsGridsTrialBalancesLedgersGroupCompaniesAndSaleItemTypeReachTheServer()
@@ -51,5 +51,18 @@ Public Class LedgersTests
         Dim bl As New CyteRio.clsBLPayment With {.DBName = "Books2024", .TransactionNo = "S/0044", .Ac_Name = "Ravi & Co", .CompanyID = 3}
         Assert.True(bl.fnDeleteTransAging())
         Assert.Contains("Books2024" & vbTab & "BATCH" & vbTab & "usp_DelOS 'S/0044',3", StandIn.LoggedSince(m))
+    End Sub
+
+    <Fact>
+    Public Sub LastBillRateSendsTheLoggedCompanyAndItemDetailsSendTheRefInvoice()
+        Dim m As Long = StandIn.Mark()
+        Dim dl As New SolleTix.Galnelin.DataLayer.clsDataLayer With {.DBName = "Books2024", .ItemName = "Steel rod", .Ac_Name = "Ravi & Co",
+            .Date1 = #4/15/2024#, .LoggedCompanyId = 3}
+        dl.fnGetItemRateOfLastBillForMAH()
+        Dim bl As New CyteRio.clsBLPayment With {.DBName = "Books2024", .TransactionNo = "DN/0005", .RefInvNo = "PB-17"}
+        bl.fnGetItemDetailsforTransOrRef()
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Execute Usp_getRateOfLastBill 'Steel rod','Ravi & Co',20240415,3", sql)
+        Assert.Contains("Usp_GetItemDetailsforTransOrRef 'DN/0005', 'PB-17'", sql)
     End Sub
 End Class

@@ -80,7 +80,7 @@ Partial Public Class clsDataLayer
             Dim Sql As String = ""
             ' The date goes in as an unquoted eight-digit number in year, month, day order, so the
             ' server reads it as an integer, not a quoted date.
-            Sql = "Execute Usp_getRateOfLastBill '" & Replace(strItemName, "'", "''") & "','" & Replace(strACName, "'", "''") & "'," & Format(dtdate, "yyyyMMdd") & "," & intCoId
+            Sql = "Execute Usp_getRateOfLastBill '" & Replace(strItemName, "'", "''") & "','" & Replace(strACName, "'", "''") & "'," & Format(dtdate, "yyyyMMdd") & "," & intLoggedCompanyID
             fnGetItemRateOfLastBillForMAH = ExecuteDataset(conn, CommandType.Text, Sql).Tables(0)
 
         Catch ex As Exception

@@ -145,7 +145,7 @@ Partial Public Class clsDataLayer
         conn.Close()
     End Function
     ''' <summary>
-    ''' Looks up item rows by strTransNo and strOrderNo, so both must be set first. On any error
+    ''' Looks up item rows by strTransNo and strRefInvNo, so both must be set first. On any error
     ''' it returns Nothing without logging.
     ''' </summary>
     Public Function fnGetItemDetailsforTransOrRef() As DataTable
@@ -154,7 +154,7 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            strSql = " Usp_GetItemDetailsforTransOrRef '" & Replace(strTransNo, "'", "''") & "', '" & Replace(strOrderNo, "'", "''") & "'"
+            strSql = " Usp_GetItemDetailsforTransOrRef '" & Replace(strTransNo, "'", "''") & "', '" & Replace(strRefInvNo, "'", "''") & "'"
             fnGetItemDetailsforTransOrRef = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
         Catch ex As Exception
             fnGetItemDetailsforTransOrRef = Nothing
