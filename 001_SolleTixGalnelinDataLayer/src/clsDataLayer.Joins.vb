@@ -4,43 +4,23 @@ Imports libDAAB
 ' Reads and saves that business-layer jobs (clsBLFinalAcs, clsBlHoldingReport, clsBLSalesAnalysis,
 ' clsBLSalesForMBP, clsBLGroupMaster, clsBLItem, clsBLRateMaster) set their fields for and that
 ' had no data-layer method. Values go to the procedures as SqlParameters through fnSqlParam
-' (Nothing is sent as "").
+' (Nothing is sent as ""); a read runs through the helpers in clsDataLayer.Registers.vb.
 Partial Public Class clsDataLayer
 
 #Region "Balance sheet both years and year-end transfer JV (clsBLFinalAcs)"
 
     ''' <summary>Balance sheet and income/expenditure of both years from StartDate to AsOnDate.</summary>
     Public Function fnGetDataSourceBlsIEBoth() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetDataSourceBlsIEBoth @CompanyID, @PeriodID, @StartDate, @AsOnDate, @IsSchedule",
-                fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID),
-                fnSqlParam("@StartDate", dtStartDate), fnSqlParam("@AsOnDate", dtAsOnDate),
-                fnSqlParam("@IsSchedule", IIf(blnIsSchedule, 1, 0)))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetDataSourceBlsIEBoth @CompanyID, @PeriodID, @StartDate, @AsOnDate, @IsSchedule",
+            fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID),
+            fnSqlParam("@StartDate", dtStartDate), fnSqlParam("@AsOnDate", dtAsOnDate),
+            fnSqlParam("@IsSchedule", IIf(blnIsSchedule, 1, 0)))
     End Function
 
     ''' <summary>The lists the transfer JV screen offers for the company.</summary>
     Public Function fnGetDataSourcesForTrfJV() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetDataSourcesForTrfJV @CompanyID",
-                fnSqlParam("@CompanyID", intLoggedCompanyID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetDataSourcesForTrfJV @CompanyID",
+            fnSqlParam("@CompanyID", intLoggedCompanyID))
     End Function
 
     ''' <summary>Saves the transfer JV of account Ac_Name dated TransactionDate; False (logged) on error.</summary>
@@ -70,21 +50,11 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Holding summary by RepType for Criteria/Criteria1 of HoldingType.</summary>
     Public Function fnGetHoldingRepForSummary() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetHoldingRepForSummary @Lotwise, @Criteria, @Criteria1, @HoldingType, @RepType, @OpeningData, @InvAbove",
-                fnSqlParam("@Lotwise", IIf(blnLotwise, 1, 0)), fnSqlParam("@Criteria", strCriteria),
-                fnSqlParam("@Criteria1", strCriteria1), fnSqlParam("@HoldingType", intHoldingType),
-                fnSqlParam("@RepType", intRepType), fnSqlParam("@OpeningData", IIf(blnOp, 1, 0)),
-                fnSqlParam("@InvAbove", dlbinvabove)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetHoldingRepForSummary @Lotwise, @Criteria, @Criteria1, @HoldingType, @RepType, @OpeningData, @InvAbove",
+            fnSqlParam("@Lotwise", IIf(blnLotwise, 1, 0)), fnSqlParam("@Criteria", strCriteria),
+            fnSqlParam("@Criteria1", strCriteria1), fnSqlParam("@HoldingType", intHoldingType),
+            fnSqlParam("@RepType", intRepType), fnSqlParam("@OpeningData", IIf(blnOp, 1, 0)),
+            fnSqlParam("@InvAbove", dlbinvabove))
     End Function
 
 #End Region
@@ -123,18 +93,8 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The objects (lists) the sample dispatch screens offer for the company's period.</summary>
     Public Function fnGetDataSourceForSampleObj() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetDataSourceForSampleObj @CompanyID, @PeriodID",
-                fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetDataSourceForSampleObj @CompanyID, @PeriodID",
+            fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID))
     End Function
 
 #End Region
@@ -143,18 +103,8 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The sales return TransNo for printing.</summary>
     Public Function fnGetReportSourceForSalesRet() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForSalesRet @TransNo",
-                fnSqlParam("@TransNo", strTransNo))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceForSalesRet @TransNo",
+            fnSqlParam("@TransNo", strTransNo))
     End Function
 
 #End Region
@@ -163,34 +113,14 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The company's groups as a tree, for the group master report.</summary>
     Public Function fnGetReportSourceForGroupTree() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForGroupTree @CompanyID",
-                fnSqlParam("@CompanyID", intLoggedCompanyID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetReportSourceForGroupTree @CompanyID",
+            fnSqlParam("@CompanyID", intLoggedCompanyID))
     End Function
 
     ''' <summary>Items of the item type in Type, for the item master report.</summary>
     Public Function fnGetReportSourceForItems() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForItems @Type",
-                fnSqlParam("@Type", strType)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetReportSourceForItems @Type",
+            fnSqlParam("@Type", strType))
     End Function
 
 #End Region
@@ -199,18 +129,8 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Party Name's opening stock of items of ItemType.</summary>
     Public Function fnGetPartyWiseOPStk() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetPartyWiseOPStk @Name, @ItemType",
-                fnSqlParam("@Name", strName), fnSqlParam("@ItemType", strItemType))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetPartyWiseOPStk @Name, @ItemType",
+            fnSqlParam("@Name", strName), fnSqlParam("@ItemType", strItemType))
     End Function
 
     ''' <summary>

@@ -8,115 +8,74 @@ Imports libDAAB
 ' (Nothing is sent as ""); a read that fails returns Nothing ("" for the item type).
 Partial Public Class clsDataLayer
 
-    ''' <summary>What strQuery returns, or Nothing on any error.</summary>
-    Private Function fnGetLedgersSet(ByVal strQuery As String, ByVal ParamArray params() As SqlParameter) As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery, params)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
-    End Function
-
-    ''' <summary>The first table that strQuery returns, or Nothing on any error.</summary>
-    Private Function fnGetLedgersTable(ByVal strQuery As String, ByVal ParamArray params() As SqlParameter) As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery, params).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
-    End Function
-
 #Region "Relational grids, income/expenditure trial balances and ledger grids (clsBLFinalAcs)"
 
     ''' <summary>Profit and loss relational grid of the company's period up to EndDate.</summary>
     Public Function fnGetDataSourceForRelationalGridPnl() As DataSet
-        Return fnGetLedgersSet("Execute Usp_GetDataSourceForRelationalGridPnl @CompanyID, @PeriodID, @EndDate",
+        Return fnGetProcedureSet("Execute Usp_GetDataSourceForRelationalGridPnl @CompanyID, @PeriodID, @EndDate",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@EndDate", dtEndDate))
     End Function
 
     ''' <summary>Balance sheet relational grid of the company's period up to EndDate.</summary>
     Public Function fnGetDataSourceForRelationalGrid() As DataSet
-        Return fnGetLedgersSet("Execute Usp_GetDataSourceForRelationalGrid @CompanyID, @PeriodID, @EndDate",
+        Return fnGetProcedureSet("Execute Usp_GetDataSourceForRelationalGrid @CompanyID, @PeriodID, @EndDate",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@EndDate", dtEndDate))
     End Function
 
     ''' <summary>Income/expenditure trial balance by main group up to EndDate.</summary>
     Public Function fnGetDataSourceForIEMainGroupTBal() As DataSet
-        Return fnGetLedgersSet("Execute Usp_GetDataSourceForIEMainGroupTBal @CompanyID, @PeriodID, @EndDate",
+        Return fnGetProcedureSet("Execute Usp_GetDataSourceForIEMainGroupTBal @CompanyID, @PeriodID, @EndDate",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@EndDate", dtEndDate))
     End Function
 
     ''' <summary>Income/expenditure trial balance by group up to EndDate.</summary>
     Public Function fnGetDataSourceForIEGroupTBal() As DataSet
-        Return fnGetLedgersSet("Execute Usp_GetDataSourceForIEGroupTBal @CompanyID, @PeriodID, @EndDate",
+        Return fnGetProcedureSet("Execute Usp_GetDataSourceForIEGroupTBal @CompanyID, @PeriodID, @EndDate",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@EndDate", dtEndDate))
     End Function
 
     ''' <summary>Income/expenditure trial balance by account up to EndDate.</summary>
     Public Function fnGetDataSourceForIETBal() As DataSet
-        Return fnGetLedgersSet("Execute Usp_GetDataSourceForIETBal @CompanyID, @PeriodID, @EndDate",
+        Return fnGetProcedureSet("Execute Usp_GetDataSourceForIETBal @CompanyID, @PeriodID, @EndDate",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@EndDate", dtEndDate))
     End Function
 
     ''' <summary>Ledger of Ac_Name from StartDate to EndDate.</summary>
     Public Function fnGetDataSourceForLedgerGrid() As DataTable
-        Return fnGetLedgersTable("Execute Usp_GetDataSourceForLedgerGrid @CompanyID, @PeriodID, @ACName, @StartDate, @EndDate",
+        Return fnGetProcedureTable("Execute Usp_GetDataSourceForLedgerGrid @CompanyID, @PeriodID, @ACName, @StartDate, @EndDate",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@ACName", strACName),
             fnSqlParam("@StartDate", dtStartDate), fnSqlParam("@EndDate", dtEndDate))
     End Function
 
     ''' <summary>Ledger of Ac_Name from StartDate to EndDate, both years.</summary>
     Public Function fnGetDataSourceForLedgerGridBoth() As DataTable
-        Return fnGetLedgersTable("Execute Usp_GetDataSourceForLedgerGridBoth @CompanyID, @PeriodID, @ACName, @StartDate, @EndDate",
+        Return fnGetProcedureTable("Execute Usp_GetDataSourceForLedgerGridBoth @CompanyID, @PeriodID, @ACName, @StartDate, @EndDate",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@ACName", strACName),
             fnSqlParam("@StartDate", dtStartDate), fnSqlParam("@EndDate", dtEndDate))
     End Function
 
     ''' <summary>Opening balance of Ac_Name's ledger at StartDate.</summary>
     Public Function fnGetOpBalForLedgerGrid() As DataTable
-        Return fnGetLedgersTable("Execute Usp_GetOpBalForLedgerGrid @CompanyID, @PeriodID, @ACName, @StartDate",
+        Return fnGetProcedureTable("Execute Usp_GetOpBalForLedgerGrid @CompanyID, @PeriodID, @ACName, @StartDate",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@ACName", strACName),
             fnSqlParam("@StartDate", dtStartDate))
     End Function
 
     ''' <summary>Opening balance of Ac_Name's ledger at StartDate, both years.</summary>
     Public Function fnGetOpBalForLedgerGridBoth() As DataTable
-        Return fnGetLedgersTable("Execute Usp_GetOpBalForLedgerGridBoth @CompanyID, @PeriodID, @ACName, @StartDate",
+        Return fnGetProcedureTable("Execute Usp_GetOpBalForLedgerGridBoth @CompanyID, @PeriodID, @ACName, @StartDate",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@ACName", strACName),
             fnSqlParam("@StartDate", dtStartDate))
     End Function
 
     ''' <summary>The companies in the company's group.</summary>
     Public Function fnGetCompaniesInGroup() As DataTable
-        Return fnGetLedgersTable("Execute Usp_GetCompaniesInGroup @CompanyID", fnSqlParam("@CompanyID", intLoggedCompanyID))
+        Return fnGetProcedureTable("Execute Usp_GetCompaniesInGroup @CompanyID", fnSqlParam("@CompanyID", intLoggedCompanyID))
     End Function
 
     ''' <summary>Item type of the sale TransNo; "" when none or on failure.</summary>
     Public Function fnGetItemTypeForSale() As String
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return Convert.ToString(SqlHelper.ExecuteScalar(conn, CommandType.Text, "Execute Usp_GetItemTypeForSale @TransNo",
-                fnSqlParam("@TransNo", strTransNo)))
-        Catch ex As Exception
-            Return ""
-        Finally
-            conn.Close()
-        End Try
+        Return Convert.ToString(fnGetProcedureValue("Execute Usp_GetItemTypeForSale @TransNo", "", fnSqlParam("@TransNo", strTransNo)))
     End Function
 
 #End Region
@@ -125,44 +84,44 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Delivery challans of Type from Sdate to Edate within Criteria.</summary>
     Public Function fnGetReportsourceforDeliveryChallan() As DataSet
-        Return fnGetLedgersSet("Execute Usp_GetReportSourceForDeliveryChallan @CompanyID, @PeriodID, @Type, @StartDate, @EndDate, @Criteria",
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceForDeliveryChallan @CompanyID, @PeriodID, @Type, @StartDate, @EndDate, @Criteria",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@Type", strType),
             fnSqlParam("@StartDate", dtpSdate), fnSqlParam("@EndDate", dtpEDate), fnSqlParam("@Criteria", strCriteria))
     End Function
 
     ''' <summary>Sample invoices from Sdate to Edate within Criteria.</summary>
     Public Function fnGetReportsourceforSampleInvoice() As DataSet
-        Return fnGetLedgersSet("Execute Usp_GetReportSourceForSampleInvoice @CompanyID, @PeriodID, @StartDate, @EndDate, @Criteria",
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceForSampleInvoice @CompanyID, @PeriodID, @StartDate, @EndDate, @Criteria",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID),
             fnSqlParam("@StartDate", dtpSdate), fnSqlParam("@EndDate", dtpEDate), fnSqlParam("@Criteria", strCriteria))
     End Function
 
     ''' <summary>Goods received notes within Criteria.</summary>
     Public Function fnGetReportSourceForGRN() As DataSet
-        Return fnGetLedgersSet("Execute Usp_GetReportSourceForGRN @Criteria", fnSqlParam("@Criteria", strCriteria))
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceForGRN @Criteria", fnSqlParam("@Criteria", strCriteria))
     End Function
 
     ''' <summary>Purchase orders within Criteria.</summary>
     Public Function fnGetReportSourceForPurchaseOrder() As DataSet
-        Return fnGetLedgersSet("Execute Usp_GetReportSourceForPurchaseOrder @Criteria", fnSqlParam("@Criteria", strCriteria))
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceForPurchaseOrder @Criteria", fnSqlParam("@Criteria", strCriteria))
     End Function
 
     ''' <summary>Invoice numbers of Type in the company's period.</summary>
     Public Function fnGetInvoiceNumber() As DataSet
-        Return fnGetLedgersSet("Execute Usp_GetInvoiceNumber @CompanyID, @PeriodID, @Type",
+        Return fnGetProcedureSet("Execute Usp_GetInvoiceNumber @CompanyID, @PeriodID, @Type",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@Type", strType))
     End Function
 
     ''' <summary>Custom invoices of Type from Sdate to Edate within Criteria.</summary>
     Public Function fnGetReportsourceforCustomInvoice() As DataSet
-        Return fnGetLedgersSet("Execute Usp_GetReportSourceForCustomInvoice @CompanyID, @PeriodID, @Type, @StartDate, @EndDate, @Criteria",
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceForCustomInvoice @CompanyID, @PeriodID, @Type, @StartDate, @EndDate, @Criteria",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@Type", strType),
             fnSqlParam("@StartDate", dtpSdate), fnSqlParam("@EndDate", dtpEDate), fnSqlParam("@Criteria", strCriteria))
     End Function
 
     ''' <summary>Local invoices of Type from Sdate to Edate within Criteria.</summary>
     Public Function fnGetReportsourceforLocalInvoice() As DataSet
-        Return fnGetLedgersSet("Execute Usp_GetReportSourceForLocalInvoice @CompanyID, @PeriodID, @Type, @StartDate, @EndDate, @Criteria",
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceForLocalInvoice @CompanyID, @PeriodID, @Type, @StartDate, @EndDate, @Criteria",
             fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@Type", strType),
             fnSqlParam("@StartDate", dtpSdate), fnSqlParam("@EndDate", dtpEDate), fnSqlParam("@Criteria", strCriteria))
     End Function

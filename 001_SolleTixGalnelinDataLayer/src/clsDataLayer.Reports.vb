@@ -11,18 +11,8 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The cheque layout and sign details stored for the bank account in Ac_Name.</summary>
     Public Function fnGetDataSourceForChequeDtl() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute USP_GETDataSourceForChequeDtl @AcName",
-                fnSqlParam("@AcName", strACName))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute USP_GETDataSourceForChequeDtl @AcName",
+            fnSqlParam("@AcName", strACName))
     End Function
 
     ''' <summary>
@@ -73,17 +63,7 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The contents that can be placed on a cheque (names for the layout rows).</summary>
     Public Function fnGetChequeContents() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute USP_GetChequeContents").Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute USP_GetChequeContents")
     End Function
 
 #End Region
@@ -92,19 +72,9 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Bank slip print source for the bank in Ac_Name on the slip date (Edate).</summary>
     Public Function fnGetReportSourceForBankSlip() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForBankSlip @CompanyID, @PeriodID, @BankName, @SlipDate",
-                fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID),
-                fnSqlParam("@BankName", strACName), fnSqlParam("@SlipDate", dtpEDate)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetReportSourceForBankSlip @CompanyID, @PeriodID, @BankName, @SlipDate",
+            fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID),
+            fnSqlParam("@BankName", strACName), fnSqlParam("@SlipDate", dtpEDate))
     End Function
 
     ''' <summary>
@@ -178,36 +148,16 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Banks that have bank slips, for the statement's bank list.</summary>
     Public Function FnGetBankNamesForBankSlipStatement() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetBankNamesForBankSlipStatement @CompanyID",
-                fnSqlParam("@CompanyID", intLoggedCompanyID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetBankNamesForBankSlipStatement @CompanyID",
+            fnSqlParam("@CompanyID", intLoggedCompanyID))
     End Function
 
     ''' <summary>Bank slip statement of the bank in Bank up to DtpEndDate.</summary>
     Public Function fnGetReportSourceForBankSlipStatement() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForBankSlipStatement @CompanyID, @BankName, @EndDate, @UserID, @ImagePath",
-                fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@BankName", strbankname),
-                fnSqlParam("@EndDate", DateEndDate), fnSqlParam("@UserID", strUserID),
-                fnSqlParam("@ImagePath", strImagePath)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetReportSourceForBankSlipStatement @CompanyID, @BankName, @EndDate, @UserID, @ImagePath",
+            fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@BankName", strbankname),
+            fnSqlParam("@EndDate", DateEndDate), fnSqlParam("@UserID", strUserID),
+            fnSqlParam("@ImagePath", strImagePath))
     End Function
 
 #End Region
@@ -216,18 +166,8 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Cheques received between CheStartDate and CheEndDate and not yet deposited.</summary>
     Public Function fnGetReportSourceForCheque() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute USP_GetReportSourceForChequeToBeDeposited @StartDate, @EndDate",
-                fnSqlParam("@StartDate", dtCheStartDate), fnSqlParam("@EndDate", dtCheEndDate))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute USP_GetReportSourceForChequeToBeDeposited @StartDate, @EndDate",
+            fnSqlParam("@StartDate", dtCheStartDate), fnSqlParam("@EndDate", dtCheEndDate))
     End Function
 
 #End Region
@@ -236,71 +176,31 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Accounts kept bill-wise, for the ageing adjustment's account list.</summary>
     Public Function fnAgAcHeads() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_AgAcHeads @CompanyID, @PeriodID",
-                fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_AgAcHeads @CompanyID, @PeriodID",
+            fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID))
     End Function
 
     ''' <summary>The account's bills on the DR_CR side; IsUnadjusted limits them to open ones.</summary>
     Public Function fnAgTransactions() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_AgTransactions @AcName, @DrCr, @Unadjusted, @CompanyID, @PeriodID",
-                fnSqlParam("@AcName", strACName), fnSqlParam("@DrCr", strDRCR), fnSqlParam("@Unadjusted", strUnadjusted),
-                fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_AgTransactions @AcName, @DrCr, @Unadjusted, @CompanyID, @PeriodID",
+            fnSqlParam("@AcName", strACName), fnSqlParam("@DrCr", strDRCR), fnSqlParam("@Unadjusted", strUnadjusted),
+            fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID))
     End Function
 
     ''' <summary>The bills of the account that TransNo can be adjusted against, with their adjustments.</summary>
     Public Function fnAgAdjustment() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_AgAdjustment @TransNo, @AcName, @DrCr, @Unadjusted, @CompanyID, @PeriodID",
-                fnSqlParam("@TransNo", strTransNo), fnSqlParam("@AcName", strACName), fnSqlParam("@DrCr", strDRCR),
-                fnSqlParam("@Unadjusted", strUnadjusted), fnSqlParam("@CompanyID", intLoggedCompanyID),
-                fnSqlParam("@PeriodID", intLoggedPeriodID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_AgAdjustment @TransNo, @AcName, @DrCr, @Unadjusted, @CompanyID, @PeriodID",
+            fnSqlParam("@TransNo", strTransNo), fnSqlParam("@AcName", strACName), fnSqlParam("@DrCr", strDRCR),
+            fnSqlParam("@Unadjusted", strUnadjusted), fnSqlParam("@CompanyID", intLoggedCompanyID),
+            fnSqlParam("@PeriodID", intLoggedPeriodID))
     End Function
 
     ''' <summary>The Dr and Cr totals of TransNo's adjustments for the account.</summary>
     Public Function fnGetDrCRAgAdjustment() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetDrCrAgAdjustment @TransNo, @AcName, @DrCr, @Unadjusted, @CompanyID, @PeriodID",
-                fnSqlParam("@TransNo", strTransNo), fnSqlParam("@AcName", strACName), fnSqlParam("@DrCr", strDRCR),
-                fnSqlParam("@Unadjusted", strUnadjusted), fnSqlParam("@CompanyID", intLoggedCompanyID),
-                fnSqlParam("@PeriodID", intLoggedPeriodID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetDrCrAgAdjustment @TransNo, @AcName, @DrCr, @Unadjusted, @CompanyID, @PeriodID",
+            fnSqlParam("@TransNo", strTransNo), fnSqlParam("@AcName", strACName), fnSqlParam("@DrCr", strDRCR),
+            fnSqlParam("@Unadjusted", strUnadjusted), fnSqlParam("@CompanyID", intLoggedCompanyID),
+            fnSqlParam("@PeriodID", intLoggedPeriodID))
     End Function
 
     ''' <summary>
@@ -373,87 +273,37 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The persons the user may report on (Admin sees all), for the bill register.</summary>
     Public Function fngetDataSourceforshareBillReg() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetDataSourceForShareBillReg @Admin, @UserID",
-                fnSqlParam("@Admin", stradmin), fnSqlParam("@UserID", strUserID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetDataSourceForShareBillReg @Admin, @UserID",
+            fnSqlParam("@Admin", stradmin), fnSqlParam("@UserID", strUserID))
     End Function
 
     ''' <summary>Share bill register between Sdate and Edate for deal type DT and side PS.</summary>
     Public Function fngetReportSourceforshareBillReg() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForShareBillReg @StartDate, @EndDate, @DT, @PS, @Criteria, @Criteria1",
-                fnSqlParam("@StartDate", dtpSdate), fnSqlParam("@EndDate", dtpEDate), fnSqlParam("@DT", strDT),
-                fnSqlParam("@PS", strPS), fnSqlParam("@Criteria", strCriteria), fnSqlParam("@Criteria1", strCriteria1))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceForShareBillReg @StartDate, @EndDate, @DT, @PS, @Criteria, @Criteria1",
+            fnSqlParam("@StartDate", dtpSdate), fnSqlParam("@EndDate", dtpEDate), fnSqlParam("@DT", strDT),
+            fnSqlParam("@PS", strPS), fnSqlParam("@Criteria", strCriteria), fnSqlParam("@Criteria1", strCriteria1))
     End Function
 
     ''' <summary>The bill register as net positions; Summ chooses the summary form.</summary>
     Public Function fngetReportSourceforshareBillReg_NETPOSITION() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForShareBillRegNetPosition @StartDate, @EndDate, @DT, @PS, @Criteria, @Criteria1, @Summary",
-                fnSqlParam("@StartDate", dtpSdate), fnSqlParam("@EndDate", dtpEDate), fnSqlParam("@DT", strDT),
-                fnSqlParam("@PS", strPS), fnSqlParam("@Criteria", strCriteria), fnSqlParam("@Criteria1", strCriteria1),
-                fnSqlParam("@Summary", intSummary))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceForShareBillRegNetPosition @StartDate, @EndDate, @DT, @PS, @Criteria, @Criteria1, @Summary",
+            fnSqlParam("@StartDate", dtpSdate), fnSqlParam("@EndDate", dtpEDate), fnSqlParam("@DT", strDT),
+            fnSqlParam("@PS", strPS), fnSqlParam("@Criteria", strCriteria), fnSqlParam("@Criteria1", strCriteria1),
+            fnSqlParam("@Summary", intSummary))
     End Function
 
     ''' <summary>Speculation (intraday) statement between Sdate and Edate.</summary>
     Public Function fngetReportSourceforSpeculationStatement() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForSpeculationStatement @StartDate, @EndDate, @Criteria, @Criteria1",
-                fnSqlParam("@StartDate", dtpSdate), fnSqlParam("@EndDate", dtpEDate),
-                fnSqlParam("@Criteria", strCriteria), fnSqlParam("@Criteria1", strCriteria1))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceForSpeculationStatement @StartDate, @EndDate, @Criteria, @Criteria1",
+            fnSqlParam("@StartDate", dtpSdate), fnSqlParam("@EndDate", dtpEDate),
+            fnSqlParam("@Criteria", strCriteria), fnSqlParam("@Criteria1", strCriteria1))
     End Function
 
     ''' <summary>Holdings of HoldingType maturing between Sdate and Edate, as a reminder.</summary>
     Public Function fnGetMaturityReportasReminder() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetMaturityReportAsReminder @StartDate, @EndDate, @Criteria, @HoldingType",
-                fnSqlParam("@StartDate", dtpSdate), fnSqlParam("@EndDate", dtpEDate),
-                fnSqlParam("@Criteria", strCriteria), fnSqlParam("@HoldingType", intHoldingType)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetMaturityReportAsReminder @StartDate, @EndDate, @Criteria, @HoldingType",
+            fnSqlParam("@StartDate", dtpSdate), fnSqlParam("@EndDate", dtpEDate),
+            fnSqlParam("@Criteria", strCriteria), fnSqlParam("@HoldingType", intHoldingType))
     End Function
 
 #End Region
@@ -462,18 +312,8 @@ Partial Public Class clsDataLayer
 
     ''' <summary>All-in-one summary of scripts as on Edate.</summary>
     Public Function fnGetReportsourceForAllInOneSumm() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForAllInOneSumm @EndDate, @Criteria, @Criteria1",
-                fnSqlParam("@EndDate", dtpEDate), fnSqlParam("@Criteria", strCriteria), fnSqlParam("@Criteria1", strCriteria1)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetReportSourceForAllInOneSumm @EndDate, @Criteria, @Criteria1",
+            fnSqlParam("@EndDate", dtpEDate), fnSqlParam("@Criteria", strCriteria), fnSqlParam("@Criteria1", strCriteria1))
     End Function
 
 #End Region
@@ -482,37 +322,17 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The company's cost centres that carry trading and P&amp;L postings.</summary>
     Public Function fngetTPNLCC() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetTPnLCC @CompanyID",
-                fnSqlParam("@CompanyID", intCompanyId))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetTPnLCC @CompanyID",
+            fnSqlParam("@CompanyID", intCompanyId))
     End Function
 
     ''' <summary>Trading and P&amp;L of cost centre CostCenter from StartDate to AsOnDate.</summary>
     Public Function fnGetDataSourcePnlCC() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_BalancesForMultipleYearPnLTCC @CompanyID, @PeriodID, @StartDate, @AsOnDate, @IsSchedule, @Memo, @CostCenter",
-                fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID),
-                fnSqlParam("@StartDate", dtStartDate), fnSqlParam("@AsOnDate", dtAsOnDate),
-                fnSqlParam("@IsSchedule", IIf(blnIsSchedule, 1, 0)), fnSqlParam("@Memo", strMemo),
-                fnSqlParam("@CostCenter", strCostCenter))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_BalancesForMultipleYearPnLTCC @CompanyID, @PeriodID, @StartDate, @AsOnDate, @IsSchedule, @Memo, @CostCenter",
+            fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID),
+            fnSqlParam("@StartDate", dtStartDate), fnSqlParam("@AsOnDate", dtAsOnDate),
+            fnSqlParam("@IsSchedule", IIf(blnIsSchedule, 1, 0)), fnSqlParam("@Memo", strMemo),
+            fnSqlParam("@CostCenter", strCostCenter))
     End Function
 
 #End Region
@@ -521,34 +341,14 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The budget BudgetName for the entry grid (group and amount rows).</summary>
     Public Function fnGetdatafordgvBudget() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetDataForDgvBudget @BudgetName, @CompanyID",
-                fnSqlParam("@BudgetName", strBudgetName), fnSqlParam("@CompanyID", intLoggedCompanyID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetDataForDgvBudget @BudgetName, @CompanyID",
+            fnSqlParam("@BudgetName", strBudgetName), fnSqlParam("@CompanyID", intLoggedCompanyID))
     End Function
 
     ''' <summary>The company's budget names, for the entry screen.</summary>
     Public Function fnGetdataforBudgetname() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetBudgetName @CompanyID",
-                fnSqlParam("@CompanyID", intLoggedCompanyID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetBudgetName @CompanyID",
+            fnSqlParam("@CompanyID", intLoggedCompanyID))
     End Function
 
     ''' <summary>
@@ -593,36 +393,16 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The budget names of the company's period, for the budget analysis.</summary>
     Public Function fngetBudgetNames() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetBudgetNamesForAnalysis @CompanyID, @PeriodID",
-                fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetBudgetNamesForAnalysis @CompanyID, @PeriodID",
+            fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID))
     End Function
 
     ''' <summary>Budget BudgetName against the actual P&amp;L from month FromMonth to ToMonth.</summary>
     Public Function fngetBudgetAnalysis() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetBudgetAnalysis @CompanyID, @PeriodID, @BudgetName, @FromMonth, @ToMonth",
-                fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID),
-                fnSqlParam("@BudgetName", strBudgetName), fnSqlParam("@FromMonth", intFromMonth),
-                fnSqlParam("@ToMonth", intTOMonth))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetBudgetAnalysis @CompanyID, @PeriodID, @BudgetName, @FromMonth, @ToMonth",
+            fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID),
+            fnSqlParam("@BudgetName", strBudgetName), fnSqlParam("@FromMonth", intFromMonth),
+            fnSqlParam("@ToMonth", intTOMonth))
     End Function
 
 #End Region

@@ -74,56 +74,26 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Bills of this party with this bill number in purchase/expense entries of the company.</summary>
     Public Function fnValidateDuplicateBillForPUREXP() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_ValidateDuplicateBillForPUREXP @CompanyID, @ACName, @BillNo",
-                New SqlParameter("@CompanyID", intLoggedInCompanyId),
-                New SqlParameter("@ACName", If(strACName, "")),
-                New SqlParameter("@BillNo", If(strBillNo, ""))).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_ValidateDuplicateBillForPUREXP @CompanyID, @ACName, @BillNo",
+            New SqlParameter("@CompanyID", intLoggedInCompanyId),
+            New SqlParameter("@ACName", If(strACName, "")),
+            New SqlParameter("@BillNo", If(strBillNo, "")))
     End Function
 
     ''' <summary>Service-tax-payable rows for the Excel export; the period goes as yyyyMMdd numbers.</summary>
     Public Function fngetRptSrcForExcelSevTax_Payable() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute USP_getRptSrcForExcelSevTax_Payable @SDate, @EDate, @PRA, @Criteria, @AsPerBilling, @IsOMS",
-                New SqlParameter("@SDate", CInt(Format(dtpSdate, "yyyyMMdd"))),
-                New SqlParameter("@EDate", CInt(Format(dtpEDate, "yyyyMMdd"))),
-                New SqlParameter("@PRA", If(strPRA, "")),
-                New SqlParameter("@Criteria", If(strCriteria, "")),
-                New SqlParameter("@AsPerBilling", IIf(blnAsPerBilling, 1, 0)),
-                New SqlParameter("@IsOMS", IIf(blnIsOMS, 1, 0))).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute USP_getRptSrcForExcelSevTax_Payable @SDate, @EDate, @PRA, @Criteria, @AsPerBilling, @IsOMS",
+            New SqlParameter("@SDate", CInt(Format(dtpSdate, "yyyyMMdd"))),
+            New SqlParameter("@EDate", CInt(Format(dtpEDate, "yyyyMMdd"))),
+            New SqlParameter("@PRA", If(strPRA, "")),
+            New SqlParameter("@Criteria", If(strCriteria, "")),
+            New SqlParameter("@AsPerBilling", IIf(blnAsPerBilling, 1, 0)),
+            New SqlParameter("@IsOMS", IIf(blnIsOMS, 1, 0)))
     End Function
 
     ''' <summary>Letterhead parameters of the document in Doc_ID.</summary>
     Public Function fnGetParamForLetterHead() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetParamForLetterHead @DocID", New SqlParameter("@DocID", intDocID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetParamForLetterHead @DocID", New SqlParameter("@DocID", intDocID))
     End Function
 #End Region
 
@@ -181,17 +151,7 @@ Partial Public Class clsDataLayer
 
     ''' <summary>All consignee names, or Nothing on failure.</summary>
     Public Function fnGetAllConsigneeName() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetAllConsigneeName")
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetAllConsigneeName")
     End Function
 
     ''' <summary>
@@ -227,17 +187,7 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Auto-complete lists for the NIM sales screen, or Nothing on failure.</summary>
     Public Function fnGetAutoCompleteDataSourceForNim() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetAutoCompleteForNim")
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetAutoCompleteForNim")
     End Function
 
     ''' <summary>The procedure's message for a clashing bill number ("" when free), or "Error.." on failure.</summary>
@@ -262,74 +212,34 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Last bill's rate of ItemName for Ac_Name up to Date1, in LoggedInCompanyId.</summary>
     Public Function fnGetItemRateOfLastBillForMBP() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_getRateOfLastBill @ItemName, @ACName, @Date, @CompanyID",
-                New SqlParameter("@ItemName", If(strItemName, "")),
-                New SqlParameter("@ACName", If(strACName, "")),
-                New SqlParameter("@Date", CInt(Format(dtdate, "yyyyMMdd"))),
-                New SqlParameter("@CompanyID", intLoggedInCompanyId)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_getRateOfLastBill @ItemName, @ACName, @Date, @CompanyID",
+            New SqlParameter("@ItemName", If(strItemName, "")),
+            New SqlParameter("@ACName", If(strACName, "")),
+            New SqlParameter("@Date", CInt(Format(dtdate, "yyyyMMdd"))),
+            New SqlParameter("@CompanyID", intLoggedInCompanyId))
     End Function
 
     ''' <summary>Parties for the challan screen by View and Doc_ID, or Nothing on failure.</summary>
     Public Function fngetChallanParty() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetChallanParty @CompanyID, @View, @DocID",
-                New SqlParameter("@CompanyID", intLoggedCompanyID),
-                New SqlParameter("@View", If(strView, "")),
-                New SqlParameter("@DocID", intDocID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetChallanParty @CompanyID, @View, @DocID",
+            New SqlParameter("@CompanyID", intLoggedCompanyID),
+            New SqlParameter("@View", If(strView, "")),
+            New SqlParameter("@DocID", intDocID))
     End Function
 
     ''' <summary>Challan grid for Sdate to Edate and Criteria; dates go as yyyyMMdd numbers.</summary>
     Public Function fngetDataSourceForChallanGrid() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetChallanGrid @CompanyID, @DocID, @SDate, @EDate, @Criteria",
-                New SqlParameter("@CompanyID", intLoggedCompanyID),
-                New SqlParameter("@DocID", intDocID),
-                New SqlParameter("@SDate", CInt(Format(dtpSdate, "yyyyMMdd"))),
-                New SqlParameter("@EDate", CInt(Format(dtpEDate, "yyyyMMdd"))),
-                New SqlParameter("@Criteria", If(strCriteria, "")))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetChallanGrid @CompanyID, @DocID, @SDate, @EDate, @Criteria",
+            New SqlParameter("@CompanyID", intLoggedCompanyID),
+            New SqlParameter("@DocID", intDocID),
+            New SqlParameter("@SDate", CInt(Format(dtpSdate, "yyyyMMdd"))),
+            New SqlParameter("@EDate", CInt(Format(dtpEDate, "yyyyMMdd"))),
+            New SqlParameter("@Criteria", If(strCriteria, "")))
     End Function
 
     ''' <summary>Lookup lists for the challan screen, or Nothing on failure.</summary>
     Public Function fnGetDataSourceForChallan() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetDataSourceForChallan @CompanyID", New SqlParameter("@CompanyID", intLoggedCompanyID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetDataSourceForChallan @CompanyID", New SqlParameter("@CompanyID", intLoggedCompanyID))
     End Function
 
     ''' <summary>True when challan TransNo is locked; False when not, or on failure.</summary>
@@ -558,17 +468,7 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Service heads of CompanyId, or Nothing on failure.</summary>
     Public Function fnGetServiceHead() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute USP_GetServiceHead @CompanyID", New SqlParameter("@CompanyID", intCompanyId)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute USP_GetServiceHead @CompanyID", New SqlParameter("@CompanyID", intCompanyId))
     End Function
 #End Region
 

@@ -8,36 +8,16 @@ Partial Public Class clsDataLayer
     ''' Account to website-user mappings of the logged company (LoggedCompanyId).
     ''' </summary>
     Public Function fnGetServiceExcise_AccUserMapping() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetServiceExcise_AccUserMapping @CompanyId", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetServiceExcise_AccUserMapping @CompanyId", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID))
     End Function
 
     ''' <summary>
     ''' Combo lists (accounts, users) for the mapping form, for the logged company.
     ''' </summary>
     Public Function fnGetCombo_ServiceExcise_AccUserMapping() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetCombo_ServiceExcise_AccUserMapping @CompanyId", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetCombo_ServiceExcise_AccUserMapping @CompanyId", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID))
     End Function
 
     ''' <summary>
@@ -80,40 +60,20 @@ Partial Public Class clsDataLayer
     ''' Tracking rows for the company, user, website user, multi-user flag and S/E kind.
     ''' </summary>
     Public Function fnGetDataSource_TrackingServiceExcise() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetDataSource_TrackingServiceExcise @CompanyId, @UserId, @MultiUser, @TrackingUserId, @ServiceExcise", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID), _
-                New SqlParameter("@UserId", If(strUserID, "")), _
-                New SqlParameter("@MultiUser", blnMultiUser), _
-                New SqlParameter("@TrackingUserId", If(strTrackingUserId, "")), _
-                New SqlParameter("@ServiceExcise", CStr(strServiceExcise))).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetDataSource_TrackingServiceExcise @CompanyId, @UserId, @MultiUser, @TrackingUserId, @ServiceExcise", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID), _
+            New SqlParameter("@UserId", If(strUserID, "")), _
+            New SqlParameter("@MultiUser", blnMultiUser), _
+            New SqlParameter("@TrackingUserId", If(strTrackingUserId, "")), _
+            New SqlParameter("@ServiceExcise", CStr(strServiceExcise)))
     End Function
 
     ''' <summary>
     ''' Website login of one account (Ac_Name) of the logged company.
     ''' </summary>
     Public Function fnGetWebLogin_ServiceExcise() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetLogin_ServiceExcise @CompanyId, @AcName", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID), New SqlParameter("@AcName", If(strACName, ""))).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetLogin_ServiceExcise @CompanyId, @AcName", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID), New SqlParameter("@AcName", If(strACName, "")))
     End Function
 
     ''' <summary>
@@ -168,39 +128,19 @@ Partial Public Class clsDataLayer
     ''' Website-login report for StartDate..EndDate of the logged company, narrowed by Criteria1.
     ''' </summary>
     Public Function fnGetReportSource_WebTracking() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSource_WebTracking @CompanyId, @StartDate, @EndDate, @Criteria", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID), _
-                New SqlParameter("@StartDate", dtStartDate), _
-                New SqlParameter("@EndDate", dtEndDate), _
-                New SqlParameter("@Criteria", If(strCriteria1, ""))).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetReportSource_WebTracking @CompanyId, @StartDate, @EndDate, @Criteria", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID), _
+            New SqlParameter("@StartDate", dtStartDate), _
+            New SqlParameter("@EndDate", dtEndDate), _
+            New SqlParameter("@Criteria", If(strCriteria1, "")))
     End Function
 
     ''' <summary>
     ''' Combo lists for the return-tracking form, for the logged company.
     ''' </summary>
     Public Function fnGetCombo_dataSourceTrackingReturns() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetCombo_DataSourceTrackingReturns @CompanyId", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetCombo_DataSourceTrackingReturns @CompanyId", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID))
     End Function
 
     ''' <summary>
@@ -209,22 +149,12 @@ Partial Public Class clsDataLayer
     ''' caller never set (the edit path sets none) goes as NULL.
     ''' </summary>
     Public Function fnGetReportSourceTrackingReturns() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceTrackingReturns @CompanyId, @TrackingId, @StartDate, @EndDate, @Criteria", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID), _
-                New SqlParameter("@TrackingId", intTrackingid), _
-                New SqlParameter("@StartDate", If(dtStartDate = Date.MinValue, CObj(DBNull.Value), dtStartDate)), _
-                New SqlParameter("@EndDate", If(dtEndDate = Date.MinValue, CObj(DBNull.Value), dtEndDate)), _
-                New SqlParameter("@Criteria", If(strCriteria1, "")))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceTrackingReturns @CompanyId, @TrackingId, @StartDate, @EndDate, @Criteria", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID), _
+            New SqlParameter("@TrackingId", intTrackingid), _
+            New SqlParameter("@StartDate", If(dtStartDate = Date.MinValue, CObj(DBNull.Value), dtStartDate)), _
+            New SqlParameter("@EndDate", If(dtEndDate = Date.MinValue, CObj(DBNull.Value), dtEndDate)), _
+            New SqlParameter("@Criteria", If(strCriteria1, "")))
     End Function
 
     ''' <summary>
@@ -316,36 +246,16 @@ Partial Public Class clsDataLayer
     ''' Earlier return periods of TrackingParty in the logged company.
     ''' </summary>
     Public Function fnGetPrevious_ServExcRange() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetPrevious_ServExcRange @CompanyId, @Party", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID), New SqlParameter("@Party", If(strTrackingParty, "")))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetPrevious_ServExcRange @CompanyId, @Party", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID), New SqlParameter("@Party", If(strTrackingParty, "")))
     End Function
 
     ''' <summary>
     ''' Combo lists for the return-tracking report, for the company and TrackingReturnType.
     ''' </summary>
     Public Function fnGetCombo_TrackingReturnRpt() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetCombo_TrackingReturnRpt @CompanyId, @ReturnType", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID), New SqlParameter("@ReturnType", If(strTrackingReturnType, "")))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetCombo_TrackingReturnRpt @CompanyId, @ReturnType", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID), New SqlParameter("@ReturnType", If(strTrackingReturnType, "")))
     End Function
 
     ''' <summary>
@@ -353,25 +263,15 @@ Partial Public Class clsDataLayer
     ''' TrackingFrmDate..TrackingTODate.
     ''' </summary>
     Public Function fnGetReportSource_TrackingReturnRpt() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSource_TrackingReturnRpt @CompanyId, @ReturnType, @Party, @UserId, @Type, @FromDate, @ToDate, @RptType", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID), _
-                New SqlParameter("@ReturnType", If(strTrackingReturnType, "")), _
-                New SqlParameter("@Party", If(strTrackingParty, "")), _
-                New SqlParameter("@UserId", If(strUserID, "")), _
-                New SqlParameter("@Type", If(strTrackingType, "")), _
-                New SqlParameter("@FromDate", dtpTrackingFrmDate), _
-                New SqlParameter("@ToDate", dtpTrackingTODate), _
-                New SqlParameter("@RptType", If(strTrackingRptType, "")))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetReportSource_TrackingReturnRpt @CompanyId, @ReturnType, @Party, @UserId, @Type, @FromDate, @ToDate, @RptType", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID), _
+            New SqlParameter("@ReturnType", If(strTrackingReturnType, "")), _
+            New SqlParameter("@Party", If(strTrackingParty, "")), _
+            New SqlParameter("@UserId", If(strUserID, "")), _
+            New SqlParameter("@Type", If(strTrackingType, "")), _
+            New SqlParameter("@FromDate", dtpTrackingFrmDate), _
+            New SqlParameter("@ToDate", dtpTrackingTODate), _
+            New SqlParameter("@RptType", If(strTrackingRptType, "")))
     End Function
 #End Region
 
@@ -380,36 +280,16 @@ Partial Public Class clsDataLayer
     ''' All visit activity rows of the logged company (LoggedCompanyId).
     ''' </summary>
     Public Function fnGetServiceExcise_AllData() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetServiceExcise_AllData @CompanyId", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetServiceExcise_AllData @CompanyId", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID))
     End Function
 
     ''' <summary>
     ''' Combo lists (accounts, users) for the visit activity form.
     ''' </summary>
     Public Function fnGetCombo_ServiceExcise_VisitActivity() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetCombo_ServiceExcise_VisitActivity @CompanyId", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetCombo_ServiceExcise_VisitActivity @CompanyId", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID))
     End Function
 
     ''' <summary>
@@ -469,59 +349,29 @@ Partial Public Class clsDataLayer
     ''' Visit report for StartDate..EndDate, visiting user, account and Type of LoggedInCompanyId.
     ''' </summary>
     Public Function fnServiceExcise_GetDataForActivityReport() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_ServiceExcise_GetDataForActivityReport @CompanyId, @StartDate, @EndDate, @VisitUserId, @AcName, @Type", _
-                New SqlParameter("@CompanyId", intLoggedInCompanyId), _
-                New SqlParameter("@StartDate", dtStartDate), _
-                New SqlParameter("@EndDate", dtEndDate), _
-                New SqlParameter("@VisitUserId", If(strVisitUserId, "")), _
-                New SqlParameter("@AcName", If(strACName, "")), _
-                New SqlParameter("@Type", If(strType, ""))).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_ServiceExcise_GetDataForActivityReport @CompanyId, @StartDate, @EndDate, @VisitUserId, @AcName, @Type", _
+            New SqlParameter("@CompanyId", intLoggedInCompanyId), _
+            New SqlParameter("@StartDate", dtStartDate), _
+            New SqlParameter("@EndDate", dtEndDate), _
+            New SqlParameter("@VisitUserId", If(strVisitUserId, "")), _
+            New SqlParameter("@AcName", If(strACName, "")), _
+            New SqlParameter("@Type", If(strType, "")))
     End Function
 
     ''' <summary>
     ''' The visit activity combo lists with a blank first entry.
     ''' </summary>
     Public Function fnGetCombo_ServiceExcise_VisitActivityWithBlank() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetCombo_ServiceExcise_VisitActivityWithBlank @CompanyId", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetCombo_ServiceExcise_VisitActivityWithBlank @CompanyId", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID))
     End Function
 
     ''' <summary>
     ''' Client visit schedule of the logged company.
     ''' </summary>
     Public Function fnGetDataSource_ClientVisitSch() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetDataSource_ClientVisitSch @CompanyId", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetDataSource_ClientVisitSch @CompanyId", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID))
     End Function
 
     ''' <summary>
@@ -575,20 +425,10 @@ Partial Public Class clsDataLayer
     ''' Scheduled visits between StartDate and EndDate of the logged company, for the SMS reminders.
     ''' </summary>
     Public Function fnGetDataSource_ClientVisitSchSMS() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetDataSource_ClientVisitSchSMS @CompanyId, @StartDate, @EndDate", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID), _
-                New SqlParameter("@StartDate", dtStartDate), _
-                New SqlParameter("@EndDate", dtEndDate))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetDataSource_ClientVisitSchSMS @CompanyId, @StartDate, @EndDate", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID), _
+            New SqlParameter("@StartDate", dtStartDate), _
+            New SqlParameter("@EndDate", dtEndDate))
     End Function
 #End Region
 
@@ -786,22 +626,12 @@ Partial Public Class clsDataLayer
     ''' narrowed by Criteria.
     ''' </summary>
     Public Function fnGetAllDeletedEntries() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetAllDeletedEntries @StartDate, @EndDate, @TStartDate, @TEndDate, @Criteria", _
-                New SqlParameter("@StartDate", dtStartDate), _
-                New SqlParameter("@EndDate", dtEndDate), _
-                New SqlParameter("@TStartDate", dtTStartDate), _
-                New SqlParameter("@TEndDate", dtTEndDate), _
-                New SqlParameter("@Criteria", If(strCriteria, ""))).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetAllDeletedEntries @StartDate, @EndDate, @TStartDate, @TEndDate, @Criteria", _
+            New SqlParameter("@StartDate", dtStartDate), _
+            New SqlParameter("@EndDate", dtEndDate), _
+            New SqlParameter("@TStartDate", dtTStartDate), _
+            New SqlParameter("@TEndDate", dtTEndDate), _
+            New SqlParameter("@Criteria", If(strCriteria, "")))
     End Function
 
     ''' <summary>
@@ -809,42 +639,22 @@ Partial Public Class clsDataLayer
     ''' and Criteria.
     ''' </summary>
     Public Function fnGetReportSourceForEntryList() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForEntryList @CompanyId, @PeriodId, @ReportType, @TStartDate, @TEndDate, @StartDate, @EndDate, @Criteria", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID), _
-                New SqlParameter("@PeriodId", intLoggedPeriodID), _
-                New SqlParameter("@ReportType", If(strReportType, "")), _
-                New SqlParameter("@TStartDate", dtTStartDate), _
-                New SqlParameter("@TEndDate", dtTEndDate), _
-                New SqlParameter("@StartDate", dtStartDate), _
-                New SqlParameter("@EndDate", dtEndDate), _
-                New SqlParameter("@Criteria", If(strCriteria, ""))).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetReportSourceForEntryList @CompanyId, @PeriodId, @ReportType, @TStartDate, @TEndDate, @StartDate, @EndDate, @Criteria", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID), _
+            New SqlParameter("@PeriodId", intLoggedPeriodID), _
+            New SqlParameter("@ReportType", If(strReportType, "")), _
+            New SqlParameter("@TStartDate", dtTStartDate), _
+            New SqlParameter("@TEndDate", dtTEndDate), _
+            New SqlParameter("@StartDate", dtStartDate), _
+            New SqlParameter("@EndDate", dtEndDate), _
+            New SqlParameter("@Criteria", If(strCriteria, "")))
     End Function
 
     ''' <summary>
     ''' The user names for the deleted-entries filter.
     ''' </summary>
     Public Function fnGetUserNameList() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetUserNameList").Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetUserNameList")
     End Function
 #End Region
 
@@ -853,18 +663,8 @@ Partial Public Class clsDataLayer
     ''' Detail rows of the saved report Name under MenuTag.
     ''' </summary>
     Public Function fnGetReportSetDtl() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Exec Usp_getReportSet_Dtl @Name, @MenuTag", _
-                New SqlParameter("@Name", If(strName, "")), New SqlParameter("@MenuTag", If(strMenuTag, ""))).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Exec Usp_getReportSet_Dtl @Name, @MenuTag", _
+            New SqlParameter("@Name", If(strName, "")), New SqlParameter("@MenuTag", If(strMenuTag, "")))
     End Function
 
     ''' <summary>
@@ -942,34 +742,14 @@ Partial Public Class clsDataLayer
     ''' Every report set.
     ''' </summary>
     Public Function fnGetReportSet() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSet").Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetReportSet")
     End Function
 
     ''' <summary>
     ''' The report headers mapped into the report set Id.
     ''' </summary>
     Public Function fnGetReportSetDetails() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSetDetails @Id", New SqlParameter("@Id", intId)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetReportSetDetails @Id", New SqlParameter("@Id", intId))
     End Function
 
     ''' <summary>
@@ -1020,18 +800,8 @@ Partial Public Class clsDataLayer
     ''' The reports of the report set Id for the given start and end dates (as text).
     ''' </summary>
     Public Function fnGetReportsetForReportSet(ByVal strStartdate As String, ByVal strEndDate As String) As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportsetForReportSet @Id, @StartDate, @EndDate", _
-                New SqlParameter("@Id", intId), New SqlParameter("@StartDate", If(strStartdate, "")), New SqlParameter("@EndDate", If(strEndDate, "")))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetReportsetForReportSet @Id, @StartDate, @EndDate", _
+            New SqlParameter("@Id", intId), New SqlParameter("@StartDate", If(strStartdate, "")), New SqlParameter("@EndDate", If(strEndDate, "")))
     End Function
 
     ''' <summary>
@@ -1058,34 +828,14 @@ Partial Public Class clsDataLayer
     ''' Names of the bank (cheque) print templates.
     ''' </summary>
     Public Function fnGetBankTemplateNames() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute USP_GetBankTemplateNames")
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute USP_GetBankTemplateNames")
     End Function
 
     ''' <summary>
     ''' Accounts of CompanyId with their capital-account flag.
     ''' </summary>
     Public Function fnGetCapitalAc() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetCapitalAc @CompanyId", New SqlParameter("@CompanyId", intCompanyId)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetCapitalAc @CompanyId", New SqlParameter("@CompanyId", intCompanyId))
     End Function
 
     ''' <summary>
@@ -1131,51 +881,21 @@ Partial Public Class clsDataLayer
     ''' The e-mail signature texts of UserId.
     ''' </summary>
     Public Function fnGetSignatureDetails() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetSignatureText @UserId", New SqlParameter("@UserId", If(strUserID, "")))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetSignatureText @UserId", New SqlParameter("@UserId", If(strUserID, "")))
     End Function
 
     ''' <summary>
     ''' The users with their e-mail and mobile details, for the user list report.
     ''' </summary>
     Public Function fnGetReportSourceForuserMaster() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForUserMaster").Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetReportSourceForUserMaster")
     End Function
 
     ''' <summary>
     ''' The e-mail addresses of the account Ac_Name.
     ''' </summary>
     Public Function fnGetEmailId() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetEmailId @AcName", New SqlParameter("@AcName", If(strACName, ""))).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetEmailId @AcName", New SqlParameter("@AcName", If(strACName, "")))
     End Function
 
     ''' <summary>
@@ -1183,21 +903,11 @@ Partial Public Class clsDataLayer
     ''' fnGetReportSourceForAddLable selects them.
     ''' </summary>
     Public Function fnGetReportForEmailSmSICS() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportForEmailSmSICS @CompanyId, @PeriodId, @OnlyEmail, @Criteria", _
-                New SqlParameter("@CompanyId", intLoggedCompanyID), _
-                New SqlParameter("@PeriodId", intLoggedPeriodID), _
-                New SqlParameter("@OnlyEmail", intOnlyEmail), _
-                New SqlParameter("@Criteria", If(strCriteria, ""))).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetReportForEmailSmSICS @CompanyId, @PeriodId, @OnlyEmail, @Criteria", _
+            New SqlParameter("@CompanyId", intLoggedCompanyID), _
+            New SqlParameter("@PeriodId", intLoggedPeriodID), _
+            New SqlParameter("@OnlyEmail", intOnlyEmail), _
+            New SqlParameter("@Criteria", If(strCriteria, "")))
     End Function
 #End Region
 
@@ -1206,17 +916,7 @@ Partial Public Class clsDataLayer
     ''' The scripts shown in the ticker.
     ''' </summary>
     Public Function fnGetTickerScript() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetTickerScript").Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetTickerScript")
     End Function
 
     ''' <summary>
