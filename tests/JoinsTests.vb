@@ -4,15 +4,16 @@ Public Class JoinsTests
     <Fact>
     Public Sub FinalAcsBothYearsBalanceSheetAndTransferJvReachTheServer()
         Dim m As Long = StandIn.Mark()
-        Dim fa As New CyteRio.clsBLFinalAcs With {.DBName = "Books2024", .CompanyId = 3, .PeriodId = 8, .StartDate = #4/1/2024#,
+        ' Each call on a new object, so that each must hand on the database name itself.
+        Dim fa = Function() New CyteRio.clsBLFinalAcs With {.DBName = "Books2024", .CompanyId = 3, .PeriodId = 8, .StartDate = #4/1/2024#,
             .AsOnDate = #3/31/2025#, .IsSched = True, .DocId = 12, .UserId = "7", .AccountName = "Capital A/c"}
-        fa.fnGetDataSourceBlsIEBoth()
-        fa.fnGetDataSourcesForTrfJV()
-        Assert.True(fa.fnSaveTrfJV())
+        fa().fnGetDataSourceBlsIEBoth()
+        fa().fnGetDataSourcesForTrfJV()
+        Assert.True(fa().fnSaveTrfJV())
         Dim sql As String = StandIn.LoggedSince(m)
         Assert.Contains("Books2024" & vbTab & "SQL" & vbTab & "Execute Usp_GetDataSourceBlsIEBoth @CompanyID, @PeriodID, @StartDate, @AsOnDate, @IsSchedule" & vbTab & "@CompanyID=3, @PeriodID=8, @StartDate='2024-04-01 00:00:00.000', @AsOnDate='2025-03-31 00:00:00.000', @IsSchedule=1", sql)
-        Assert.Contains("Execute Usp_GetDataSourcesForTrfJV @CompanyID" & vbTab & "@CompanyID=3", sql)
-        Assert.Contains("Execute Usp_SaveTrfJV @TransDate, @DocID, @UserID, @CompanyID, @PeriodID, @AcName" & vbTab & "@TransDate='2025-03-31 00:00:00.000', @DocID=12, @UserID='7', @CompanyID=3, @PeriodID=8, @AcName='Capital A/c'", sql)
+        Assert.Contains("Books2024" & vbTab & "SQL" & vbTab & "Execute Usp_GetDataSourcesForTrfJV @CompanyID" & vbTab & "@CompanyID=3", sql)
+        Assert.Contains("Books2024" & vbTab & "SQL" & vbTab & "Execute Usp_SaveTrfJV @TransDate, @DocID, @UserID, @CompanyID, @PeriodID, @AcName" & vbTab & "@TransDate='2025-03-31 00:00:00.000', @DocID=12, @UserID='7', @CompanyID=3, @PeriodID=8, @AcName='Capital A/c'", sql)
     End Sub
 
     <Fact>

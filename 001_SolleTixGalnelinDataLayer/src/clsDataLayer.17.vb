@@ -150,7 +150,7 @@ Partial Public Class clsDataLayer
             End If
             dstgetAcDetails = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch e As Exception
-            MsgBox(e)
+            MsgBox(e.Message)
         Finally
             conn.Close()
         End Try
@@ -170,7 +170,7 @@ Partial Public Class clsDataLayer
             End If
             dstAcNames = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch e As Exception
-            MsgBox(e)
+            MsgBox(e.Message)
         Finally
             conn.Close()
         End Try

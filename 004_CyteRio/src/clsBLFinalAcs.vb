@@ -858,6 +858,7 @@ Public Class clsBLFinalAcs
         Try
 
             With clsDL
+                .DBName = strDBName
                 .LoggedCompanyId = intCompanyID
                 ds = .fnGetDataSourcesForTrfJV
             End With
@@ -870,6 +871,7 @@ Public Class clsBLFinalAcs
         Try
             prcFormNarrations()
             With clsDL
+                .DBName = strDBName
                 .TransactionDate = dtAsOnDate
                 .Doc_ID = IntDocID
                 .UserId = intUserId
