@@ -8,66 +8,22 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Groups offered on the item master, every result set of the procedure.</summary>
     Public Function fnGetGroups() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute Usp_GetGroupsForItem"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetGroupsForItem")
     End Function
 
     ''' <summary>Persons an item can be kept for (item master and registers).</summary>
     Public Function fnGetItemPerson() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute Usp_GetItemPerson"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetItemPerson")
     End Function
 
     ''' <summary>Items of the item type in Type.</summary>
     Public Function fnGetItems() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute Usp_GetItems @Type"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql, fnSqlParam("@Type", strType)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetItems @Type", fnSqlParam("@Type", strType))
     End Function
 
     ''' <summary>Items of the item type in Type with every field the edit screen shows.</summary>
     Public Function fnGetItemsForEdit() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute Usp_GetItemsForEdit @Type"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql, fnSqlParam("@Type", strType)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetItemsForEdit @Type", fnSqlParam("@Type", strType))
     End Function
 
     ''' <summary>The item fields that add and edit send, in the procedures' order.</summary>
@@ -158,18 +114,7 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The rate-per units an item's rate can be given in.</summary>
     Public Function fnGetRatePerForItem() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute Usp_GetRatePerForItem"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetRatePerForItem")
     End Function
 #End Region
 
@@ -259,18 +204,7 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Every consignee.</summary>
     Public Function fnGetAllConsigneeMaster() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute USP_GetAllConsigneeMaster"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute USP_GetAllConsigneeMaster")
     End Function
 
     ''' <summary>True when another consignee has this name and first address line; an error also gives True.</summary>
@@ -337,51 +271,18 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The student details of the account in Ac_Name for the company.</summary>
     Public Function GetStudentdtls() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute Usp_GetStudent_Details @Ac_Name, @CompanyId"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql, fnSqlParam("@Ac_Name", strACName), fnSqlParam("@CompanyId", intLoggedCompanyID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetStudent_Details @Ac_Name, @CompanyId", fnSqlParam("@Ac_Name", strACName), fnSqlParam("@CompanyId", intLoggedCompanyID))
     End Function
 
     ''' <summary>The lists the student screen's combos offer.</summary>
     Public Function GetStudentdtlsCombo() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute Usp_GetStudent_DetailsCombo"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetStudent_DetailsCombo")
     End Function
 
     ''' <summary>Student register for the company, narrowed by Criteria and the age range.</summary>
     Public Function GetStudentdtlsRegister() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute Usp_GetStudent_DetailsRegister @Criteria, @AgeFrm, @AgeTo, @CompanyId"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql, fnSqlParam("@Criteria", strCriteria), _
-                fnSqlParam("@AgeFrm", intAgeFrm), fnSqlParam("@AgeTo", intAgeTo), fnSqlParam("@CompanyId", intLoggedCompanyID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetStudent_DetailsRegister @Criteria, @AgeFrm, @AgeTo, @CompanyId", fnSqlParam("@Criteria", strCriteria), _
+            fnSqlParam("@AgeFrm", intAgeFrm), fnSqlParam("@AgeTo", intAgeTo), fnSqlParam("@CompanyId", intLoggedCompanyID))
     End Function
 
     ''' <summary>Deletes the student details of the account in Ac_Name for the company.</summary>
@@ -408,34 +309,12 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Names of the company's students.</summary>
     Public Function fnGetDataStudentdName() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute Usp_GetStudentNames @CompanyId"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql, fnSqlParam("@CompanyId", intLoggedCompanyID)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetStudentNames @CompanyId", fnSqlParam("@CompanyId", intLoggedCompanyID))
     End Function
 
     ''' <summary>The student in Ac_Name for the company, as the edit grid shows it.</summary>
     Public Function fnGetDataForStudentdtlEdit() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute Usp_GetStudent_DetailsForEdit @Ac_Name, @CompanyId"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql, fnSqlParam("@Ac_Name", strACName), fnSqlParam("@CompanyId", intLoggedCompanyID))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetStudent_DetailsForEdit @Ac_Name, @CompanyId", fnSqlParam("@Ac_Name", strACName), fnSqlParam("@CompanyId", intLoggedCompanyID))
     End Function
 
     ''' <summary>
@@ -472,37 +351,15 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Report-card source for the student in Ac_Name, with the photo path in ImagePath.</summary>
     Public Function fngetStudentForReportCard() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute Usp_GetStudentForReportCard @Ac_Name, @UserID, @ImagePath"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql, fnSqlParam("@Ac_Name", strACName), _
-                fnSqlParam("@UserID", strUserID), fnSqlParam("@ImagePath", strImagePath)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_GetStudentForReportCard @Ac_Name, @UserID, @ImagePath", fnSqlParam("@Ac_Name", strACName), _
+            fnSqlParam("@UserID", strUserID), fnSqlParam("@ImagePath", strImagePath))
     End Function
 #End Region
 
 #Region "Import Account Master"
     ''' <summary>Columns of the import table in TableName, in their order.</summary>
     Public Function fnGetCOls() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Select COLUMN_NAME From INFORMATION_SCHEMA.COLUMNS Where TABLE_NAME = @TableName Order By ORDINAL_POSITION"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql, fnSqlParam("@TableName", strTableName)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Select COLUMN_NAME From INFORMATION_SCHEMA.COLUMNS Where TABLE_NAME = @TableName Order By ORDINAL_POSITION", fnSqlParam("@TableName", strTableName))
     End Function
 
     ''' <summary>Drops the import table in TableName when it exists.</summary>
@@ -560,18 +417,7 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The account master row of Ac_Name in the company (none when the account is new).</summary>
     Public Function fnValidateAccountInMaster() As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            strSql = "Execute Usp_ValidateAccountInMaster @Ac_Name, @CompanyId"
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql, fnSqlParam("@Ac_Name", strACName), fnSqlParam("@CompanyId", intCompanyId)).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureTable("Execute Usp_ValidateAccountInMaster @Ac_Name, @CompanyId", fnSqlParam("@Ac_Name", strACName), fnSqlParam("@CompanyId", intCompanyId))
     End Function
 
     ''' <summary>Copies the import row of Ac_Name into the account details, by the column list in ColValMain.</summary>

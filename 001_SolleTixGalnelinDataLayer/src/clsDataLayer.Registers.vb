@@ -9,19 +9,11 @@ Partial Public Class clsDataLayer
 
 #Region "Registers (clsBLRegisters)"
 
-    ''' <summary>The first table that strQuery returns, or Nothing on any error.</summary>
+    ''' <summary>The first table that strQuery returns, or Nothing on any error or when it returns none.</summary>
     Private Function fnGetProcedureTable(ByVal strQuery As String, ByVal ParamArray params() As SqlParameter) As DataTable
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery, params).Tables(0)
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Dim ds As DataSet = fnGetProcedureSet(strQuery, params)
+        If ds Is Nothing OrElse ds.Tables.Count = 0 Then Return Nothing
+        Return ds.Tables(0)
     End Function
 
     ''' <summary>Every result set that strQuery returns, or Nothing on any error.</summary>
@@ -237,36 +229,16 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The day book register of document Doc_ID between StartDate and EndDate.</summary>
     Public Function fnGetReportSourceForDayBookReg() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForDayBookReg @CompanyID, @PeriodID, @DocID, @StartDate, @EndDate, @Criteria",
-                fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@DocID", intDocID),
-                fnSqlParam("@StartDate", dtStartDate), fnSqlParam("@EndDate", dtEndDate), fnSqlParam("@Criteria", strCriteria))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceForDayBookReg @CompanyID, @PeriodID, @DocID, @StartDate, @EndDate, @Criteria",
+            fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@DocID", intDocID),
+            fnSqlParam("@StartDate", dtStartDate), fnSqlParam("@EndDate", dtEndDate), fnSqlParam("@Criteria", strCriteria))
     End Function
 
     ''' <summary>The day book summary of document Doc_ID between StartDate and EndDate.</summary>
     Public Function fnGetReportSourceForDayBookSummary() As DataSet
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return SqlHelper.ExecuteDataset(conn, CommandType.Text, "Execute Usp_GetReportSourceForDayBookSummary @CompanyID, @PeriodID, @DocID, @StartDate, @EndDate, @Criteria",
-                fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@DocID", intDocID),
-                fnSqlParam("@StartDate", dtStartDate), fnSqlParam("@EndDate", dtEndDate), fnSqlParam("@Criteria", strCriteria))
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            conn.Close()
-        End Try
+        Return fnGetProcedureSet("Execute Usp_GetReportSourceForDayBookSummary @CompanyID, @PeriodID, @DocID, @StartDate, @EndDate, @Criteria",
+            fnSqlParam("@CompanyID", intLoggedCompanyID), fnSqlParam("@PeriodID", intLoggedPeriodID), fnSqlParam("@DocID", intDocID),
+            fnSqlParam("@StartDate", dtStartDate), fnSqlParam("@EndDate", dtEndDate), fnSqlParam("@Criteria", strCriteria))
     End Function
 
 #End Region

@@ -134,19 +134,9 @@ Partial Public Class clsDataLayer
 
     ''' <summary>Cost centre of Ac_Name in the company; "" when none or on failure.</summary>
     Public Function fnGetCostCentre_Master() As String
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return Convert.ToString(SqlHelper.ExecuteScalar(conn, CommandType.Text, "Execute Usp_GetCostCentre_Master @ACName, @CompanyID",
-                New SqlParameter("@ACName", If(strACName, "")),
-                New SqlParameter("@CompanyID", intLoggedCompanyID)))
-        Catch ex As Exception
-            Return ""
-        Finally
-            conn.Close()
-        End Try
+        Return Convert.ToString(fnGetProcedureValue("Execute Usp_GetCostCentre_Master @ACName, @CompanyID", "",
+            New SqlParameter("@ACName", If(strACName, "")),
+            New SqlParameter("@CompanyID", intLoggedCompanyID)))
     End Function
 
     ''' <summary>All consignee names, or Nothing on failure.</summary>
@@ -192,22 +182,12 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The procedure's message for a clashing bill number ("" when free), or "Error.." on failure.</summary>
     Public Function fnIsDuplicateBillForMBP() As String
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return Convert.ToString(SqlHelper.ExecuteScalar(conn, CommandType.Text, "Execute USP_IsBillNoDuplicateForMBP @CompanyID, @PeriodID, @FormType, @BillNo, @TransNo",
-                New SqlParameter("@CompanyID", intLoggedCompanyID),
-                New SqlParameter("@PeriodID", intLoggedPeriodID),
-                New SqlParameter("@FormType", If(strFormType, "")),
-                New SqlParameter("@BillNo", If(strBillNo, "")),
-                New SqlParameter("@TransNo", If(strTransNo, ""))))
-        Catch ex As Exception
-            Return "Error.."
-        Finally
-            conn.Close()
-        End Try
+        Return Convert.ToString(fnGetProcedureValue("Execute USP_IsBillNoDuplicateForMBP @CompanyID, @PeriodID, @FormType, @BillNo, @TransNo", "Error..",
+            New SqlParameter("@CompanyID", intLoggedCompanyID),
+            New SqlParameter("@PeriodID", intLoggedPeriodID),
+            New SqlParameter("@FormType", If(strFormType, "")),
+            New SqlParameter("@BillNo", If(strBillNo, "")),
+            New SqlParameter("@TransNo", If(strTransNo, ""))))
     End Function
 
     ''' <summary>Last bill's rate of ItemName for Ac_Name up to Date1, in LoggedInCompanyId.</summary>
@@ -269,22 +249,12 @@ Partial Public Class clsDataLayer
 
     ''' <summary>The procedure's message for a clashing challan number ("" when free), or "Error.." on failure.</summary>
     Public Function fnIsDuplicateChallanNo() As String
-        Try
-            If conn.State = ConnectionState.Closed Then
-                fnAttachConnection(DataBaseType.User, False)
-                conn.Open()
-            End If
-            Return Convert.ToString(SqlHelper.ExecuteScalar(conn, CommandType.Text, "Execute Usp_IsChallanNoDuplicate @CompanyID, @DocID, @ChallanNo, @TransNo, @ACName",
-                New SqlParameter("@CompanyID", intLoggedCompanyID),
-                New SqlParameter("@DocID", intDocID),
-                New SqlParameter("@ChallanNo", If(strChallanNo, "")),
-                New SqlParameter("@TransNo", If(strTransNo, "")),
-                New SqlParameter("@ACName", If(strACName, ""))))
-        Catch ex As Exception
-            Return "Error.."
-        Finally
-            conn.Close()
-        End Try
+        Return Convert.ToString(fnGetProcedureValue("Execute Usp_IsChallanNoDuplicate @CompanyID, @DocID, @ChallanNo, @TransNo, @ACName", "Error..",
+            New SqlParameter("@CompanyID", intLoggedCompanyID),
+            New SqlParameter("@DocID", intDocID),
+            New SqlParameter("@ChallanNo", If(strChallanNo, "")),
+            New SqlParameter("@TransNo", If(strTransNo, "")),
+            New SqlParameter("@ACName", If(strACName, ""))))
     End Function
 #End Region
 
