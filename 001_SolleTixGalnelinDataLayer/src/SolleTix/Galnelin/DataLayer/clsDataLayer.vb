@@ -47,7 +47,7 @@ Namespace SolleTix.Galnelin.DataLayer
                 Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strQryString).Tables(0)
 
             Catch ex As Exception
-
+                FnLogDlError(ex, strQryString, "clsDataLayer.fnGetsHoldingRepScriptwiseSummary")
                 Return Nothing
             Finally
                 conn.Close()
@@ -143,7 +143,7 @@ Namespace SolleTix.Galnelin.DataLayer
                 Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strQryString).Tables(0)
 
             Catch ex As Exception
-
+                FnLogDlError(ex, strQryString, "clsDataLayer.fnGetsHoldingRepScriptWiseDtls")
                 Return Nothing
             Finally
                 conn.Close()
@@ -169,7 +169,7 @@ Namespace SolleTix.Galnelin.DataLayer
                 Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strQryString).Tables(0)
 
             Catch ex As Exception
-
+                FnLogDlError(ex, strQryString, "clsDataLayer.fnGetTotalHoldingRepForDtl")
                 Return Nothing
             Finally
                 conn.Close()
@@ -274,7 +274,7 @@ Namespace SolleTix.Galnelin.DataLayer
                 Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strQryString).Tables(0)
 
             Catch ex As Exception
-
+                FnLogDlError(ex, strQryString, "clsDataLayer.fnGetpHoldingRepPersonwiseDtlsforNav")
                 Return Nothing
             Finally
                 conn.Close()
@@ -373,7 +373,7 @@ Namespace SolleTix.Galnelin.DataLayer
                 Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strQryString).Tables(0)
 
             Catch ex As Exception
-
+                FnLogDlError(ex, strQryString, "clsDataLayer.fnGetMarketValuationRepScriptWiseDtls")
                 Return Nothing
             Finally
                 conn.Close()
