@@ -39,9 +39,9 @@ Public Class QrCodeGenerator
     End Sub
     Public Function byteArrayToImage(byteArrayIn As Byte()) As Image
         'convert byte to Images
-        Using ms As New MemoryStream(byteArrayIn)
-            Return Image.FromStream(ms)
-        End Using
+        ' The image reads from the stream for its whole life, so the stream is left open.
+        Dim ms As New MemoryStream(byteArrayIn)
+        Return Image.FromStream(ms)
     End Function
     ''' <summary>
     ''' Scales by the smaller of the two ratios so the result fits inside size and keeps its aspect
