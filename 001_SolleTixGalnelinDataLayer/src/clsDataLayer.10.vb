@@ -57,17 +57,17 @@ Partial Public Class clsDataLayer
             Dim strOldTrans As String
             strOldTrans = strTransNo
             ' The voucher date goes as yyyyMMdd, a form SQL Server reads the same way under any
-            ' language setting. dblAmount is joined without fnSqlNumber, so its text follows the
-            ' current culture.
-            strQry = "Execute Usp_CallSaveDayBookHdr '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & dblAmount & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
+            ' language setting. dblAmount goes through fnSqlNumber, so its decimal separator is
+            ' always a period.
+            strQry = "Execute Usp_CallSaveDayBookHdr '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(dblAmount) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
             ' dtChqDate is a string. Empty means no cheque date and is sent as SQL NULL; any other
             ' value must parse with CDate or the save fails and rolls back.
             If dtChqDate = "" Then
                 strQry = strQry & "NULL,"
             Else
-                ' The month abbreviation in dd-MMM-yyyy comes from the current culture, as do the
-                ' CDate parses at the other dd-MMM-yyyy dates below.
-                strQry = strQry & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy") & "',"
+                ' The month abbreviation in dd-MMM-yyyy here uses the invariant culture; the CDate
+                ' parses and the other dd-MMM-yyyy dates below use the current culture.
+                strQry = strQry & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
             End If
             If dtChqClDate = "" Then
                 strQry = strQry & "NULL,"
@@ -237,7 +237,7 @@ Partial Public Class clsDataLayer
                                         dblCessAmt = 0
                                     End If
                                     strQry = strQry & intDocID & "," & dblCessPer & "," & dblCessAmt & ","
-                                    strQry = strQry & dblTdsSur & ",'" & Replace(drPayrow.Item("Cheque_No"), "'", "''") & "',"
+                                    strQry = strQry & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("sur_amt")), 0, drPayrow.Item("sur_amt"))) & ",'" & Replace(drPayrow.Item("Cheque_No"), "'", "''") & "',"
                                     'above line for cheque no in payment table
                                     If strMainCC <> "" Then
 
@@ -245,6 +245,16 @@ Partial Public Class clsDataLayer
 
                                     Else
                                         strQry = strQry & "Null"
+                                    End If
+                                    If IsDBNull(drPayrow.Item("Tax_Per")) Then
+                                        strQry = strQry & ",0"
+                                    Else
+                                        strQry = strQry & "," & fnSqlNumber(drPayrow.Item("Tax_Per"))
+                                    End If
+                                    If IsDBNull(drPayrow.Item("Tax_Amt")) Then
+                                        strQry = strQry & ",0"
+                                    Else
+                                        strQry = strQry & "," & fnSqlNumber(drPayrow.Item("Tax_Amt"))
                                     End If
                                     SqlHelper.ExecuteNonQuery(Transaction, CommandType.Text, strQry)
                                 Else
@@ -275,7 +285,7 @@ Partial Public Class clsDataLayer
                         If dtEntryDetails.Columns.Count > 12 Then
                             strQry = strQry & "," & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("Gross_Amt")), 0, drPayrow.Item("Gross_Amt"))) & "," & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("Tds_Per")), 0, drPayrow.Item("Tds_Per"))) & "," & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("Sur_Per")), 0, drPayrow.Item("Sur_Per"))) & "," & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("TDS_Amt")), 0, drPayrow.Item("TDS_Amt")))
                             strQry = strQry & ",'" & Replace(IIf(IsDBNull(drPayrow.Item("Challan_No")), "", drPayrow.Item("Challan_No")), "'", "''") & "','" & Replace(IIf(IsDBNull(drPayrow.Item("Bank")), "", drPayrow.Item("Bank")), "'", "''") & "',"
-                            If IsDBNull(drPayrow.Item("Challan_Dt")) Or drPayrow.Item("Challan_Dt") = "" Then
+                            If IsDBNull(drPayrow.Item("Challan_Dt")) OrElse drPayrow.Item("Challan_Dt") = "" Then
                                 strQry = strQry & "null,"
                             Else
                                 strQry = strQry & "'" & CDate(drPayrow.Item("Challan_Dt")).ToString("dd-MMM-yyyy") & "',"
@@ -287,8 +297,8 @@ Partial Public Class clsDataLayer
                             Else
                                 strQry = strQry & "'" & Replace(drPayrow.Item("TDSNature"), "'", "''") & "',"
                             End If
-                            strQry = strQry & intDocID & "," & fnSqlNumber(drPayrow.Item("cess_per")) & "," & fnSqlNumber(drPayrow.Item("Cess_Amt")) & ","
-                            strQry = strQry & fnSqlNumber(drPayrow.Item("sur_amt")) & ",'" & Replace(drPayrow.Item("Cheque_No"), "'", "''") & "',"
+                            strQry = strQry & intDocID & "," & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("cess_per")), 0, drPayrow.Item("cess_per"))) & "," & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("Cess_Amt")), 0, drPayrow.Item("Cess_Amt"))) & ","
+                            strQry = strQry & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("sur_amt")), 0, drPayrow.Item("sur_amt"))) & ",'" & Replace(drPayrow.Item("Cheque_No"), "'", "''") & "',"
                             If strMainCC <> "" Then
 
                                 strQry = strQry & "'" & Replace(strMainCC, "'", "''") & "'"
@@ -354,11 +364,10 @@ Partial Public Class clsDataLayer
                 If blnImportPayentry = False Then
                     If blnisBankentry = False Then
 
-                        ' intDocID and blnIsSystemEntry are class fields, so from here on they
-                        ' read 7 and True for the rest of the call. Later checks see 7 instead of
-                        ' the voucher's own type: the document-type arguments at 370 and 729, the
-                        ' outstanding calls, and the professional-fee test at 642. That test then
-                        ' never matches on this path.
+                        ' intDocID and blnIsSystemEntry are class fields. intDocID reads 7 while
+                        ' the TDS journal is written and is set back to the voucher's own type
+                        ' after it; blnIsSystemEntry stays True for the rest of the call.
+                        Dim intVoucherDocID As Integer = intDocID
                         intDocID = 7
                         blnIsSystemEntry = True
                         ' The journal header amount is dblTds, the last TDS row's amount, or 0
@@ -428,7 +437,7 @@ Partial Public Class clsDataLayer
                                         If dtEntryDetails.Columns.Count > 12 Then
                                             strQry = strQry & "," & fnSqlNumber(IIf(IsDBNull(drjvrow.Item("Gross_Amt")), 0, drjvrow.Item("Gross_Amt"))) & "," & fnSqlNumber(IIf(IsDBNull(drjvrow.Item("Tds_Per")), 0, drjvrow.Item("Tds_Per"))) & "," & fnSqlNumber(IIf(IsDBNull(drjvrow.Item("Sur_Per")), 0, drjvrow.Item("Sur_Per"))) & "," & fnSqlNumber(IIf(IsDBNull(drjvrow.Item("TDS_Amt")), 0, drjvrow.Item("TDS_Amt")))
                                             strQry = strQry & ",'" & Replace(IIf(IsDBNull(drjvrow.Item("Challan_No")), "", drjvrow.Item("Challan_No")), "'", "''") & "','" & Replace(IIf(IsDBNull(drjvrow.Item("Bank")), "", drjvrow.Item("Bank")), "'", "''") & "',"
-                                            If IsDBNull(drjvrow.Item("Challan_Dt")) Or drjvrow.Item("Challan_Dt") = "" Then
+                                            If IsDBNull(drjvrow.Item("Challan_Dt")) OrElse drjvrow.Item("Challan_Dt") = "" Then
                                                 strQry = strQry & "null,"
                                             Else
                                                 strQry = strQry & "'" & CDate(drjvrow.Item("Challan_Dt")).ToString("dd-MMM-yyyy") & "',"
@@ -527,6 +536,7 @@ Partial Public Class clsDataLayer
                             End If
                             drJvForTds = Nothing
                         End If
+                        intDocID = intVoucherDocID
                     End If
                 End If
 
@@ -577,7 +587,7 @@ Partial Public Class clsDataLayer
                             scrip = "NULL"
                         End If
 
-                        If drsaveDivrow.Item("WNo") = "" Then
+                        If IsDBNull(drsaveDivrow.Item("WNo")) OrElse drsaveDivrow.Item("WNo") = "" Then
                             Challan_No1 = ""
                         ElseIf Not IsDBNull(drsaveDivrow.Item("WNo")) Then
                             Challan_No1 = drsaveDivrow.Item("WNo")
@@ -585,7 +595,7 @@ Partial Public Class clsDataLayer
                             Challan_No1 = ""
                         End If
 
-                        If drsaveDivrow.Item("LF") = "" Then
+                        If IsDBNull(drsaveDivrow.Item("LF")) OrElse drsaveDivrow.Item("LF") = "" Then
                             CC_Name1 = ""
                         ElseIf Not IsDBNull(drsaveDivrow.Item("LF")) Then
                             CC_Name1 = drsaveDivrow.Item("LF")
@@ -598,7 +608,7 @@ Partial Public Class clsDataLayer
                         Else
                             strQry = " Usp_SaveDividend '" & Replace(scrip, "'", "''") & "'," & fnSqlNumber(drsaveDivrow.Item("Nos")) & "," & fnSqlNumber(drsaveDivrow.Item("Gross")) & "," & fnSqlNumber(drsaveDivrow.Item("TDS")) & ",'" & Replace(Challan_No1, "'", "''") & "','" & Replace(CC_Name1, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ", " & intGrpCompanyId & ","
                         End If
-                        If drsaveDivrow.Item("TdsAc") = "" Then
+                        If IsDBNull(drsaveDivrow.Item("TdsAc")) OrElse drsaveDivrow.Item("TdsAc") = "" Then
                             strQry = strQry & "'" & Replace(Tdsac, "'", "") & "'," & blnTds & ""
                         Else
                             strQry = strQry & "'" & Replace(drsaveDivrow.Item("TdsAc"), "'", "''") & "'," & blnTds & ""
@@ -845,8 +855,8 @@ Partial Public Class clsDataLayer
                         Else
                             strQry = strQry & "'" & Replace(drjemp.Item("TDSNature"), "'", "''") & "',"
                         End If
-                        ' intDocID here is whatever value it holds at this point, which is 7 if
-                        ' the TDS journal branch ran.
+                        ' intDocID here is the voucher's own document type, since the TDS journal
+                        ' branch sets it back after writing the journal.
                         strQry = strQry & intDocID & "," & fnSqlNumber(drjemp.Item("cess_per")) & "," & fnSqlNumber(drjemp.Item("Cess_Amt")) & ","
                         strQry = strQry & fnSqlNumber(drjemp.Item("sur_amt")) & ",'" & Replace(drjemp.Item("Cheque_No"), "'", "''") & "',"
                         If strMainCC <> "" Then
@@ -897,7 +907,7 @@ Partial Public Class clsDataLayer
                         End If
                         drjemp = Nothing
                     Next
-                ElseIf Not dtEntryDetails Is Nothing Then
+                ElseIf Not dtEntryDetails Is Nothing AndAlso blnTdsExist = False Then
                     strQry = "Usp_delSysEntry  '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID
                     SqlHelper.ExecuteNonQuery(Transaction, CommandType.Text, strQry)
                     If strOldTrans <> "" Then
