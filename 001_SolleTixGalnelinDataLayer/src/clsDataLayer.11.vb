@@ -278,7 +278,7 @@ Partial Public Class clsDataLayer
 
                 blnSysEntry = SqlHelper.ExecuteScalar(conn, CommandType.Text, strSql)
             Catch ex As Exception
-                blnSysEntry = False
+                blnSysEntry = True
             Finally
                 conn.Close()
             End Try
@@ -319,7 +319,7 @@ Partial Public Class clsDataLayer
 
                 bLock = SqlHelper.ExecuteScalar(conn, CommandType.Text, strSql)
             Catch ex As Exception
-                bLock = False
+                bLock = True
             Finally
                 conn.Close()
 
