@@ -86,11 +86,11 @@ Partial Public Class clsDataLayer
                             objBillDate = 0
                         Else
                             Dim dovalue As Array
-                            ' The date's short-date text is split on "/". The number is built from
-                            ' the third part, then the second, then the first, each padded to two
-                            ' digits. For example, "7/3/2021" becomes 20210307. Which part is the
-                            ' day or month depends on the current culture's date order.
-                            dovalue = Split(CStr(CDate(drRow.Item("OP_Billdate"))), "/")
+                            ' The date is written as day/month/year text and split on "/". The number
+                            ' is built from the third part, then the second, then the first, each
+                            ' padded to two digits. For example, "7/3/2021" (7 March) becomes
+                            ' 20210307, whatever the current culture's date order.
+                            dovalue = Split(CDate(drRow.Item("OP_Billdate")).ToString("d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture), "/")
                             Dim monthvalue As String = dovalue(0)
                             If monthvalue.Length < 2 Then
                                 monthvalue = "0" & monthvalue
@@ -227,9 +227,9 @@ Partial Public Class clsDataLayer
                         Else
                             Dim dovalue As Array
                             ' The parts are reordered as third, second, first with two-digit
-                            ' padding, so "7/3/2021" becomes 20210307. The order depends on the
-                            ' culture.
-                            dovalue = Split(CStr(CDate(drRow.Item("OP_Billdate"))), "/")
+                            ' padding, so "7/3/2021" becomes 20210307. The text is always written
+                            ' as day/month/year.
+                            dovalue = Split(CDate(drRow.Item("OP_Billdate")).ToString("d/M/yyyy", System.Globalization.CultureInfo.InvariantCulture), "/")
                             Dim monthvalue As String = dovalue(0)
                             If monthvalue.Length < 2 Then
                                 monthvalue = "0" & monthvalue
