@@ -69,7 +69,8 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
             modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnSaveOpBalanceImport")
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
+            Return Nothing
         Finally
             conn.Close()
         End Try
@@ -104,6 +105,7 @@ Partial Public Class clsDataLayer
 
             Return DtSet.Tables(0)
         Catch ex As Exception
+            modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnGetForBRS")
             dtbl = Nothing
         Finally
             conn.Close()
@@ -209,6 +211,7 @@ Partial Public Class clsDataLayer
 
             Return DtSet.Tables(0)
         Catch ex As Exception
+            modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnGetBankAccounts")
             dtbl = Nothing
         Finally
             conn.Close()
@@ -916,8 +919,10 @@ Partial Public Class clsDataLayer
                       & "'" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID
             strSql = strSql & ",'" & DateAdd(DateInterval.Day, -1, dtStartDate).ToString("dd-MMM-yyyy") & "','" & Replace(strMemo, "'", "''") & "'"
 
-            Return SqlHelper.ExecuteScalar(conn, CommandType.Text, strSql)
+            Dim objBal As Object = SqlHelper.ExecuteScalar(conn, CommandType.Text, strSql)
+            Return If(objBal Is Nothing OrElse IsDBNull(objBal), 0, CDbl(objBal))
         Catch ex As Exception
+            modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnCalculateCurrentBalance")
             Return 0
         Finally
             conn.Close()
@@ -937,7 +942,7 @@ Partial Public Class clsDataLayer
         Finally
             conn.Close()
         End Try
-        Return ds.Tables(0)
+        Return If(ds Is Nothing, Nothing, ds.Tables(0))
     End Function
 
 
@@ -1048,6 +1053,7 @@ Partial Public Class clsDataLayer
 
 
         Catch ex As Exception
+            modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnGetMonthalyGrid")
             ds = Nothing
         Finally
             conn.Close()
