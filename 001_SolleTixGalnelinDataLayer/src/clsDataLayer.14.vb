@@ -484,7 +484,7 @@ Partial Public Class clsDataLayer
         Finally
             Me.conn.Close()
         End Try
-        Return dsDetail.Tables(0)
+        Return If(dsDetail Is Nothing, Nothing, dsDetail.Tables(0))
     End Function
     Public Property FinalAcsFYStart() As Decimal
         Get
