@@ -165,7 +165,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             ' strSql still holds the statement that failed, so the log shows it.
             FnLogDlError(ex, strSql, "clsDataLayer.fnEditAccount")
-            transaction.Rollback()
+            If transaction IsNot Nothing Then transaction.Rollback()
             Return False
         Finally
             ' The connection is closed on every path, so the next call reopens it through the
@@ -196,7 +196,7 @@ Partial Public Class clsDataLayer
             Return True
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteAccount")
-            transaction.Rollback()
+            If transaction IsNot Nothing Then transaction.Rollback()
             Return False
         Finally
             conn.Close()                                   ' close connection
