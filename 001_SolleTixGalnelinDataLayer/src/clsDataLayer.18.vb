@@ -655,7 +655,8 @@ Partial Public Class clsDataLayer
             Return CInt(ExecuteScalar(conn, CommandType.Text, strSql))
         Catch ex As Exception
             'error
-            Return "Error:- " & ex.ToString
+            FnLogDlError(ex, strSql, "clsDataLayer.fnGetOrderNoforGroupMaster")
+            Return 0
         Finally
             conn.Close()
         End Try
@@ -676,7 +677,8 @@ Partial Public Class clsDataLayer
             Return CInt(ExecuteScalar(conn, CommandType.Text, strSql))
         Catch ex As Exception
             'error
-            Return "Error:- " & ex.ToString
+            FnLogDlError(ex, strSql, "clsDataLayer.fnGetOrderNoforFAMaster")
+            Return 0
         Finally
             conn.Close()
         End Try
