@@ -33,9 +33,9 @@ Partial Public Class clsDataLayer
             End If
         Catch ex As Exception
             MsgBox(ex.Message)  'show the error meesage
-            ' A failure also returns False, after the message box. The caller cannot tell "no
-            ' account" from "query failed".
-            fnCheckAccountExistForThisGroup = False 'return as false 
+            ' A failure returns True, after the message box, so a caller guarding deletion
+            ' treats the group as still in use.
+            fnCheckAccountExistForThisGroup = True 'return as true 
         Finally
             ' Finally always closes the shared connection, even when the caller had it open before
             ' this call. Every method in this file does the same, so a caller must never expect
