@@ -886,7 +886,7 @@ Partial Public Class clsDataLayer
             End If
             Me.strNewDbName = strVal
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
