@@ -30,6 +30,15 @@ Partial Public Class clsDataLayer
         End Try
     End Function
 
+    Private Function fnSafeFileNamePart(ByVal value As String) As String
+        If value Is Nothing Then Return ""
+        For Each c As Char In System.IO.Path.GetInvalidFileNameChars()
+            value = value.Replace(c, "_"c)
+        Next
+        ' The file lands on the SQL Server's Windows disk, where the backslash also separates folders.
+        Return value.Replace("\"c, "_"c)
+    End Function
+
     'Delete Company
     Public Function fnDeleteCompany() As Boolean
         Try
@@ -46,7 +55,7 @@ Partial Public Class clsDataLayer
             strBackupDBName = strdbname
             ' With strName "X" and database "Y" this gives "B4Del_X_Y" followed by a 12-digit
             ' stamp; hh is the 12-hour clock.
-            backupName = "B4Del_" + strName + "_" + strdbname + Now.ToString("yyyyMMddhhmm")
+            backupName = "B4Del_" + fnSafeFileNamePart(strName) + "_" + strdbname + Now.ToString("yyyyMMddhhmm")
             ' No file extension is added to the backup file name.
             strfilepath = strBackupPath & "\" & backupName
 
@@ -104,10 +113,10 @@ Partial Public Class clsDataLayer
 
     Public Property PersonName() As String
         Get
-            Return strShortName
+            Return strPersonName
         End Get
         Set(ByVal Value As String)
-            strShortName = Value
+            strPersonName = Value
         End Set
     End Property
 
