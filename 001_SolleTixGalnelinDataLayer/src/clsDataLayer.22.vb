@@ -163,8 +163,9 @@ Partial Public Class clsDataLayer
             strsql = "EXEC brarevo.Usp_GetITBankAccounts " & intId
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strsql)
         Catch ex As Exception
-            ' The exception is discarded without logging, so callers see a failure the same way as
-            ' a company with no accounts.
+            ' The exception is logged, and callers still see a failure the same way as a company
+            ' with no accounts.
+            FnLogDlError(ex, strsql, "clsDataLayer.fnGetITBankAccounts")
             ds = Nothing
         Finally
             conn.Close()
