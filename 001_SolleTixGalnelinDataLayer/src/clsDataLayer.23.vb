@@ -27,7 +27,8 @@ Partial Public Class clsDataLayer
             SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSQL)
             Return (True)
         Catch ex As Exception
-            ' Any failure, including a failed open, returns False and the exception is dropped.
+            ' Any failure, including a failed open, is logged and returns False.
+            FnLogDlError(ex, strSQL, "clsDataLayer.fnSaveITBankAccount")
             Return (False)
         Finally
             conn.Close()
@@ -45,6 +46,7 @@ Partial Public Class clsDataLayer
             SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSQL)
             Return (True)
         Catch ex As Exception
+            FnLogDlError(ex, strSQL, "clsDataLayer.fnDeleteITBankAccount")
             Return (False)
         Finally
             conn.Close()
