@@ -150,7 +150,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, "Execute Usp_EditAccountDetailForMasterDetailsEdit / Usp_UpdateAccount_MasterFromMasterDtlEdit", "clsDataLayer.fnSaveDetailsForMasterDetailsEdit")
             fnSaveDetailsForMasterDetailsEdit = False
-            trMasterDetailsEdit.Rollback()
+            If trMasterDetailsEdit IsNot Nothing Then trMasterDetailsEdit.Rollback()
         Finally
             conn.Close()
         End Try
