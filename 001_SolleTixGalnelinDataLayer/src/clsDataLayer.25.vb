@@ -74,6 +74,7 @@ Partial Public Class clsDataLayer
             End If
             dsgetAllGroupsName = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
+            Return Nothing
         Finally
             conn.Close()
         End Try
@@ -353,7 +354,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             ' The error is logged with the procedure name, not the full call text.
             Call modDlErrorLog.FnLogDlError(ex, "Execute Usp_SaveEdit_AccountDtl", "clsDataLayer.fnSaveAccountDetails")
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             Return False
         Finally
             conn.Close()
@@ -396,7 +397,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             ' The log records the call text, which holds parameter names, not their values.
             Call modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteAccountDetails")
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             Return False
         Finally
             conn.Close()
@@ -591,11 +592,13 @@ Partial Public Class clsDataLayer
             If dtDelRow IsNot Nothing AndAlso dtDelRow.Rows.Count > 0 Then
                 For intRow = 0 To dtDelRow.Rows.Count - 1
                     blnResult = fnDeleteDateRange(dtDelRow.Rows(intRow))
+                    If Not blnResult Then Return False
                 Next
             End If
             ' Unchanged rows are skipped and leave blnResult as it was. If both tables are empty
             ' or Nothing, the method returns False.
             If dtDR IsNot Nothing AndAlso dtDR.Rows.Count > 0 Then
+                blnResult = True
                 For intRow = 0 To dtDR.Rows.Count - 1
                     If dtDR.Rows(intRow).RowState = DataRowState.Added Then
                         blnResult = fnAddDateRange(dtDR.Rows(intRow))
