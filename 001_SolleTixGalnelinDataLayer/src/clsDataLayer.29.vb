@@ -255,7 +255,7 @@ Partial Public Class clsDataLayer
                             Replace(drD("DcgLot").ToString(), "'", "''") & "', " & _
                             intLoggedCompanyID & ", " & _
                             intGrpCompanyId & ", '" & _
-                            Replace(strShh_TRHTransNo, "'", "''") & "',' " & _
+                            Replace(strShh_TRHTransNo, "'", "''") & "','" & _
                             Replace(CStr(drD("DcgAcHead")), "'", "''") & "'"
 
                     ' The numeric values go as parameters. Script name, lot and account head are
