@@ -439,7 +439,7 @@ Partial Public Class clsDataLayer
             ' strSql still holds the statement that failed, so the log shows which step broke.
             FnLogDlError(ex, strSql, "clsDataLayer.fnSaveChequebookdetails")
             fnSaveChequebookdetails = False
-            tnx.Rollback()
+            If tnx IsNot Nothing Then tnx.Rollback()
         Finally
             conn.Close()
         End Try
@@ -484,7 +484,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnEditchequebook")
             fnEditchequebook = False
-            tnx.Rollback()
+            If tnx IsNot Nothing Then tnx.Rollback()
         Finally
             conn.Close()
         End Try
@@ -514,7 +514,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnDeletecheques")
             fnDeletecheques = False
-            tnx.Rollback()
+            If tnx IsNot Nothing Then tnx.Rollback()
         Finally
             conn.Close()
         End Try
@@ -619,7 +619,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnRefreshUpdateStatus")
             fnRefreshUpdateStatus = False
-            tnx.Rollback()
+            If tnx IsNot Nothing Then tnx.Rollback()
         Finally
             conn.Close()
         End Try
