@@ -247,6 +247,7 @@ Partial Public Class clsDataLayer
                     ds = SqlHelper.ExecuteDataset(trans, CommandType.Text, _
                                                     "Usp_DeleteTrans '" & Replace(dr("DBH_transNo") & "", "'", "''") & "'," & intCompanyId)
                     StrMsg = ds.Tables(0).Rows(0).Item("ErrMsg").ToString
+                    If StrMsg <> "" Then Exit For
                     dr = Nothing
                 Next
 
@@ -265,7 +266,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteDecrease")
             fnDeleteDecrease = False
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
         Finally
             conn.Close()
         End Try
@@ -413,6 +414,8 @@ Partial Public Class clsDataLayer
             End If
         Catch ex As Exception
             Throw New Exception(ex.Message)
+        Finally
+            conn.Close()
         End Try
     End Function
     ''' <summary>
@@ -423,11 +426,13 @@ Partial Public Class clsDataLayer
     Public Function fnSaveMapingData(ByVal trans As SqlTransaction) As Boolean
         Dim ltrans As SqlTransaction
         Dim strSql As String
+        Dim blnOpened As Boolean = False
         Try
 
             If conn.State = 0 Then
                 Call fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
+                blnOpened = True
             End If
             If trans Is Nothing Then
                 ltrans = conn.BeginTransaction("ShHdrMapping")
@@ -436,6 +441,7 @@ Partial Public Class clsDataLayer
             End If
             ' No mapping table counts as success.
             If dtMapping Is Nothing Then
+                If trans Is Nothing Then ltrans.Commit()
                 Return True
             End If
 
@@ -466,8 +472,10 @@ Partial Public Class clsDataLayer
             FnLogDlError(ex, strSql, "clsDataLayer.fnSaveMapingData")
             ' Only a locally started transaction is rolled back here. A caller's transaction is
             ' left for the caller to undo.
-            If trans Is Nothing Then ltrans.Rollback()
+            If trans Is Nothing AndAlso ltrans IsNot Nothing Then ltrans.Rollback()
             Return False
+        Finally
+            If blnOpened Then conn.Close()
         End Try
     End Function
 
@@ -529,13 +537,17 @@ Partial Public Class clsDataLayer
                     dr = dt.Rows(i)
                     ds = SqlHelper.ExecuteDataset(trans, CommandType.Text, "Usp_DeleteTrans '" & Replace(dr("DBH_transNo") & "", "'", "''") & "'," & intCompanyId)
                     StrMsg = ds.Tables(0).Rows(0).Item("ErrMsg").ToString
+                    If StrMsg <> "" Then
+                        blnCanDelete = False
+                        Exit For
+                    End If
                     dr = Nothing
                 Next
             Else
                 StrMsg = "correspondng entries."
             End If
-            ' The outcome depends only on blnCanDelete. Each ErrMsg from Usp_DeleteTrans is stored
-            ' in StrMsg but does not decide between commit and rollback.
+            ' The outcome depends only on blnCanDelete. A non-empty ErrMsg from Usp_DeleteTrans is
+            ' stored in StrMsg and clears blnCanDelete, so the transaction is rolled back.
             If blnCanDelete = True Then
                 fnDeleteIncreaseDecrease = True
                 trans.Commit()
@@ -547,7 +559,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteIncreaseDecrease")
             fnDeleteIncreaseDecrease = False
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
         Finally
             conn.Close()
         End Try
