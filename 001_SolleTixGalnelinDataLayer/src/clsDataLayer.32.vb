@@ -74,6 +74,7 @@ Partial Public Class clsDataLayer
             cmd.Commit()
         Catch ex As Exception
             Call FnLogDlError(ex, strSql, "clsDataLayer.fnImportAccountMaster")
+            strMsg = "Import failed, no accounts were imported: " & ex.Message & "~"
             If cmd IsNot Nothing Then
                 cmd.Rollback()
             End If
@@ -99,7 +100,7 @@ Partial Public Class clsDataLayer
             New SqlParameter("@InterestDays", Convert.ToString(dr("InterestDays"))), _
             New SqlParameter("@DepRate", Convert.ToString(dr("DepRate"))), _
             New SqlParameter("@Type", CStr(dr("Type"))), _
-            New SqlParameter("@Remarks", CStr(dr("Remarks"))), _
+            New SqlParameter("@Remarks", Convert.ToString(dr("Remarks"))), _
             New SqlParameter("@Group", CStr(dr("Group"))), _
             New SqlParameter("@OpBal", Convert.ToString(dr("OpBal"))), _
             New SqlParameter("@Lock", Convert.ToString(dr("Lock"))), _
@@ -129,7 +130,7 @@ Partial Public Class clsDataLayer
                 Dim params() As SqlParameter = { _
                     New SqlParameter("@Name", CStr(drow("Name"))), _
                     New SqlParameter("@Belongs", drow("Belongs").ToString()), _
-                    New SqlParameter("@Remarks", CStr(drow("Remarks"))), _
+                    New SqlParameter("@Remarks", Convert.ToString(drow("Remarks"))), _
                     New SqlParameter("@DisplayOrder", Convert.ToString(drow("DisplayOrder"))), _
                     New SqlParameter("@Parent", drow("Parent").ToString()), _
                     New SqlParameter("@Schedule", IIf(drow("Schedule") = True, 1, 0)), _
