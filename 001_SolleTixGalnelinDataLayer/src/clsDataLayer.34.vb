@@ -268,7 +268,10 @@ Partial Public Class clsDataLayer
             If conn.State = ConnectionState.Open Then conn.Close()
 
             ' Switches back from sa to the saved user login before the setup script runs.
-            conn.ConnectionString = Replace(conn.ConnectionString, "sa", strUser) & " password=" & DbPassword
+            Dim csb As New SqlConnectionStringBuilder(conn.ConnectionString)
+            csb.UserID = strUser
+            csb.Password = DbPassword
+            conn.ConnectionString = csb.ConnectionString
             If conn.State = ConnectionState.Closed Then conn.Open()
 
             strScriptPath = CStr(mycnfg.GetValue("scriptPath", GetType(System.String)))
@@ -276,7 +279,9 @@ Partial Public Class clsDataLayer
             Dim strData As Object
             ' Every "GO" plus line break becomes a fixed marker so the split below happens only at
             ' batch separators that end a line.
-            strData = Replace(FileInfo.OpenText().ReadToEnd(), "GO" & vbCrLf, vbCrLf & " GO " & vbCrLf)
+            Using reader As StreamReader = FileInfo.OpenText()
+                strData = Replace(reader.ReadToEnd(), "GO" & vbCrLf, vbCrLf & " GO " & vbCrLf)
+            End Using
             strData = Split(strData, vbCrLf & " GO " & vbCrLf)
 
             ' The loop stops one short of the last piece, so text after the final GO is never run
@@ -496,7 +501,9 @@ Partial Public Class clsDataLayer
 
             Dim FileInfo As New FileInfo(scriptpath)
             Dim strData As Object
-            strData = Split(FileInfo.OpenText().ReadToEnd(), "GO")
+            Using reader As StreamReader = FileInfo.OpenText()
+                strData = Split(reader.ReadToEnd(), "GO")
+            End Using
             For i As Integer = 0 To UBound(strData) - 1
                 strSql = CStr(strData(i))
                 SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
