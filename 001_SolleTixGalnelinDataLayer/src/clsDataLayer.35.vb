@@ -7,6 +7,7 @@ Partial Public Class clsDataLayer
         Dim dtApat As New DataTable
         Dim dsApat As New DataSet
 
+        Dim strSQlString As String = ""
         Try
 
 
@@ -15,11 +16,11 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
 
-            Dim strSQlString As String
             strSQlString = "usp_GetInvestmentRepForAppOpening " & "'" & Replace(strCriteria, "'", "''") & "'"
 
             dtApat = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQlString).Tables(0)
         Catch ex As Exception
+            FnLogDlError(ex, strSQlString, "clsDataLayer.fnAppRep")
             dtApat = Nothing
         Finally
             conn.Close()
@@ -29,6 +30,7 @@ Partial Public Class clsDataLayer
     Public Function fnMergeRepForDaybook() As DataTable
         Dim dtApat As New DataTable
         Dim dsApat As New DataSet
+        Dim strSQlString As String = ""
         Try
 
 
@@ -37,7 +39,6 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
 
-            Dim strSQlString As String
             If blnsummary = True Then
                 strSQlString = "Usp_GetDayAppSummaryReport '" & Replace(strCriteria, "'", "''") & "'"
             Else
@@ -47,6 +48,7 @@ Partial Public Class clsDataLayer
 
             dtApat = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQlString).Tables(0)
         Catch ex As Exception
+            FnLogDlError(ex, strSQlString, "clsDataLayer.fnMergeRepForDaybook")
             dtApat = Nothing
         Finally
             conn.Close()
@@ -83,6 +85,7 @@ Partial Public Class clsDataLayer
     Public Function fnRefundReport() As DataTable
         Dim dtApat As New DataTable
         Dim dsApat As New DataSet
+        Dim strSQlString As String = ""
         Try
 
 
@@ -91,7 +94,6 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
 
-            Dim strSQlString As String
             If blnsummary = True Then
                 strSQlString = "Usp_GetRefundSummaryReport '" & Replace(strCriteria, "'", "''") & "'"
             Else
@@ -101,6 +103,7 @@ Partial Public Class clsDataLayer
 
             dtApat = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQlString).Tables(0)
         Catch ex As Exception
+            FnLogDlError(ex, strSQlString, "clsDataLayer.fnRefundReport")
             dtApat = Nothing
         Finally
             conn.Close()
