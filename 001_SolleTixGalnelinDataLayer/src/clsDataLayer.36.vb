@@ -317,7 +317,7 @@ Partial Public Class clsDataLayer
                 drl = Nothing
                 ' Negative amounts are posted as positive. For example, -250 goes out as 250, and
                 ' the Cr or Dr type below carries the direction instead of the sign.
-                If dblAmount < 1 Then
+                If dblAmount < 0 Then
                     dblAmount = -dblAmount
                 End If
                 Dim strTrnNo As String = strTransNo
@@ -338,9 +338,10 @@ Partial Public Class clsDataLayer
                 mstrSql = mstrSql & ",'" & Replace(strServiceParty, "'", "''") & "'"
 
                 dsTemp = SqlHelper.ExecuteDataset(trnSave, CommandType.Text, mstrSql)
-                ' StrMsg is overwritten on every row, so after the loop it holds the ErrMsg of the
-                ' last header saved.
+                ' StrMsg is set on every row, and the loop stops at the first header that returns
+                ' an ErrMsg, so after the loop it holds that error or the last header's empty one.
                 StrMsg = dsTemp.Tables(0).Rows(0).Item("ErrMsg").ToString
+                If StrMsg <> "" Then Exit For
                 intTrhID = CInt(dsTemp.Tables(0).Rows(0).Item("Result"))
                 strTransNo = CStr(IIf(IsDBNull(dsTemp.Tables(0).Rows(0).Item("Number")), "", dsTemp.Tables(0).Rows(0).Item("Number")))
                 ' If Number comes back DBNull, strTransNo stays empty and this row gets no detail
@@ -362,7 +363,7 @@ Partial Public Class clsDataLayer
                         ' The detail line carries the net interest, not the gross figure used for
                         ' the header amount.
                         dblAmount = CDbl(dtInterestAC.Rows(i)("Net Interest"))
-                        If dblAmount < 1 Then
+                        If dblAmount < 0 Then
                             dblAmount = -dblAmount
                         End If
                         mstrSql = "Usp_SavePaymentDtl  '" & Replace(strTransNo, "'", "''") & "', '" & CrType & "', "
@@ -382,7 +383,7 @@ Partial Public Class clsDataLayer
                         strACName = strInterestAc
                         dblAmount = drtds("TDS Amount")
                         drtds = Nothing
-                        If dblAmount < 1 Then
+                        If dblAmount < 0 Then
                             dblAmount = -dblAmount
                         End If
 
@@ -406,7 +407,7 @@ Partial Public Class clsDataLayer
                         strAC = ""
                         dblAmount = 0
                         dblAmount = CDbl(dtInterestAC.Rows(i)("Net Interest"))
-                        If dblAmount < 1 Then
+                        If dblAmount < 0 Then
                             dblAmount = -dblAmount
                         End If
                         ' Same layout as the Cr branch, but typed Dr. The trailing positional
@@ -425,7 +426,7 @@ Partial Public Class clsDataLayer
                         strACName = strInterestAc
                         dblAmount = drtds("TDS Amount")
                         drtds = Nothing
-                        If dblAmount < 1 Then
+                        If dblAmount < 0 Then
                             dblAmount = -dblAmount
                         End If
                         If dblAmount <> 0 Then
@@ -456,14 +457,14 @@ Partial Public Class clsDataLayer
             ' The SQL text being run when the error came is logged with the exception, which
             ' points to the row and step that failed.
             FnLogDlError(ex, mstrSql, "clsDataLayer.fnSaveTransforIntCalc")
-            trnSave.Rollback()
+            If trnSave IsNot Nothing Then trnSave.Rollback()
             fnSaveTransforIntCalc = False
         Finally
             conn.Close()
         End Try
         ' Runs after Finally, so the connection is already closed when the transaction object is
         ' released.
-        trnSave.Dispose()
+        If trnSave IsNot Nothing Then trnSave.Dispose()
     End Function
 #End Region
 
