@@ -108,8 +108,9 @@ Partial Public Class clsDataLayer
             dtTemp = ExecuteDataset(conn, CommandType.Text, strSQL).Tables(0)
             Return dtTemp
         Catch ex As Exception
-            ' Any error returns Nothing without logging, so callers must check for Nothing before
+            ' Any error is logged and returns Nothing, so callers must check for Nothing before
             ' using the table.
+            FnLogDlError(ex, strSQL, "clsDataLayer.fnShowCapGainSummaryReport")
             Return Nothing
         Finally
             conn.Close()
@@ -223,6 +224,7 @@ Partial Public Class clsDataLayer
 
             Return ExecuteDataset(conn, CommandType.Text, strSQL)
         Catch ex As Exception
+            FnLogDlError(ex, strSQL, "clsDataLayer.fnGetReportSourceForSummaryLedger")
             Return Nothing
         Finally
             conn.Close()
