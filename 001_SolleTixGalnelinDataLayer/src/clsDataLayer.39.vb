@@ -132,6 +132,7 @@ Partial Public Class clsDataLayer
             Return ds
 
         Catch ex As Exception
+            FnLogDlError(ex, strSQL, "clsDataLayer.fnGetReportSourceForLedger")
             ds = Nothing
         Finally
             conn.Close()
