@@ -31,11 +31,13 @@ Partial Public Class clsDataLayer
         Dim cmdmarketrate As New SqlClient.SqlCommand
         Dim strsqlCmd As String
         Dim strMarketRate As String = ""
+        Dim trnMarketRate As SqlTransaction = Nothing
         Try
             If conn.State = 0 Then
                 Call fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
+            trnMarketRate = conn.BeginTransaction()
             With dtMarketRateDetails
                 For intRows As Integer = 0 To dtMarketRateDetails.Rows.Count - 1
                     If Not IsDBNull(dtMarketRateDetails.Rows(intRows).Item("BSE Code")) Then
@@ -49,15 +51,20 @@ Partial Public Class clsDataLayer
                     With .Rows(intRows)
                         If .Item("Mrd_Rate") > 0 Then
                             strsqlCmd = "Usp_UpdateMarketRateForScript  " & Format(dtpratedate, "yyyyMMdd") & ", '" & Replace(.Item("Mrd_ScriptName"), "'", "''") & "', " & .Item("Mrd_Rate") & ",'" & Replace(strBSECode, "'", "''") & "', " & .Item("SMrdId") & "  "
-                            SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strsqlCmd)
+                            SqlHelper.ExecuteNonQuery(trnMarketRate, CommandType.Text, strsqlCmd)
                         End If
                         strsqlCmd = "Usp_UpdateBSECodeFromMarketRate  '" & Replace(strBSECode, "'", "''") & "', " & .Item("SMrdId") & "  "
-                        SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strsqlCmd)
+                        SqlHelper.ExecuteNonQuery(trnMarketRate, CommandType.Text, strsqlCmd)
                     End With
 
                 Next
             End With
+            trnMarketRate.Commit()
         Catch ex As Exception
+            FnLogDlError(ex, strsqlCmd, "clsDataLayer.fnUpdateMarketRate")
+            If trnMarketRate IsNot Nothing Then
+                Try : trnMarketRate.Rollback() : Catch : End Try
+            End If
             strMarketRate = "Failed"
         Finally
             conn.Close()
