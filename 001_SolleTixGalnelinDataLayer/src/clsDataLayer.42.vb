@@ -1,6 +1,7 @@
 Imports System.Data.Sql
 Imports System.Data.SqlClient
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports System.Configuration
 Imports libDAAB
 
@@ -262,6 +263,7 @@ Partial Public Class clsDataLayer
             Dim myFile As New FileInfo(scriptpath)
             Dim reader As StreamReader = myFile.OpenText()
             Dim text As String = reader.ReadToEnd()
+            reader.Close()
             ' Splitting on a line that holds only GO turns the script into batches. The loop stops
             ' one short of the last piece, so only text before the final GO line runs. For
             ' example, "A\r\nGO\r\nB\r\nGO\r\n" splits into A, B and "", and runs A and B.
@@ -323,10 +325,12 @@ Partial Public Class clsDataLayer
             strSql = "Drop Database " & NewDatabaseName & vbCrLf
             SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
             conn.Close()
-            ' Only reached on success. If an error occurs after the switch, strdbname stays
-            ' "master".
+            ' Only reached on success. On an error after the switch, the Catch puts the saved
+            ' name back.
             strdbname = dbName
         Catch ex As Exception
+            FnLogDlError(ex, strSql, "clsDataLayer.fnDropmodelDataBaseForUpdate")
+            If dbName IsNot Nothing Then strdbname = dbName
             fnDropmodelDataBaseForUpdate = False
         Finally
             conn.Close()
@@ -343,23 +347,26 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            strSql = Replace(strSql, " GO", vbCrLf & " GO " & vbCrLf)
+            strSql = Regex.Replace(strSql, " GO\b", vbCrLf & " GO " & vbCrLf)
             Dim scrt As Object = vbNullString
             Dim i As Integer
-            ' Splits on every "GO", and the loop skips the last piece. For example, "A GO B GO"
-            ' runs A and B; anything after the final GO is not run.
-            scrt = Split(strSql, "GO")
-            For i = 0 To UBound(scrt) - 1
+            Dim blnAllRun As Boolean = True
+            ' Splits on every standalone "GO" word and runs each non-blank piece. For example,
+            ' "A GO B GO C" runs A, B and C.
+            scrt = Regex.Split(strSql, "\bGO\b")
+            For i = 0 To UBound(scrt)
                 strSql = scrt(i)
+                If strSql.Trim = "" Then Continue For
                 Try
 
-                    ' A failing batch is ignored and the next one still runs. The method returns
-                    ' True once the connection opened, whatever the batches did.
+                    ' A failing batch does not stop the next one, but the method then returns
+                    ' False.
                     SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
                 Catch ex As Exception
+                    blnAllRun = False
                 End Try
             Next
-            Return True
+            Return blnAllRun
         Catch ex As Exception
             Return False
         Finally
@@ -371,10 +378,11 @@ Partial Public Class clsDataLayer
         Try
             If ConnSaveConfig.State = ConnectionState.Closed Then ConnSaveConfig.Open()
             ' Only checks that the login can open the connection and run a query; any error is
-            ' swallowed.
+            ' passed to the caller.
             strQry = "sp_helptext sp_help "
             SqlHelper.ExecuteNonQuery(ConnSaveConfig, CommandType.Text, strQry)
         Catch ex As Exception
+            Throw
 
         Finally
             ConnSaveConfig.Close()
