@@ -73,6 +73,11 @@ Partial Public Class clsDataLayer
                         strSql = "Execute UsP_GetdataforGenerateJV " & intCompanyId & ",@EntryNo"
                         dtpayrct = libDAAB.SqlHelper.ExecuteDataset(tn, CommandType.Text, strSql, fnTextParam("@EntryNo", CStr(drows("Entry No")))).Tables(0)
 
+                        strbankname = ""
+                        strPlace = ""
+                        strChequeNo = ""
+                        blnMemo = False
+                        blnACPayeeOnly = False
                         If Not dtpayrct Is Nothing Then
                             If dtpayrct.Rows.Count >= 1 Then
                                 If IsDBNull(dtpayrct.Rows(0)("bank")) = False Then
@@ -207,17 +212,18 @@ Partial Public Class clsDataLayer
     '''</summary>
 
     Public Function fnGetAccountForPayentry() As DataTable
+        Dim strSq As String = Nothing
         Try
             If conn.State = ConnectionState.Closed Then
                 fnAttachConnection(clsDataLayer.DataBaseType.User, False)
                 conn.Open()
             End If
-            Dim strSq As String
             Dim ds As DataSet
             strSq = "Usp_GetAccountNameForImportPayEntry " & intLoggedCompanyID & ""
             ds = libDAAB.SqlHelper.ExecuteDataset(conn, System.Data.CommandType.Text, strSq)
             fnGetAccountForPayentry = ds.Tables(0)
         Catch ex As Exception
+            modDlErrorLog.FnLogDlError(ex, strSq, "clsDataLayer.fnGetAccountForPayentry")
             fnGetAccountForPayentry = Nothing
         Finally
             conn.Close()
@@ -242,6 +248,7 @@ Partial Public Class clsDataLayer
             strSql = "Execute usp_GetClientandPlaceList "
             fnClientandPlacelist = libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
+            modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnClientandPlacelist")
             fnClientandPlacelist = Nothing
         Finally
             conn.Close()
@@ -256,6 +263,7 @@ Partial Public Class clsDataLayer
             strSql = "Execute Usp_GetReportsourceForTrvExp " & Format(dtpSdate, "yyyyMMdd") & "," & Format(dtpEDate, "yyyyMMdd") & "," & Format(dtplogindate, "yyyyMMdd") & ",'" & Replace(strCriteria, "'", "''") & "'"
             Return libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
         Catch ex As Exception
+            modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnGetReportSourceTrvExp")
             fnGetReportSourceTrvExp = Nothing
         Finally
             conn.Close()
@@ -314,6 +322,7 @@ Partial Public Class clsDataLayer
             fnGetDataSourceForAcwithGroupandCostCenter = libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
 
         Catch ex As Exception
+            modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnGetDataSourceForAcwithGroupandCostCenter")
             fnGetDataSourceForAcwithGroupandCostCenter = Nothing
         Finally
             conn.Close()
