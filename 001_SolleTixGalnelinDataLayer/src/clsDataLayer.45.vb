@@ -382,11 +382,11 @@ Partial Public Class clsDataLayer
                         Try
                             Dim sbInsert As String = .Rows(intRowCtr).Item("Name")
                             If sbInsert.Contains("Script_Master") Then
-                                ' This company branch uses the maximum ID as returned, without
-                                ' adding 1. It also splits on "values" without a leading
+                                ' This company branch uses the next free ID, the maximum plus
+                                ' 1. It also splits on "values" without a leading
                                 ' space, so the piece replaced is "(17", not " (17".
                                 strSql = "Execute Usp_GetMaxScriptID "
-                                strMstScriptId = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0).Rows(0).Item(0)
+                                strMstScriptId = Convert.ToString(CType(SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0).Rows(0).Item(0), Integer) + 1)
                                 Dim strArr As String = Split(sbInsert, "values", , vbBinaryCompare)(1)
                                 Dim strArr1 As String = strArr.Split(",")(0)
                                 strMstScriptId = "(" & strMstScriptId
@@ -530,6 +530,7 @@ Partial Public Class clsDataLayer
             conn.Open()
         End If
         Dim connection As New SqlConnection(conn.ConnectionString)
+        Dim blnRenamedToCopy As Boolean = False
         Try
             Dim appSettings As New AppSettingsReader()
 
@@ -545,6 +546,7 @@ Partial Public Class clsDataLayer
             strSql = " ALTER DATABASE [" & Replace(strNewDbName, "]", "]]") & "] SET SINGLE_USER with ROLLBACK IMMEDIATE  " & vbCrLf
             strSql = strSql & " exec Sp_ReNameDb '" & Replace(strNewDbName, "'", "''") & "','Copy'"
             SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
+            blnRenamedToCopy = True
 
             strSql = " ALTER DATABASE Copy SET multi_USER  " & vbCrLf
             SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
@@ -552,6 +554,7 @@ Partial Public Class clsDataLayer
             ' A new connection object is attached before the transaction starts, and the
             ' transaction is bound to this connection. Because the object is new, the Closed
             ' check below always passes.
+            conn.Close()
             conn = New SqlConnection
             If conn.State = ConnectionState.Closed Then
                 fnAttachConnection(DataBaseType.User, True)
@@ -589,6 +592,7 @@ Partial Public Class clsDataLayer
             strSql = " ALTER DATABASE Copy SET SINGLE_USER " & vbCrLf
             strSql = strSql & " exec Sp_ReNameDb 'Copy','" & Replace(strNewDbName, "'", "''") & "'"
             SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
+            blnRenamedToCopy = False
 
 
             ' The name is bracket-quoted with "]" doubled, so a database name containing "]"
@@ -606,6 +610,20 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
             blnResult = False
+            StrMsg = ex.Message
+            If blnRenamedToCopy Then
+                Try
+                    conn.Close()
+                    fnAttachConnection(DataBaseType.User, True)
+                    conn.Open()
+                    strSql = " ALTER DATABASE Copy SET SINGLE_USER " & vbCrLf
+                    strSql = strSql & " exec Sp_ReNameDb 'Copy','" & Replace(strNewDbName, "'", "''") & "'"
+                    SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
+                    strSql = " ALTER DATABASE [" & Replace(strNewDbName, "]", "]]") & "] SET multi_USER  " & vbCrLf
+                    SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
+                Catch
+                End Try
+            End If
         Finally
             conn.Close()
         End Try
