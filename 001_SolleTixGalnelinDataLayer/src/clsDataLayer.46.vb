@@ -95,7 +95,7 @@ Partial Public Class clsDataLayer
             tran.Commit()
         Catch e As Exception
             modDlErrorLog.FnLogDlError(e, strSql, "clsDataLayer.fnTranceFerOS")
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             conn.Close()
             dt = Nothing
         Finally
@@ -230,12 +230,14 @@ Partial Public Class clsDataLayer
                 ' Best-effort; original exception is more important to the user.
             End Try
             blnCopyRenamed = False
+            conn.Close()
             Throw
         End Try
 
 
         Dim conTemp1 As SqlClient.SqlConnection
         ' A fresh, unopened object, so the State check below always attaches anew.
+        conn.Close()
         conn = New SqlClient.SqlConnection
 
         Try
@@ -327,9 +329,10 @@ Partial Public Class clsDataLayer
                     strSql = " ALTER DATABASE [" & Replace(strNewDbName, "]", "]]") & "] SET multi_USER  "
                     prcExecuteDbRenameDdl(strSql)
                 Catch ex As Exception
-                    ' A failed restore is only logged. The database can then stay named Copy, and
+                    ' A failed restore is logged and the method returns False. The database can then stay named Copy, and
                     ' the next transfer will fail at its own rename.
                     fnLogDlError(ex, strSql, "clsDataLayer.fnTransferBalanceforAccandBRS - restore db name")
+                    returnValue = False
                 End Try
             End If
         End Try
