@@ -280,6 +280,7 @@ Partial Public Class clsDataLayer
                             ' Reset per sale line, so each gain account gets at most one day-book
                             ' entry per line.
                             strOrgLotHead = ""
+                            Dim lstPostedHeads As New System.Collections.Generic.List(Of String)
                             For i2 = 0 To dtShh_GainLoss.DefaultView.ToTable.Rows.Count - 1
                                 drGainLossTrans = dtShh_GainLoss.DefaultView.ToTable.Rows(i2)
 
@@ -308,7 +309,7 @@ Partial Public Class clsDataLayer
                                     strSQL = "Execute Usp_InsertDaybook_CapGain '" & Replace(drGainLossTrans("Script"), "'", "''") & "', " & dblSaleQty & ", " _
                                         & "'" & Format(drGainLossTrans("Deal Date"), "yyyyMMdd") & "', " _
                                         & "'" & Format(dtTransDate, "yyyyMMdd") & "', " & drGainLossTrans("Rate") & ", " & dblRate & ", " & dblOrgSaleAmt & ", " _
-                                        & dblOrgSaleRate & ", " & GainLoss & ", '" & Replace(drGainLossTrans("TransNo"), "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", '" & Replace(strDTransNo, "'", "''") & "',' " & strGainAccount & "'"
+                                        & dblOrgSaleRate & ", " & GainLoss & ", '" & Replace(drGainLossTrans("TransNo"), "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", '" & Replace(strDTransNo, "'", "''") & "','" & strGainAccount & "'"
 
 
 
@@ -317,22 +318,21 @@ Partial Public Class clsDataLayer
                                     Dim strHeadList As String = ""
 
 
-                                    ' strOrgLotHead is a plain concatenation of the accounts
-                                    ' already posted for this line, so this check is a substring
-                                    ' test.
-                                    If Not strOrgLotHead.Contains(strGainAccount) Then
+                                    ' lstPostedHeads holds the accounts already posted for this
+                                    ' line, so this check matches whole account names.
+                                    If Not lstPostedHeads.Contains(strGainAccount) Then
 
                                         ' netGainLoss totals Gain/Loss over all of this script's
                                         ' filtered rows for the account. Compute returns DBNull
                                         ' when none match, which is taken as 0.
                                         Dim dtGainLoss As DataTable = dtShh_GainLoss.DefaultView.ToTable
                                         'Because paid Ammount will be nagative so it will not reduce to amount to total
-                                        Dim netGainLoss As Double = IIf(IsDBNull(dtGainLoss.Compute("sum([Gain/Loss])", "Account='" & Replace(strGainAccount, "'", "''") & "'")), 0, dtGainLoss.Compute("sum([Gain/Loss])", "Account='" & Replace(strGainAccount, "'", "''") & "'"))
+                                        Dim netGainLoss As Double = IIf(IsDBNull(dtGainLoss.Compute("sum([Gain/Loss])", "Account='" & strGainAccount & "'")), 0, dtGainLoss.Compute("sum([Gain/Loss])", "Account='" & strGainAccount & "'"))
 
                                         dtGainLoss.DefaultView.RowFilter = "Account='" & strGainAccount & "'"
 
-                                        For j As Integer = 0 To dtGainLoss.Rows.Count - 1
-                                            With dtGainLoss.Rows(j)
+                                        For j As Integer = 0 To dtGainLoss.DefaultView.Count - 1
+                                            With dtGainLoss.DefaultView(j)
 
                                                 strHeadList = strHeadList + .Item("Script")
                                                 strHeadList += " Qty: " & Math.Round(.Item("sales No.(s)"), 2)
@@ -382,7 +382,7 @@ Partial Public Class clsDataLayer
                                         ' A net gain is posted as C, and a net loss or zero as D.
                                         ' For example, -300 goes as 300 on the D side.
                                         strSQL = "Usp_SavePaymentDtl  '" & Replace(strDaybookID, "'", "''") & "', '" & IIf(netGainLoss > 0, "C", "D") & "',"
-                                        strSQL = strSQL & Abs(netGainLoss) & ",'" & Replace(strGainAccount, "'", "''") & "','" & strAccount & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId
+                                        strSQL = strSQL & Abs(netGainLoss) & ",'" & strGainAccount & "','" & strAccount & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId
 
                                         strSQL = strSQL & ", 0,0,0,0,'','', "
                                         strSQL = strSQL & "Null"
@@ -392,6 +392,7 @@ Partial Public Class clsDataLayer
                                     ' Appended for every row with a sold quantity, whether or not
                                     ' a day-book entry was just written.
                                     strOrgLotHead = strOrgLotHead + strGainAccount
+                                    lstPostedHeads.Add(strGainAccount)
                                 End If
                             Next
                         End If
@@ -1014,7 +1015,9 @@ Partial Public Class clsDataLayer
 
             End If
         Catch ex As Exception
-            sqlTrans.Rollback()
+            If sqlTrans IsNot Nothing AndAlso sqlTrans.Connection IsNot Nothing Then
+                sqlTrans.Rollback()
+            End If
             blSave = False
             StrMsg = "Save failed: " + ex.Message
             If ex.InnerException IsNot Nothing Then
@@ -1036,7 +1039,9 @@ Partial Public Class clsDataLayer
         End Try
         ' Reached only when no Exit Function ran. Those paths return False, since fnSaveSharebill
         ' is assigned only on the next line.
-        sqlTrans.Dispose()
+        If sqlTrans IsNot Nothing Then
+            sqlTrans.Dispose()
+        End If
         fnSaveSharebill = blSave
 
     End Function
