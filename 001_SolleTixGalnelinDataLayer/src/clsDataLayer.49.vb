@@ -21,6 +21,7 @@ Partial Public Class clsDataLayer
 
         Dim strScript As String
         Dim selcode As String
+        Dim blnRowFailed As Boolean = False
 
         Try
 
@@ -78,6 +79,7 @@ Partial Public Class clsDataLayer
                                     SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
 
                                 Catch ex As Exception
+                                    blnRowFailed = True
                                 End Try
                             End If
                         End If
@@ -107,6 +109,7 @@ Partial Public Class clsDataLayer
                                 SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
 
                             Catch ex As Exception
+                                blnRowFailed = True
                             End Try
                         End If
                     Else
@@ -128,6 +131,7 @@ Partial Public Class clsDataLayer
                             strSql = "Execute Usp_SaveScriptForMapping '" & Replace(selcode, "'", "''") & "','" & Replace(strScript, "'", "''") & "','" & Replace(strBroker, "'", "''") & "'"
                             SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
                         Catch ex As Exception
+                            blnRowFailed = True
                         End Try
 
                     End If
@@ -201,6 +205,7 @@ Partial Public Class clsDataLayer
 
 
                             Catch ex As Exception
+                                blnRowFailed = True
                             End Try
                         End If
                     Else
@@ -295,6 +300,7 @@ Partial Public Class clsDataLayer
                                 strSql = "Execute Usp_SaveScriptForMapping '" & Replace(selcode, "'", "''") & "','" & Replace(strScript, "'", "''") & "','" & Replace(strBroker, "'", "''") & "'"
                                 SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
                             Catch ex As Exception
+                                blnRowFailed = True
                             End Try
 
                         End If
@@ -305,9 +311,9 @@ Partial Public Class clsDataLayer
 
             End If
 
-            ' True only means the loop finished. Each stored procedure call swallows its own
-            ' exception, so rows that failed are not reported.
-            Return True
+            ' True means the loop finished. A failed mapping call lets the loop carry on but
+            ' makes the function return False; the other calls swallow their own exception.
+            Return Not blnRowFailed
 
         Catch ex As Exception
             ' Return 0 converts to False. blnResult is only cleared when the outer block fails,
