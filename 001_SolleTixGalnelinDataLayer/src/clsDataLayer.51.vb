@@ -57,23 +57,23 @@ Partial Public Class clsDataLayer
                         End If
                         ' Dates go as yyyyMMdd, which SQL Server reads the same under any language
                         ' or date-format setting.
-                        strSql = "Execute Usp_InsertDaybook_CapGain '" & Replace(dr.Item("Script"), "'", "''") & "', " & dblSalesQty & ", '" & Format(dr.Item("Deal Date"), "yyyyMMdd") & "', '" & Format(dtTransDate, "yyyyMMdd") & "', " & dr.Item("Rate") & ", " & dblRate & ", " & dblSaleAmt & ", " & dblSaleRate & ", " & dblGain & ", '" & Replace(dr.Item("TransNo").ToString, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", '" & Replace(strScriptName, "'", "''") & "',' " & strServiceParty & "'"
+                        strSql = "Execute Usp_InsertDaybook_CapGain '" & Replace(dr.Item("Script"), "'", "''") & "', " & dblSalesQty & ", '" & Format(dr.Item("Deal Date"), "yyyyMMdd") & "', '" & Format(dtTransDate, "yyyyMMdd") & "', " & dr.Item("Rate") & ", " & dblRate & ", " & dblSaleAmt & ", " & dblSaleRate & ", " & dblGain & ", '" & Replace(dr.Item("TransNo").ToString, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", '" & Replace(strScriptName, "'", "''") & "','" & strServiceParty & "'"
                         libDAAB.SqlHelper.ExecuteNonQuery(transSave, CommandType.Text, strSql)
 
                         Dim strPrvScript As String = ""
-                        ' strOrgLotHead is the concatenation of accounts already handled, so the
-                        ' header and payment are written once per account even when it holds
-                        ' several lots.
-                        If strOrgLotHead.Contains(strServiceParty) = False Then
+                        ' strOrgLotHead is the concatenation of accounts already handled, each
+                        ' between tabs, so the header and payment are written once per account
+                        ' even when it holds several lots.
+                        If strOrgLotHead.Contains(vbTab & strServiceParty & vbTab) = False Then
                             Dim dtAcJrnl As DataTable = dtShh_GainLoss.DefaultView.ToTable
                             ' Compute returns DBNull when no row matches, so that case counts as
                             ' 0. The sum covers every filtered lot of this account, not just the
                             ' current row.
                             Dim dblGainLoss As Double = IIf(IsDBNull(dtAcJrnl.Compute("sum([Gain/Loss])", "Account='" & strServiceParty & "'")), 0, dtAcJrnl.Compute("sum([Gain/Loss])", "Account='" & strServiceParty & "'"))
-                            ' Iterating dtAcJrnl.Rows does not apply this view filter, so the
-                            ' narrative below is built from every row in the table.
+                            ' Iterating the default view applies this filter, so the narrative
+                            ' below is built only from this account's rows.
                             dtAcJrnl.DefaultView.RowFilter = "Account='" & strServiceParty & "'"
-                            For Each drow As DataRow In dtAcJrnl.Rows
+                            For Each drow As DataRowView In dtAcJrnl.DefaultView
                                 strPrvScript += drow("Script")
                                 strPrvScript += " Qty: " & Math.Round(drow("sales No.(s)"), 2)
                                 strPrvScript += " Pur Rate: " & Math.Round(drow("Rate"), 2)
@@ -118,10 +118,11 @@ Partial Public Class clsDataLayer
                             libDAAB.SqlHelper.ExecuteNonQuery(transSave, CommandType.Text, strSql)
 
                         End If
-                        strOrgLotHead = strOrgLotHead + strServiceParty
+                        strOrgLotHead = strOrgLotHead + vbTab + strServiceParty + vbTab
                     Next
                 End If
             End With
+            Return True
         Catch ex As Exception
             Throw ex
         End Try
