@@ -378,6 +378,8 @@ Partial Public Class clsDataLayer
             If pbstrCompany <> "PROF" Or pbstrCompany = "PROF" Then
                 ' Item lines are deleted for every document, but they are only inserted again for
                 ' documents 11 and 18. Any other document ends up with no item lines.
+                strSql = "Execute Usp_DeleteDayBook_ItemDtl '" & Replace(strHdrTransNo, "'", "''") & "'," & intLoggedCompanyID
+                SqlHelper.ExecuteNonQuery(trInvoice, CommandType.Text, strSql)
                 strSql = "Execute Usp_DeleteDayBook_ItemDtl '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID
 
                 SqlHelper.ExecuteNonQuery(trInvoice, CommandType.Text, strSql)
@@ -481,7 +483,7 @@ Partial Public Class clsDataLayer
             Dim strOSParty As String = "Usp_AgUpdatebalanceofSingleAC '" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID
             SqlHelper.ExecuteNonQuery(trInvoice, CommandType.Text, strOSParty)
 
-            If blnCashRecd = True Then
+            If blnCashRecd = True And StrMsg = "" Then
                 ' This overwrites the shared strNarration after the header is already saved, so
                 ' the header keeps the caller's narration but the field holds this text
                 ' afterwards.
