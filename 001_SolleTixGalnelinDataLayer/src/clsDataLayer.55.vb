@@ -392,12 +392,12 @@ Partial Public Class clsDataLayer
                 strSQLQuery = strSQLQuery & "," & intGrpCompanyId & ",'" & Replace(strTransNo, "'", "''") & "',1"
 
                 objDataset = SqlHelper.ExecuteDataset(mTrans, CommandType.Text, strSQLQuery)
-                StrMsg = objDataset.Tables(0).Rows(0).Item("ErrMsg").ToString
-                intTrhID = objDataset.Tables(0).Rows(0).Item("Result")
+                Dim strCashMsg As String = objDataset.Tables(0).Rows(0).Item("ErrMsg").ToString
+                Dim intCashTrhID As Integer = objDataset.Tables(0).Rows(0).Item("Result")
                 strCashTransNo = IIf(IsDBNull(objDataset.Tables(0).Rows(0).Item("Number")), "", objDataset.Tables(0).Rows(0).Item("Number"))
 
-                If StrMsg <> "" Then
-                    StrMsg = "C/R " & StrMsg
+                If strCashMsg <> "" Then
+                    StrMsg = "C/R " & strCashMsg
                     blnResult = False
                     mTrans.Rollback()
                     Return blnResult
