@@ -293,7 +293,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnSaveReminderUser")
             fnSaveReminderUser = False
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
         Finally
             conn.Close()
         End Try
