@@ -23,6 +23,7 @@ Partial Public Class clsDataLayer
                   "'" & Format(dtEndDate, "yyyyMMdd") & "'"
             Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
         Catch ex As Exception
+            FnLogDlError(ex, strSql, "clsDataLayer.fnGetReminderForLoggedInUser")
             Return Nothing
         Finally
             conn.Close()
@@ -41,6 +42,7 @@ Partial Public Class clsDataLayer
             dtConfirm = Ds.Tables(0)
             Return Ds
         Catch ex As Exception
+            FnLogDlError(ex, strSql, "clsDataLayer.fnGetReminderUserDetails")
             Return Nothing
         Finally
             conn.Close()
@@ -62,6 +64,7 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
 
+            FnLogDlError(ex, Nothing, "clsDataLayer.fnGetAllSalesRegComboData")
             Return Nothing
 
         Finally
@@ -145,6 +148,7 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
 
+            FnLogDlError(ex, Nothing, "clsDataLayer.fnGetreportSourceForSalesReg")
             Return Nothing
 
         Finally
@@ -200,6 +204,7 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
 
+            FnLogDlError(ex, Nothing, "clsDataLayer.fnGetreportSourceForSalesReg_ex")
             Return Nothing
 
         Finally
@@ -255,6 +260,7 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
 
+            FnLogDlError(ex, Nothing, "clsDataLayer.fnGetreportSourceForSalesReg_ServiceTax")
             Return Nothing
 
         Finally
@@ -341,6 +347,7 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
 
+            FnLogDlError(ex, Nothing, "clsDataLayer.fnGetreportSourceForPurchaseReg")
             Return Nothing
 
         Finally
