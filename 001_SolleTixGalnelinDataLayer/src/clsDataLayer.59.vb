@@ -284,13 +284,13 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
             FnLogDlError(ex, strDqry, "clsDataLayer.fnSaveInvoiceEntryforMBP")
-            SqlTrans.Rollback()
+            If SqlTrans IsNot Nothing Then SqlTrans.Rollback()
             blnResult = False
         Finally
             conn.Close()
         End Try
 
-        SqlTrans.Dispose()
+        If SqlTrans IsNot Nothing Then SqlTrans.Dispose()
         Return blnResult
 
     End Function
