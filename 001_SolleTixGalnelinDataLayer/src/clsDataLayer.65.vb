@@ -340,9 +340,9 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
 
-            ' The Double becomes text under the current culture. The call parses only where that
-            ' gives a dot as the decimal separator, e.g. 12.5.
-            strSql = "EXECUTE Usp_SaveGpPercent " & dblGpPercent & "," & intLoggedCompanyID & ""
+            ' The Double becomes text under the invariant culture, so it always uses a dot as the
+            ' decimal separator, e.g. 12.5.
+            strSql = "EXECUTE Usp_SaveGpPercent " & dblGpPercent.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & intLoggedCompanyID & ""
 
             SqlHelper.ExecuteScalar(conn, CommandType.Text, strSql)
             Return True
