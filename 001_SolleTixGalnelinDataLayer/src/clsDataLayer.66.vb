@@ -46,7 +46,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             ' Rows flagged before the failure keep their Error values after the rollback. Only the
             ' message of the original exception is passed on, not its type.
-            objTrans.Rollback()
+            If objTrans IsNot Nothing Then objTrans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             conn.Close()
@@ -199,7 +199,7 @@ Partial Public Class clsDataLayer
             ' strSql is logged as it stood when the error occurred. The method then returns False
             ' instead of throwing.
             modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnUpdateMenulist")
-            objTrans.Rollback()
+            If objTrans IsNot Nothing Then objTrans.Rollback()
             Return False
         Finally
             conn.Close()
@@ -573,19 +573,19 @@ Partial Public Class clsDataLayer
 
             ' True is set only after every row has run. On error the function keeps its default
             ' False, since blnResult is not the return value.
-            fnSaveTaxesForMapping = True
             objTrans.Commit()
+            fnSaveTaxesForMapping = True
 
 
         Catch ex As Exception
             modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnSaveTaxesForMapping")
-            objTrans.Rollback()
+            If objTrans IsNot Nothing AndAlso objTrans.Connection IsNot Nothing Then objTrans.Rollback()
             blnResult = False
         Finally
             conn.Close()
         End Try
         ' Runs after Finally, on success and on a caught error alike.
-        objTrans.Dispose()
+        If objTrans IsNot Nothing Then objTrans.Dispose()
     End Function
     Public Function fnGetBrokerTax_Mapping_byCompanyId(ByVal CompanyId As Integer) As DataTable
         Dim dt As DataTable
