@@ -119,7 +119,7 @@ endfn:
 
         Catch Ex As Exception
             Call FnLogDlError(Ex, strSql, "clsDataLayer.fnSaveImportOpBalShareEntry")
-            sqlTrans.Rollback()
+            If sqlTrans IsNot Nothing Then sqlTrans.Rollback()
             Return ""
 
         Finally
@@ -419,13 +419,13 @@ endfn:
 
         Catch ex As Exception
             Call FnLogDlError(ex, strSql, "clsDataLayer.fnSavePartyWiseRateFromSales")
-            sqltrans.Rollback()
+            If sqltrans IsNot Nothing Then sqltrans.Rollback()
             blnResult = False
         Finally
             conn.Close()
         End Try
         ' The transaction is disposed after Finally has already closed the connection.
-        sqltrans.Dispose()
+        If sqltrans IsNot Nothing Then sqltrans.Dispose()
         Return blnResult
     End Function
     Public Function fnSaveData() As Boolean
@@ -447,6 +447,8 @@ endfn:
                     New SqlParameter("@ItemType", If(strItemType, "")), _
                     New SqlParameter("@ChangeAmount", dblChangeAmount), _
                     New SqlParameter("@ChangePercent", dblChangePercent)}
+            Else
+                Return False
             End If
             ' Success means the first column of the first returned row reads "True". Any other
             ' value, or any exception such as no rows, gives False.
