@@ -447,13 +447,13 @@ Partial Public Class clsDataLayer
             End If
         Catch ex As Exception
             FnLogDlError(ex, StrQry, "clsDataLayer.fnSaveInvoiceEntryForMAH")
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             blnResult = False
         Finally
             conn.Close()
         End Try
 
-        tran.Dispose()
+        If tran IsNot Nothing Then tran.Dispose()
         If blnResult = True Then
             If dtSalesAll IsNot Nothing AndAlso dtSalesAll.Rows.Count > 0 Then
                 fnSavePartyWiseRateFromSales()
