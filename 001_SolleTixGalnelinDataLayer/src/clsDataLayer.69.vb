@@ -118,9 +118,9 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             Dim Sql As String = ""
-            ' The month part of this format is an abbreviated month name from the current culture.
+            ' The month part of this format is an abbreviated month name from the invariant culture.
             ' JobType and ACName are sent as parameters, while ids and the date are inlined.
-            Sql = "Execute Usp_GetReportSourceForPendingSO " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", @JobType, '" & dtTransDate.ToString("dd-MMM-yyyy") & "','Y','Y',@ACName,''"
+            Sql = "Execute Usp_GetReportSourceForPendingSO " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", @JobType, '" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','Y','Y',@ACName,''"
 
             ' Nothing is replaced with an empty string so each parameter always carries a string
             ' value.
