@@ -92,7 +92,7 @@ Nexti:          Next
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnSaveScriptImport")
             ' This rolls back mapping updates as well as inserts made by earlier rows.
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
         Finally
             conn.Close()
         End Try
@@ -181,7 +181,7 @@ Nexti:          Next
             Return True
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnEditScript")
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             Return False
         Finally
             conn.Close()
@@ -208,7 +208,7 @@ Nexti:          Next
             Return True
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteScript")
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             Return False
         Finally
             conn.Close()
