@@ -34,6 +34,7 @@ Partial Public Class clsDataLayer
                 dt = Nothing
             End If
         Catch ex As Exception
+            FnLogDlError(ex, Nothing, "clsDataLayer.fnGetAllSalesTransactionsMAH")
             dt = Nothing
         Finally
             conn.Close()
@@ -53,6 +54,7 @@ Partial Public Class clsDataLayer
             strSql = "Execute Usp_GetStkItemRollsGodown " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & Replace(strJobType, "'", "''") & "','" & Replace(strItemType, "'", "''") & "','" & dtTransDate.ToString("dd-MMM-yyyy") & "','" & Replace(strTransNo, "'", "''") & "'"
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
+            FnLogDlError(ex, Nothing, "clsDataLayer.fnGetStockinHandItemRollsMAH")
             ds = Nothing
         Finally
             conn.Close()
@@ -71,6 +73,7 @@ Partial Public Class clsDataLayer
             strSql = "Execute Usp_GetItemsForSale " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & Replace(strJobType, "'", "''") & "','" & Replace(strItemType, "'", "''") & "','" & dtTransDate.ToString("dd-MMM-yyyy") & "'"
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
+            FnLogDlError(ex, Nothing, "clsDataLayer.fnGetItemsForSaleMAH")
             ds = Nothing
         Finally
             conn.Close()
@@ -92,6 +95,7 @@ Partial Public Class clsDataLayer
             ' into Nothing.
             dt = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
         Catch ex As Exception
+            FnLogDlError(ex, Nothing, "clsDataLayer.fnGetItemMasterDataMAH")
             dt = Nothing
         Finally
             conn.Close()
@@ -111,6 +115,7 @@ Partial Public Class clsDataLayer
             Return ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
 
         Catch ex As Exception
+            FnLogDlError(ex, strSql, "clsDataLayer.fnSuggestChallanAndBillNoMAH")
             Return Nothing
         Finally
             conn.Close()
@@ -126,6 +131,7 @@ Partial Public Class clsDataLayer
             ' Every result set the procedure yields is returned, and callers pick tables by index.
             Return ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
+            FnLogDlError(ex, Nothing, "clsDataLayer.fnGetSalesMAH")
             Return Nothing
         Finally
             conn.Close()
@@ -145,6 +151,7 @@ Partial Public Class clsDataLayer
             dt = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
             Return dt
         Catch ex As Exception
+            FnLogDlError(ex, Nothing, "clsDataLayer.fnGetPendingOrderForEditMAH")
             Return Nothing
         Finally
             conn.Close()
