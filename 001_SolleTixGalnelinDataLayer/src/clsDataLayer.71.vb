@@ -102,8 +102,8 @@ Partial Public Class clsDataLayer
                     Replace(strType, "'", "''") & "', '" & _
                     Format(dtTransDate, "yyyyMMdd") & "', '" & _
                     Replace(strACName, "'", "''") & "', '" & _
-                    Replace(strBillNo, "'", "''") & "', '" & _
-                    Format(CDate(dtBillDate), "yyyyMMdd") & "', " & _
+                    Replace(strBillNo, "'", "''") & "', " & _
+                    If(dtBillDate = "", "NULL", "'" & Format(CDate(dtBillDate), "yyyyMMdd") & "'") & ", " & _
                     intLoggedCompanyID & ", " & _
                     intLoggedPeriodID & ", " & _
                     IIf(blnLock_Status, 1, 0) & ", '" & _
@@ -119,8 +119,8 @@ Partial Public Class clsDataLayer
                     Replace(strType, "'", "''") & "', '" & _
                     Format(dtTransDate, "yyyyMMdd") & "', '" & _
                     Replace(strACName, "'", "''") & "', '" & _
-                    Replace(strBillNo, "'", "''") & "', '" & _
-                    Format(CDate(dtBillDate), "yyyyMMdd") & "', " & _
+                    Replace(strBillNo, "'", "''") & "', " & _
+                    If(dtBillDate = "", "NULL", "'" & Format(CDate(dtBillDate), "yyyyMMdd") & "'") & ", " & _
                     intLoggedCompanyID & ", " & _
                     intLoggedPeriodID & ", " & _
                     IIf(blnLock_Status, 1, 0) & ", '" & _
@@ -164,7 +164,7 @@ Partial Public Class clsDataLayer
                 With DtItemDetails
                     For idx = 0 To .Rows.Count - 1
                         With .Rows(idx)
-                            If Not .RowState = DataRowState.Added And Not .RowState = DataRowState.Modified Then
+                            If .RowState = DataRowState.Unchanged Then
                                 .SetAdded()
                             End If
                         End With
@@ -204,7 +204,7 @@ Partial Public Class clsDataLayer
                 End With
                 dscm.InsertCommand = ItemCommand
                 dscm.UpdateCommand = ItemCommand
-                dscm.Update(DtItemDetails)
+                dscm.Update(DtItemDetails.Select("", "", DataViewRowState.CurrentRows))
 
                 If strItemType <> "F" Then
                     Dim RollCommand As New SqlClient.SqlDataAdapter
@@ -212,7 +212,7 @@ Partial Public Class clsDataLayer
                     With DtRollDetails
                         For idx = 0 To .Rows.Count - 1
                             With .Rows(idx)
-                                If Not .RowState = DataRowState.Added Then
+                                If .RowState = DataRowState.Unchanged Then
                                     .SetAdded()
                                 End If
                             End With
@@ -233,7 +233,8 @@ Partial Public Class clsDataLayer
                         .Add("@UpdateFlag", SqlDbType.Char, 1, "UpdateFlag")
                     End With
 
-                    RollCommand.Update(DtRollDetails)
+                    RollCommand.UpdateCommand = RollCommand.InsertCommand
+                    RollCommand.Update(DtRollDetails.Select("", "", DataViewRowState.CurrentRows))
                 End If
 
                 'Adding Order Numbers to the SalesOrderDetail table
