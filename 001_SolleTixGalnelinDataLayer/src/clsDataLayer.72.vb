@@ -67,9 +67,9 @@ Partial Public Class clsDataLayer
                 fnDeleteEntryMAH = True
                 ' Runs only after the transaction delete returned no message. It reuses the
                 ' still-open connection and closes it in its own Finally, so the Close below finds
-                ' it already closed. Its result is ignored: True here reflects only the
-                ' transaction delete.
-                fnDeleteTransAgingMAH()
+                ' it already closed. Its result becomes the return value, so True here means
+                ' both deletes succeeded.
+                fnDeleteEntryMAH = fnDeleteTransAgingMAH()
             Else
                 fnDeleteEntryMAH = False
             End If
@@ -714,7 +714,7 @@ Partial Public Class clsDataLayer
             str = "Execute  Usp_GenerateOrderNo 'ItemGroup_Master', 'OrderNo'"
             Return SqlHelper.ExecuteScalar(conn, CommandType.Text, str)
         Catch ex As Exception
-            Return "Error:- " & ex.ToString
+            Return Nothing
         Finally
             conn.Close()
         End Try
