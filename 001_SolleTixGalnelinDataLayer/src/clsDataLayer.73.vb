@@ -154,12 +154,12 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
             modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnSavePartyWiseRate")
-            objTxn.Rollback()
+            If objTxn IsNot Nothing Then objTxn.Rollback()
             blnResult = False
         Finally
             conn.Close()
         End Try
-        objTxn.Dispose()
+        If objTxn IsNot Nothing Then objTxn.Dispose()
         Return blnResult
     End Function
     ''' <summary>
@@ -198,12 +198,12 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
             modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnSaveOMRate")
-            objTxn.Rollback()
+            If objTxn IsNot Nothing Then objTxn.Rollback()
             blnResult = False
         Finally
             conn.Close()
         End Try
-        objTxn.Dispose()
+        If objTxn IsNot Nothing Then objTxn.Dispose()
         Return blnResult
     End Function
     ''' <summary>
@@ -252,6 +252,7 @@ Partial Public Class clsDataLayer
         Finally
             conn.Close()
         End Try
+        If dsTemp Is Nothing Then Return Nothing
         Return dsTemp.Tables(0)
     End Function
     Public Function fnGetAccountsAndGroupsForMasterInfo() As DataSet
@@ -289,6 +290,7 @@ Partial Public Class clsDataLayer
         Finally
             conn.Close()
         End Try
+        If dsTemp Is Nothing Then Return Nothing
         Return dsTemp.Tables(0)
     End Function
     ''' <summary>
