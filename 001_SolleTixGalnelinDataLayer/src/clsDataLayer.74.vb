@@ -319,10 +319,9 @@ Partial Public Class clsDataLayer
                     End With
                 Next
             End If
-            ' The commit depends only on the last statement run. With dtPosition Nothing or empty,
-            ' that statement is the delete, so a save with no positions and no old rows rolls back
-            ' and returns False.
-            If intRes > 0 Then
+            ' The commit depends on the last statement run. With dtPosition Nothing or empty, the
+            ' save commits whether or not the delete found old rows.
+            If intRes > 0 OrElse dtPosition Is Nothing OrElse dtPosition.Rows.Count = 0 Then
                 fnInsertOrUpdateLabelDetails = True
                 memTrans.Commit()
                 Exit Function
@@ -334,7 +333,7 @@ Partial Public Class clsDataLayer
             ' strQuery still holds the statement that was running when the error came, so the log
             ' shows which step failed.
             modDlErrorLog.FnLogDlError(ex, strQuery, "clsDataLayer.fnInsertOrUpdateLabelDetails")
-            memTrans.Rollback()
+            If memTrans IsNot Nothing Then memTrans.Rollback()
             Return False
         Finally
             conn.Close()
@@ -450,8 +449,9 @@ Partial Public Class clsDataLayer
     ''' </summary>
     Public Function fnCreateAndAddDatabase(ByVal strnewdatabase As String, ByVal Fromdt As Date, ByVal ToDate As Date, ByVal strFinancialYear As String, ByVal strAssesmentYear As String, ByVal strpath As String, ByVal intUserID As Integer) As Boolean
         Dim blnDataBaseCreted As Boolean = False
+        Dim con As SqlConnection = Nothing
         Try
-            Dim con As SqlConnection = fnGetmasterDBConnection()
+            con = fnGetmasterDBConnection()
             If (con.State = ConnectionState.Closed) Then
                 con.Open()
             End If
@@ -512,6 +512,10 @@ Partial Public Class clsDataLayer
             Call SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
             Return True
         Catch ex As Exception
+            If con IsNot Nothing Then
+                con.Close()
+                SqlConnection.ClearPool(con)
+            End If
             If blnDataBaseCreted Then
                 dropDb(strnewdatabase)
             End If
