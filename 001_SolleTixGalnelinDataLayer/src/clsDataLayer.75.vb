@@ -69,9 +69,9 @@ Partial Public Class clsDataLayer
             fnSaveTDSCertificateReceipt = True
 
         Catch ex As Exception
-            FnLogDlError(ex, strSql, "clsDataLayer.fnSaveTDSCertificateReceipt")
+            FnLogDlError(ex, strQuery, "clsDataLayer.fnSaveTDSCertificateReceipt")
             fnSaveTDSCertificateReceipt = False
-            tr.Rollback()
+            If tr IsNot Nothing Then tr.Rollback()
 
         Finally
             conn.Close()
@@ -188,6 +188,8 @@ Partial Public Class clsDataLayer
             DsSort = ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
             Return Nothing
+        Finally
+            conn.Close()
         End Try
         Return DsSort.Tables(0)
     End Function
