@@ -73,7 +73,7 @@ Partial Public Class clsDataLayer
                 ' the cess lines round it to 13.
                 dblExciseAmt = Math.Round((dbAmount * dblExcisePer) / 100, 0)
 
-                Dim refDate As DateTime = "#15/11/2015#"
+                Dim refDate As DateTime = New DateTime(2015, 11, 15)
 
                 ' Before refDate, cess is charged on the excise amount. From refDate on, it is
                 ' charged on the fee itself.
@@ -85,7 +85,7 @@ Partial Public Class clsDataLayer
 
                 dblHECessAmt = Math.Round((dblExciseAmt * dblHCessPer) / 100, 0)
                 'changes for kkc
-                Dim refKKCDate As DateTime = "#01/06/2016#"
+                Dim refKKCDate As DateTime = New DateTime(2016, 6, 1)
                 If dtTransDate < refKKCDate Then
                     ' This clears the shared field, so the percent also stays zero for the invoice
                     ' values saved later.
@@ -388,12 +388,14 @@ Partial Public Class clsDataLayer
             Else
                 ' If billenddate <  nextbillsdate , message will apear and user has to provide invoicse amount manually.
                 StrMsg = "Bill is already made upto" & Format(dtpBillEDate, "dd/MM/yyyy").ToString
+                blnResult = False
+                trnSave.Rollback()
             End If
 
         Catch Exp As Exception
             ' Any exception undoes everything written in the transaction, and its message is
             ' returned in StrMsg.
-            trnSave.Rollback()
+            If trnSave IsNot Nothing Then trnSave.Rollback()
             blnResult = False
             StrMsg = Exp.Message.ToString
 
@@ -401,7 +403,7 @@ Partial Public Class clsDataLayer
             ' The connection is closed whether the save succeeded or failed.
             conn.Close()
         End Try
-        trnSave.Dispose()
+        If trnSave IsNot Nothing Then trnSave.Dispose()
         Return blnResult
 
     End Function
