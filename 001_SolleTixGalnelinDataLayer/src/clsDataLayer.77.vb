@@ -426,19 +426,25 @@ Partial Public Class clsDataLayer
     ''' statements are limited to the logged-in company.
     ''' </summary>
     Public Function fnDeleteServiceTax_Challan() As Boolean
+        Dim objTrans As SqlTransaction
         Try
             If conn.State = ConnectionState.Closed Then
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
+            objTrans = conn.BeginTransaction()
             strSql = "update Outstanding set Os_ChNo = Null where Os_ChNo ='" & Replace(strSChallan, "'", "''") & "' AND Os_CompanyId =" & intLoggedCompanyID
-            SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
+            SqlHelper.ExecuteNonQuery(objTrans, CommandType.Text, strSql)
             strSql = "Delete from ServiceTax_Challan where Challan_No ='" & Replace(strSChallan, "'", "''") & "' and Ch_Coid =" & intLoggedCompanyID
-            SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
+            SqlHelper.ExecuteNonQuery(objTrans, CommandType.Text, strSql)
+            objTrans.Commit()
             Return True
         Catch ex As Exception
+            FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteServiceTax_Challan")
+            If objTrans IsNot Nothing Then objTrans.Rollback()
             Return False
         Finally
+            If objTrans IsNot Nothing Then objTrans.Dispose()
             conn.Close()
         End Try
     End Function
