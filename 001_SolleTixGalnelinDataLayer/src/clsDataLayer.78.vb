@@ -60,6 +60,7 @@ Partial Public Class clsDataLayer
         Dim intcount As Integer = 1
         Try
             For i = 0 To dtDateRange.Rows.Count - 1
+                strSql = ""
                 If blnGroupCompany = False Then
 
                     ' Only the start month of the current range row is used here; the row supplies
@@ -91,7 +92,8 @@ Partial Public Class clsDataLayer
                     End If
 
                 End If
-                dsRef = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
+                dsRef = Nothing
+                If strSql <> "" Then dsRef = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
 
                 ' intcount starts at 1 and rises once per pass, so slot intcount - 1 always equals
                 ' i and result i belongs to date-range row i.
@@ -151,7 +153,7 @@ Partial Public Class clsDataLayer
             ' One matching row is returned as an empty table. Otherwise ds1's table is returned,
             ' and it is empty of rows when the loop stopped on a missing account.
             If intNewCompanyID = 0 Then
-                If ds1.Tables(0).Rows.Count = 1 Then
+                If ds1 Is Nothing OrElse ds1.Tables(0).Rows.Count = 1 Then
                     fnCheckACNoExist = New DataTable
                 Else
                     fnCheckACNoExist = ds1.Tables(0)
