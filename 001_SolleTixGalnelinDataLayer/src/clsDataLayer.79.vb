@@ -93,7 +93,7 @@ Partial Public Class clsDataLayer
             conn.ConnectionString = Replace(conn.ConnectionString, "SbyMaster", "master")
             conn.ConnectionString = Replace(conn.ConnectionString, "sbmaster", "sa")
             conn.Open()
-            strQuery = "EXEC sp_detach_db @dbname = N'" & strdbname & "', @keepfulltextindexfile=N'true'"
+            strQuery = "EXEC sp_detach_db @dbname = N'" & Replace(strBackupDBName, "'", "''") & "', @keepfulltextindexfile=N'true'"
             ExecuteNonQuery(conn, CommandType.Text, strQuery)
             Return True
         Catch ex As Exception
@@ -511,7 +511,9 @@ Partial Public Class clsDataLayer
             Return CInt(dsQue.Tables(0).Rows(0)(0))
         Catch ex As Exception
             modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.FnAddToQue")
-            trans.Rollback()
+            If trans IsNot Nothing AndAlso trans.Connection IsNot Nothing Then
+                trans.Rollback()
+            End If
             Return 0
         End Try
     End Function
@@ -554,7 +556,8 @@ Partial Public Class clsDataLayer
     End Function
 
     ''' <summary>
-    ''' If the query fails, the error is ignored and the empty DataSet created above remains.
+    ''' If the query fails, the error is ignored and the empty DataSet created above remains, so
+    ''' Nothing is returned.
     ''' </summary>
     Public Function fnGetAccountListForSMSNew() As DataTable
         Dim strQuery As String = ""
@@ -569,6 +572,9 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
         End Try
         conn.Close()
+        If dsAccounts.Tables.Count = 0 Then
+            Return Nothing
+        End If
         Return dsAccounts.Tables(0)
     End Function
 
