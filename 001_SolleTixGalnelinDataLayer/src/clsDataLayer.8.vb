@@ -152,10 +152,12 @@ Partial Public Class clsDataLayer
             If conn.State = ConnectionState.Open Then
                 conn.Close()
             End If
-            ' Every "sa" in the string is replaced, so the string may contain that text only where
-            ' the user name was put. The database part still points at the new database, so the
+            ' Only the user ID is switched back to the original login; the rest of the string is
+            ' kept. The database part still points at the new database, so the
             ' script below builds its objects there.
-            conn.ConnectionString = Replace(conn.ConnectionString, "sa", strOrgUser) & " password=" & DbPassword
+            Dim csbOrg As New SqlConnectionStringBuilder(conn.ConnectionString)
+            csbOrg.UserID = strOrgUser
+            conn.ConnectionString = csbOrg.ConnectionString & ";" & " password=" & DbPassword
             If conn.State = ConnectionState.Closed Then
                 conn.Open()
             End If
@@ -167,7 +169,11 @@ Partial Public Class clsDataLayer
             ' own. Each "GO"+CRLF is first widened to CRLF+" GO "+CRLF and then split on that
             ' token. For example, "A"+CRLF+"GO"+CRLF+"B"+CRLF+"GO"+CRLF gives "A"+CRLF, "B"+CRLF
             ' and "".
-            Dim arrScript As Object = Split(Replace(fiScript.OpenText().ReadToEnd(), "GO" & vbCrLf, vbCrLf & " GO " & vbCrLf), vbCrLf & " GO " & vbCrLf)
+            Dim strScriptText As String
+            Using srScript As StreamReader = fiScript.OpenText()
+                strScriptText = srScript.ReadToEnd()
+            End Using
+            Dim arrScript As Object = Split(Replace(strScriptText, "GO" & vbCrLf, vbCrLf & " GO " & vbCrLf), vbCrLf & " GO " & vbCrLf)
             Dim intCnt As Integer
             Dim trans As SqlTransaction
             ' The last element after the split is never run. A batch only runs if it is followed
@@ -203,6 +209,7 @@ Partial Public Class clsDataLayer
             strSql = " ALTER DATABASE Copy SET multi_USER  " & vbCrLf
             libDAAB.SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
             ' A fresh connection object is used, so the state check below always finds it closed.
+            conn.Close()
             conn = New SqlConnection
             If conn.State = ConnectionState.Closed Then
                 fnAttachConnection(DataBaseType.User, True)
