@@ -118,12 +118,12 @@ Partial Public Class clsDataLayer
             tran.Commit()
         Catch ex As Exception
             fnLogDlError(ex, strSql, "clsDataLayer.fnSaveDayToDayTask")
-            tran.Rollback()
+            If Not tran Is Nothing Then tran.Rollback()
             blnResult = False
         Finally
             conn.Close()
         End Try
-        tran.Dispose()
+        If Not tran Is Nothing Then tran.Dispose()
         Return blnResult
     End Function
     Public Function fnDeleteDayToDayTask() As Boolean
@@ -565,7 +565,7 @@ Partial Public Class clsDataLayer
                             ' Replace would otherwise receive a DBNull. The table must have
                             ' SRNo, StagesOfWork, Percentage and PercentageOf columns.
                             ' Percentage and PercentageOf go in unquoted, as numbers.
-                            strSql = "Usp_SaveJobMasterDtl '" & Replace(strJobNo, "'", "''") & "','" & Replace(.Item("SRNo") & "", "'", "''") & "','" & Replace(.Item("StagesOfWork"), "'", "''") & "'," & .Item("Percentage")
+                            strSql = "Usp_SaveJobMasterDtl '" & Replace(strJobNo, "'", "''") & "','" & Replace(.Item("SRNo") & "", "'", "''") & "','" & Replace(.Item("StagesOfWork") & "", "'", "''") & "'," & .Item("Percentage")
                             strSql = strSql & "," & .Item("PercentageOf") & "," & intLoggedInCompanyId
                             libDAAB.SqlHelper.ExecuteNonQuery(tran, CommandType.Text, strSql)
                         End With
@@ -614,12 +614,12 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             ' strSql holds the last statement built, so the log records the call that failed.
             fnLogDlError(ex, strSql, "clsDataLayer.fnSaveJobMaster")
-            tran.Rollback()
+            If Not tran Is Nothing Then tran.Rollback()
             blnResult = False
         Finally
             conn.Close()
         End Try
-        tran.Dispose()
+        If Not tran Is Nothing Then tran.Dispose()
         Return blnResult
     End Function
 
