@@ -83,11 +83,11 @@ Partial Public Class clsDataLayer
             ' pbstrCompany, including Nothing, gets the standard procedure.
             If pbstrCompany = "PROF" Or pbstrCompany = "JOB" Then
                 ' Dates are sent as dd-MMM-yyyy with a month abbreviation so SQL Server does not
-                ' read day and month in the wrong order. The abbreviation comes from the current
+                ' read day and month in the wrong order. The abbreviation comes from the invariant
                 ' culture.
-                strQuery = "usp_GetreportsourceforGSTR1_Prof " & intLoggedInCompanyId & ",'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "'"
+                strQuery = "usp_GetreportsourceforGSTR1_Prof " & intLoggedInCompanyId & ",'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             Else
-                strQuery = "usp_GetreportsourceforGSTR1 " & intLoggedInCompanyId & ",'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "'"
+                strQuery = "usp_GetreportsourceforGSTR1 " & intLoggedInCompanyId & ",'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             End If
 
             dsGSTR1Data = libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery)
@@ -283,6 +283,7 @@ Partial Public Class clsDataLayer
         End Try
         conn.Close()
 
+        If ds Is Nothing Then Return Nothing
         Return ds.Tables(0)
     End Function
     Public Property CostCenterJob() As DataTable
@@ -314,6 +315,7 @@ Partial Public Class clsDataLayer
         End Try
         conn.Close()
 
+        If ds Is Nothing Then Return Nothing
         Return ds.Tables(0)
     End Function
     ''' <summary>
@@ -558,8 +560,8 @@ Partial Public Class clsDataLayer
             strQuery = "Execute Usp_SaveCollectionFollowup '" & Replace(strTransactionNo, "'", "''") & "','" & Replace(strPartHead, "'", "''") & "'"
             strQuery = strQuery & ",'" & Replace(strType, "'", "''") & "'"
             ' Dates are sent unquoted as a 12-digit number, yyyyMMddhhmm, e.g. 15 March 2024 09:05
-            ' becomes 202403150905. "hh" is the .NET 12-hour field.
-            strQuery = strQuery & "," & Format(dtTransDate, "yyyyMMddhhmm") & ""
+            ' becomes 202403150905. "HH" is the .NET 24-hour field.
+            strQuery = strQuery & "," & Format(dtTransDate, "yyyyMMddHHmm") & ""
             strQuery = strQuery & ",'" & Replace(strSubject, "'", "''") & "'"
             strQuery = strQuery & ",'" & Replace(strBodySummary, "'", "''") & "'"
             ' Replace turns the integer into text; the value is sent unquoted as a number.
@@ -575,7 +577,7 @@ Partial Public Class clsDataLayer
             If dtFollowUpDate = "#01/01/1900#" Then
                 strQuery = strQuery & ",190001011200"
             Else
-                strQuery = strQuery & "," & Format(dtFollowUpDate, "yyyyMMddhhmm") & ""
+                strQuery = strQuery & "," & Format(dtFollowUpDate, "yyyyMMddHHmm") & ""
             End If
 
             strQuery = strQuery & ",'" & Replace(strUserID, "'", "''") & "'"
@@ -628,6 +630,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             StrMessage = "Some Problem has occured during merging items"
         End Try
+        conn.Close()
         Return StrMessage
     End Function
     ''' <summary>
@@ -687,15 +690,15 @@ Partial Public Class clsDataLayer
 
             End If
             fnUpdateEInvoice = True
-            trn.Commit()
+            If Not trn Is Nothing Then trn.Commit()
         Catch ex As Exception
             fnUpdateEInvoice = False
             MsgBox(ex.Message)
-            trn.Rollback()
+            If Not trn Is Nothing Then trn.Rollback()
         Finally
             conn.Close()
         End Try
-        trn.Dispose()
+        If Not trn Is Nothing Then trn.Dispose()
     End Function
 
     ''' <summary>
