@@ -17,15 +17,18 @@ Partial Public Class clsDataLayer
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function fnGetAISImportList() As DataTable
-        If conn.State = ConnectionState.Closed Then
-            Call fnAttachConnection(DataBaseType.User, False)
-            conn.Open()
-        End If
-        ' Lists every import for the company across all years, newest first by Import_Date.
-        strSql = "SELECT AIS_Import_ID, Co_ID, Asst_Year, Import_Date, Import_File_Name, PAN, Total_Records, Import_By FROM brarevo.IT_AIS_Import_Header WHERE Co_ID = " & intCompanyId & " ORDER BY Import_Date DESC"
-        Dim dsData As DataSet = libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
-        conn.Close()
-        Return dsData.Tables(0)
+        Try
+            If conn.State = ConnectionState.Closed Then
+                Call fnAttachConnection(DataBaseType.User, False)
+                conn.Open()
+            End If
+            ' Lists every import for the company across all years, newest first by Import_Date.
+            strSql = "SELECT AIS_Import_ID, Co_ID, Asst_Year, Import_Date, Import_File_Name, PAN, Total_Records, Import_By FROM brarevo.IT_AIS_Import_Header WHERE Co_ID = " & intCompanyId & " ORDER BY Import_Date DESC"
+            Dim dsData As DataSet = libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
+            Return dsData.Tables(0)
+        Finally
+            conn.Close()
+        End Try
     End Function
 
     ''' <summary>
@@ -34,17 +37,19 @@ Partial Public Class clsDataLayer
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function fnGetAISImportDetails() As DataTable
-        If conn.State = ConnectionState.Closed Then
-            Call fnAttachConnection(DataBaseType.User, False)
-            conn.Open()
-        End If
-        ' Joins every import header for the company and year, not just the latest. If a year was
-        ' imported more than once, rows from all imports are returned together. Uses the
-        ' intCompanyId and strAsstYear fields, which must be set first.
-        strSql = "SELECT D.* FROM brarevo.IT_AIS_Import_Details D INNER JOIN brarevo.IT_AIS_Import_Header H ON D.AIS_Import_ID = H.AIS_Import_ID WHERE H.Co_ID = " & intCompanyId & " AND H.Asst_Year = '" & Replace(strAsstYear, "'", "''") & "' ORDER BY D.IT_Head, D.IT_Schedule"
-        Dim dsData As DataSet = libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
-        conn.Close()
-        Return dsData.Tables(0)
+        Try
+            If conn.State = ConnectionState.Closed Then
+                Call fnAttachConnection(DataBaseType.User, False)
+                conn.Open()
+            End If
+            ' Returns only the rows of the latest import (highest AIS_Import_ID) for the company and
+            ' year. Uses the intCompanyId and strAsstYear fields, which must be set first.
+            strSql = "SELECT D.* FROM brarevo.IT_AIS_Import_Details D INNER JOIN brarevo.IT_AIS_Import_Header H ON D.AIS_Import_ID = H.AIS_Import_ID WHERE H.Co_ID = " & intCompanyId & " AND H.Asst_Year = '" & Replace(strAsstYear, "'", "''") & "' AND H.AIS_Import_ID = (SELECT MAX(H2.AIS_Import_ID) FROM brarevo.IT_AIS_Import_Header H2 WHERE H2.Co_ID = H.Co_ID AND H2.Asst_Year = H.Asst_Year) ORDER BY D.IT_Head, D.IT_Schedule"
+            Dim dsData As DataSet = libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
+            Return dsData.Tables(0)
+        Finally
+            conn.Close()
+        End Try
     End Function
 
     ''' <summary>
@@ -114,8 +119,7 @@ Partial Public Class clsDataLayer
             End If
         Catch ex As Exception
             If conn.State = ConnectionState.Open Then conn.Close()
-            ' Errors are rethrown with context, unlike fnGetAISData and fnGetBankAccounts, which
-            ' return an empty table instead.
+            ' Errors are rethrown with context.
             Throw New Exception("Error getting company data: " & ex.Message)
         End Try
     End Function
@@ -132,7 +136,7 @@ Partial Public Class clsDataLayer
             Dim strSql As String = "SELECT MAX(AIS_Import_ID) AS AIS_Import_ID FROM brarevo.IT_AIS_Import_Header WHERE Co_ID = " & intCompanyId & " AND Asst_Year = '" & strAsstYear.Replace("'", "''") & "'"
             Dim dsResult As DataSet = libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             ' If the query returns no table, the Tables(0) lookup throws, and the Catch below
-            ' turns that into an empty result.
+            ' rethrows it with context.
             If dsResult Is Nothing OrElse dsResult.Tables(0).Rows.Count = 0 OrElse IsDBNull(dsResult.Tables(0).Rows(0)("AIS_Import_ID")) Then
                 conn.Close()
                 Return New DataTable()
@@ -149,9 +153,8 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
             If conn.State = ConnectionState.Open Then conn.Close()
-            ' Any failure, including a connection error, yields an empty table. Callers cannot
-            ' tell an error from "no import for this year".
-            Return New DataTable()
+            ' Any failure, including a connection error, is rethrown with context.
+            Throw New Exception("Error getting AIS data: " & ex.Message)
         End Try
     End Function
     ' Get saved bank accounts for a company
@@ -177,9 +180,8 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
             If conn.State = ConnectionState.Open Then conn.Close()
-            ' Failures are absorbed and yield an empty table, the same result as a company with no
-            ' saved accounts.
-            Return New DataTable()
+            ' Failures are rethrown with context.
+            Throw New Exception("Error getting bank accounts: " & ex.Message)
         End Try
     End Function
 
