@@ -68,6 +68,10 @@ Partial Public Class clsDataLayer
                 ' method returns False.
                 ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, "Usp_DeleteTrans '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID)
                 StrMsg = ds.Tables(0).Rows(0)("ErrMsg").ToString
+                If StrMsg <> "" Then
+                    blnFlag = False
+                    Return blnFlag
+                End If
                 ' The linked JV transaction is deleted only when strTransNoJv is non-empty.
                 ' Its result is not checked.
                 If strTransNoJv <> "" Then
@@ -78,7 +82,7 @@ Partial Public Class clsDataLayer
                     ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, "Usp_DeleteGrTrans '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID)
                 End If
 
-                ' USP_DELOS runs even when StrMsg is non-empty, so it is not skipped when the
+                ' USP_DELOS runs only when StrMsg is empty, so it is skipped when the
                 ' first delete reports an error.
                 Dim sSql As String = "EXECUTE USP_DELOS '" & Replace(strTransNo, "'", "''") & "', " & intLoggedCompanyID
                 SqlHelper.ExecuteNonQuery(conn, CommandType.Text, sSql)
