@@ -34,8 +34,8 @@ Partial Public Class clsDataLayer
             Return New DataTable()
 
         Catch ex As Exception
-            ' Any error returns an empty table, the same result as having no active sections.
-            Return New DataTable()
+            ' Errors are rethrown with the original message appended.
+            Throw New Exception("Error retrieving VIA Sections: " & ex.Message)
         Finally
             conn.Close()
         End Try
@@ -57,8 +57,8 @@ Partial Public Class clsDataLayer
 
             Dim result = SqlHelper.ExecuteScalar(conn, CommandType.Text, strSql)
 
-            ' 0 is returned for no matching active row, a NULL Max_Limit, or a failed query,
-            ' as well as for a real zero limit.
+            ' 0 is returned for no matching active row or a NULL Max_Limit, as well as for a
+            ' real zero limit.
             If result IsNot Nothing AndAlso Not IsDBNull(result) Then
                 Return CDec(result)
             End If
@@ -66,7 +66,7 @@ Partial Public Class clsDataLayer
             Return 0
 
         Catch ex As Exception
-            Return 0
+            Throw New Exception("Error retrieving Section Limit: " & ex.Message)
         Finally
             conn.Close()
         End Try
@@ -99,7 +99,7 @@ Partial Public Class clsDataLayer
             Return 0
 
         Catch ex As Exception
-            Return 0
+            Throw New Exception("Error retrieving Total VIA Deductions: " & ex.Message)
         Finally
             conn.Close()
         End Try
