@@ -77,7 +77,7 @@ Partial Public Class clsDataLayer
             Dim strTrNo As String = strTransNo
             Dim objBillDate As Object
             ' An empty bill date is stored as NULL in the header. The stock header calls below
-            ' still run CDate on it.
+            ' also send NULL for it.
             If dtBillDate = "" Then
                 objBillDate = DBNull.Value
             Else
@@ -126,9 +126,9 @@ Partial Public Class clsDataLayer
                 ' Finished goods ("F") use their own stock header procedure. Every other item
                 ' type is saved with the fixed type "G".
                 If strItemType = "F" Then
-                    cmd = fnCreateProcCommand(trans, "Usp_SaveSaleStockFGHdr", strTransNo, strBatchNumber, strJobType, intDocID, strType, Format(dtTransDate, "yyyyMMdd"), strACName, strBillNo, Format(CDate(dtBillDate), "yyyyMMdd"), intLoggedCompanyID, intLoggedPeriodID, If(blnLock_Status = True, 1, 0), strUserID, "N", strChallanNo, strChallanDt.ToString("yyyyMMdd"))
+                    cmd = fnCreateProcCommand(trans, "Usp_SaveSaleStockFGHdr", strTransNo, strBatchNumber, strJobType, intDocID, strType, Format(dtTransDate, "yyyyMMdd"), strACName, strBillNo, If(dtBillDate = "", CObj(DBNull.Value), CObj(Format(CDate(dtBillDate), "yyyyMMdd"))), intLoggedCompanyID, intLoggedPeriodID, If(blnLock_Status = True, 1, 0), strUserID, "N", strChallanNo, strChallanDt.ToString("yyyyMMdd"))
                 Else
-                    cmd = fnCreateProcCommand(trans, "Usp_SaveSalesStockHdr", strTransNo, "G", strJobType, intDocID, strType, Format(dtTransDate, "yyyyMMdd"), strACName, strBillNo, Format(CDate(dtBillDate), "yyyyMMdd"), intLoggedCompanyID, intLoggedPeriodID, If(blnLock_Status = True, 1, 0), strUserID, "N", strChallanNo, strChallanDt.ToString("yyyyMMdd"))
+                    cmd = fnCreateProcCommand(trans, "Usp_SaveSalesStockHdr", strTransNo, "G", strJobType, intDocID, strType, Format(dtTransDate, "yyyyMMdd"), strACName, strBillNo, If(dtBillDate = "", CObj(DBNull.Value), CObj(Format(CDate(dtBillDate), "yyyyMMdd"))), intLoggedCompanyID, intLoggedPeriodID, If(blnLock_Status = True, 1, 0), strUserID, "N", strChallanNo, strChallanDt.ToString("yyyyMMdd"))
                 End If
                 strSQL = cmd.CommandText
                 cmd.ExecuteNonQuery()
@@ -257,12 +257,12 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
             FnLogDlError(ex, strSQL, "clsDataLayer.fnSaveSalesMAH")
-            trans.Rollback()
+            If Not trans Is Nothing Then trans.Rollback()
             fnSaveSalesMAH = False
         Finally
             conn.Close()
         End Try
-        trans.Dispose()
+        If Not trans Is Nothing Then trans.Dispose()
     End Function
     ''' <summary>
     ''' This reads the voucher for strTransNo outside any transaction. Any error returns Nothing
