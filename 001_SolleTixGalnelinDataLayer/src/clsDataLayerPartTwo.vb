@@ -28,7 +28,7 @@ Partial Public Class clsDataLayer
                         strQryForLoad = "USP_GetReportSourceForLEDGERFromTreeGridview " & intLoggedCompanyID & ","
                         ' Dates are sent as quoted day-month-year text with a month name, so
                         ' SQL Server must be able to parse that name.
-                        strQryForLoad = strQryForLoad & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                        strQryForLoad = strQryForLoad & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                         ' Single quotes are doubled so the value stays inside its literal, for
                         ' example A'B becomes A''B.
                         strQryForLoad = strQryForLoad & "'" & Replace(strCriteria, "'", "''") & "',"
@@ -96,8 +96,9 @@ Partial Public Class clsDataLayer
             ' CommandType.Text runs the built string as one batch.
             Return (SqlHelper.ExecuteDataset(conn, CommandType.Text, strQryForLoad))
         Catch ex As Exception
-            ' Any failure, including a failure to connect, returns Nothing and drops the
-            ' exception, so callers must check for Nothing.
+            ' Any failure, including a failure to connect, is logged and returns Nothing, so
+            ' callers must check for Nothing.
+            FnLogDlError(ex, strQryForLoad, "clsDataLayer.fnGetReportSourceForLedger_CrystalReport")
             Return Nothing
         Finally
             conn.Close()
@@ -127,6 +128,7 @@ Partial Public Class clsDataLayer
 
             Return (SqlHelper.ExecuteDataset(conn, CommandType.Text, strQryForLoad))
         Catch ex As Exception
+            FnLogDlError(ex, strQryForLoad, "clsDataLayer.fnGetReportSourceForLedger_CrystalReportNew")
             Return Nothing
         Finally
             conn.Close()
@@ -219,14 +221,15 @@ Partial Public Class clsDataLayer
     ''' Returns the ledger statement grouped by ledger head, always in individual-summary mode.
     ''' </summary>
     Public Function fnGetReportSourceForLedgerStatementGroupByLedgerHead() As DataSet
+        Dim blnPrevIndiSumm As Boolean = blnIsIndiSumm
         Try
             If Conn.State = ConnectionState.Closed Then
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
 
-            ' This sets the shared field and does not restore it, so later queries on the same
-            ' instance also send individual-summary as 1.
+            ' This sets the shared field for this query only; the Finally block restores the
+            ' previous value.
             blnIsIndiSumm = True
             strQry = "USP_GetReportSourceForLEDGERStatementGroupByLedgerHead " & intLoggedCompanyID & ","
             strQry = strQry & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
@@ -238,6 +241,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             Return Nothing
         Finally
+            blnIsIndiSumm = blnPrevIndiSumm
             conn.Close()
         End Try
     End Function
