@@ -1797,7 +1797,7 @@ Public Class clsMessages
     End Function
 
     Function fnValidGLAC() As String
-        strMSG = "Deal date can not be greater than Transaction Date" & vbCrLf
+        strMSG = "Please select a valid GL A/c" & vbCrLf
         Return strMSG
     End Function
 
