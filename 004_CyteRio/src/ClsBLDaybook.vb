@@ -15,8 +15,8 @@ Public Class ClsBLDaybook
     Dim strReportType As String
     ''' <summary>
     ''' Working state for prcShowReportforLedgerStatement: the pivot output, the rows merged so far,
-    ''' and the account list to pivot over. dtnew and dtmerge are created on first use and kept
-    ''' between calls.
+    ''' and the account list to pivot over. dtnew and dtmerge are reset at the start of each call
+    ''' and created on first use.
     ''' </summary>
     Dim dtnew, dtmerge, dtaccname As DataTable               'For Summary Report
     Dim strTransNo As String
@@ -881,13 +881,14 @@ Public Class ClsBLDaybook
     ''' <summary>
     ''' Builds a pivot with one row per account named in AccName and a Dr/Cr column pair per ledger
     ''' head. AccName must be set first, with a "Name" column, or the loop fails on a null table.
-    ''' The result is the class-level dtnew, which this class never clears, so a second call on the
-    ''' same instance adds more rows to the first result. If no account matches any row, nothing is
-    ''' built and the result is Nothing.
+    ''' The result is the class-level dtnew, which each call starts afresh. If no account matches any
+    ''' row, nothing is built and the result is Nothing.
     ''' </summary>
     Public Function prcShowReportforLedgerStatement() As DataTable
         Dim ledger As DataTable = Nothing
         Dim dtprvValue As String = ""
+        dtnew = Nothing
+        dtmerge = Nothing
         With clsDLCash
             .LoggedCompanyId = intComID
             .LoggedPeriodId = intPeriodID
