@@ -644,7 +644,7 @@ Public Class ClsBLOrder
     End Function
     ''' <summary>
     ''' Any exception from the data layer is swallowed and Nothing is returned. Callers must test
-    ''' for Nothing rather than catch. The exception detail is not kept anywhere.
+    ''' for Nothing rather than catch. The exception text is kept in Message.
     ''' </summary>
     Function fnGetSingleOrder() As DataSet
 
@@ -659,6 +659,7 @@ Public Class ClsBLOrder
             End With
             Return dsOrder
         Catch ex As Exception
+            StrMsg = ex.Message
             Return Nothing
         End Try
 
@@ -680,6 +681,7 @@ Public Class ClsBLOrder
             End With
             Return dtTable
         Catch ex As Exception
+            StrMsg = ex.Message
             Return Nothing
         End Try
     End Function
