@@ -264,6 +264,8 @@ Public Class ClsBLService_ExciseVisitActivity
                 fnGetDataForActivityReport = .fnServiceExcise_GetDataForActivityReport()
             End With
         Catch ex As Exception
+            strErrMsg = ex.Message
+            fnGetDataForActivityReport = Nothing
         End Try
     End Function
 
