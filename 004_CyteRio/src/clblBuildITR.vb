@@ -1231,9 +1231,9 @@ Public Class clblBuildITR
         Try
             If dr.Table.Columns.Contains(columnName) AndAlso Not IsDBNull(dr(columnName)) Then
                 Dim dateValue As DateTime = Convert.ToDateTime(dr(columnName))
-                ' In a .NET format pattern, "/" stands for the current culture's date separator,
-                ' so the output follows the thread culture.
-                Return Format(dateValue, "dd/MM/yyyy")
+                ' In a .NET format pattern, "/" stands for the culture's date separator, so the
+                ' invariant culture is used to keep a slash whatever the thread culture.
+                Return dateValue.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             End If
         Catch ex As Exception
             ' Return empty string if error
