@@ -306,7 +306,7 @@ Public Class clblVIADeduction
     End Function
 
     ''' <summary>
-    ''' Any failure returns 0, which looks the same as a year with nothing claimed.
+    ''' Any failure is rethrown, so a returned total always comes from the data layer.
     ''' </summary>
     Function fnGetTotalVIADeductions() As Decimal
         Try
@@ -315,7 +315,7 @@ Public Class clblVIADeduction
                 Return .fnGetTotalVIADeductions(intCoID, strAsstYear)
             End With
         Catch ex As Exception
-            Return 0
+            Throw New Exception("Error in BL Get Total VIA Deductions: " & ex.Message)
         End Try
     End Function
 
