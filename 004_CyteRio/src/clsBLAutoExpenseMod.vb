@@ -242,6 +242,7 @@ Public Class clsBLAutoExpenseMod
                 dt = .fnGetCPCashHead()
             End With
         Catch ex As Exception
+            StrMsg = ex.Message
             dt = Nothing
         End Try
 
@@ -322,6 +323,7 @@ Public Class clsBLAutoExpenseMod
 
             End With
         Catch ex As Exception
+            StrMsg = ex.Message
             dt = Nothing
         End Try
 
@@ -420,6 +422,7 @@ Public Class clsBLAutoExpenseMod
                 fnGetCostCenter = .fnGetCostCenter()
             End With
         Catch ex As Exception
+            StrMsg = ex.Message
             fnGetCostCenter = Nothing
         End Try
 
@@ -448,6 +451,7 @@ Public Class clsBLAutoExpenseMod
                 fnGetDataSourceForAutoExpense = .fnGetDataSourceForAutoExpense()
             End With
         Catch ex As Exception
+            StrMsg = ex.Message
             fnGetDataSourceForAutoExpense = Nothing
         End Try
     End Function
@@ -497,9 +501,9 @@ Public Class clsBLAutoExpenseMod
             dtTemp = .fnGetPreviousEntry()
         End With
         ' Only the first row is read, and an empty result sets the narration to an empty string. A
-        ' DBNull in DBH_Narration cannot be converted to String and raises an exception.
+        ' DBNull in DBH_Narration also gives an empty string.
         If dtTemp.Rows.Count > 0 Then
-            strNarration = dtTemp.Rows(0)("DBH_Narration")
+            strNarration = dtTemp.Rows(0)("DBH_Narration").ToString()
         Else
             strNarration = ""
         End If
@@ -518,7 +522,7 @@ Public Class clsBLAutoExpenseMod
             dtTemp = .fnGetPreviousAcEntry()
         End With
         If dtTemp.Rows.Count > 0 Then
-            strNarration = dtTemp.Rows(0)("DBH_Narration")
+            strNarration = dtTemp.Rows(0)("DBH_Narration").ToString()
         Else
             strNarration = ""
         End If
