@@ -302,7 +302,7 @@ Public Class clsBLBrs
             Else
                 dlBRS.ChequeClearingDate = dtChangedEntries.Rows(i).Item("Clearing Date")
             End If
-            dlBRS.ChequeNo = dtChangedEntries.Rows(i).Item("cheque No")
+            dlBRS.ChequeNo = dtChangedEntries.Rows(i).Item("cheque No").ToString()
             dlBRS.LoggedCompanyId = intComID
             dlBRS.Ac_Name = StrBankAcName
             flag = dlBRS.fnSaveTransForBRS
