@@ -868,10 +868,10 @@ Public Class clsBLCompany
     End Property
     Public Property PersonName() As String
         Get
-            Return strShortName
+            Return strPersonName
         End Get
         Set(value As String)
-            strShortName = value
+            strPersonName = value
         End Set
     End Property
 
