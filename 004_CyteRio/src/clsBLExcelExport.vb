@@ -185,7 +185,7 @@ Public Class clsBLExcelExport
         For Each rowSal As DataRow In dtSalary.Rows
 
             Dim employerName As String = GetSafeString(rowSal, "Employer_Name", "Employer")
-            AddHeaderRow(sheet, rowNum, $"{salCounter}.{salCounter} Salary From {employerName}")
+            AddHeaderRow(sheet, rowNum, $"1.{salCounter} Salary From {employerName}")
             rowNum += 1
 
             Dim taxpayerInfo As String = "Address : " & GetSafeString(rowSal, "Employer_Address", "")
@@ -264,7 +264,7 @@ Public Class clsBLExcelExport
             ' The printed total is the stored Net_Salary. It is not derived from the component
             ' totals above.
             Dim netSalary As Decimal = GetSafeDecimal(rowSal, "Net_Salary")
-            AddAmountRowBold(sheet, rowNum, $"Total Salary ({salCounter}.{salCounter})", netSalary)
+            AddAmountRowBold(sheet, rowNum, $"Total Salary (1.{salCounter})", netSalary)
             rowNum += 2
 
             salCounter += 1
@@ -361,7 +361,7 @@ Public Class clsBLExcelExport
             CreateLTCGSection(sheet, rowNum, ltcgRows)
         End If
 
-        For i As Integer = 0 To 16
+        For i As Integer = 0 To 17
             sheet.AutoSizeColumn(i)
         Next
     End Sub
@@ -767,7 +767,7 @@ Public Class clsBLExcelExport
             row.CreateCell(5).SetCellValue("")
             Dim isRefund As Boolean = False
             ' Without the column, every account shows a blank refund flag.
-            If dtBanks.Columns.Contains("Is_Refund_Account") Then
+            If dtBanks.Columns.Contains("Is_Refund_Account") AndAlso Not IsDBNull(rowBank("Is_Refund_Account")) Then
                 isRefund = CBool(rowBank("Is_Refund_Account"))
             End If
             row.CreateCell(6).SetCellValue(If(isRefund, "Yes", ""))
@@ -1996,7 +1996,7 @@ Public Class clsBLExcelExport
             Dim crAmt As Decimal = If(bal < 0, Math.Abs(bal), 0)
 
             ' Group-break: print sub-total & new IT-Head title
-            If itHead <> currentHead Then
+            If currentHead Is Nothing OrElse itHead <> currentHead Then
                 If currentHead IsNot Nothing Then
                     rowNum += 1
                     Dim rowSubT As IRow = sheet.CreateRow(rowNum)
