@@ -391,7 +391,6 @@ Public Class clsBLInterestCalc
         With clsDL
             .DBName = strdbname
             .LoggedCompanyId = intComID
-            .GrpCompanyId = intPeriodID
             .InterestAC = strInterestAc
             .InterestAcDt = dtInterestAC
             .InterestAcDtforTDS = dtIntACforTDS
