@@ -648,7 +648,7 @@ Public Class clsBLInvestment
             drNew("dbid") = 0
             drNew("account") = dr("Ac_Name")
             dblAmount = CDbl(dr("Amount"))
-            ' A row whose Capgain is False gets no DR_CR value here, so its DR_CR stays DBNull.
+            ' A row whose Capgain is False or DBNull is a credit.
             If Not IsDBNull(dr("Capgain")) Then
                 If dr("Capgain") = True Then
                     If dblAmount < 0 Then
@@ -660,6 +660,8 @@ Public Class clsBLInvestment
                     Else
                         drNew("DR_CR") = "D"
                     End If
+                Else
+                    drNew("DR_CR") = "C"
                 End If
             Else
                 drNew("DR_CR") = "C"
@@ -1869,6 +1871,7 @@ Public Class clsBLInvestment
         Dim valid As Boolean = True
         Dim dt As DataTable = fnGetMappingDT()
         Dim strentrynumber As String = ""
+        Dim strEntryMessage As String = ""
         Dim objsqltnas As System.Data.SqlClient.SqlTransaction = clsDL.fnGetSQLTransaction
         With clsDL
             For intCounter As Integer = 0 To ArrEntries.Count - 1
@@ -1895,6 +1898,7 @@ Public Class clsBLInvestment
                         Else
                             ' The first failing entry stops the loop, and later entries are not
                             ' attempted.
+                            strEntryMessage = objClsBlInvestment.Message
                             valid = False
                             Exit For
                         End If
@@ -1910,6 +1914,7 @@ Public Class clsBLInvestment
                             rmapping("LotNo") = objClsBlInvestment.RefrenceNo
                             dt.Rows.Add(rmapping)
                         Else
+                            strEntryMessage = objClsBlInvestment.Message
                             valid = False
                             Exit For
                         End If
@@ -1917,13 +1922,12 @@ Public Class clsBLInvestment
             Next
             If Not valid Then
                 objsqltnas.Rollback()
-                ' This reads the Message of this object's own data layer. The failing entry's text
-                ' sits in that entry's Message property.
-                If .Message = "" Then
+                ' This reads the Message of the failing entry, kept before the loop ended.
+                If strEntryMessage = "" Then
                     strmessage = "transaction failed."
                     Return False
                 Else
-                    strmessage = .Message
+                    strmessage = strEntryMessage
                     Return False
                 End If
             End If
