@@ -81,7 +81,9 @@ Public Class clsBLJob
             ' and returns False, but scripts already run stay applied.
             For i As Integer = 0 To jobs.Length - 1
                 fInfo = New FileInfo(strActualPath & jobs(i))
-                strQuery = fInfo.OpenText.ReadToEnd
+                Using sr As StreamReader = fInfo.OpenText
+                    strQuery = sr.ReadToEnd
+                End Using
                 clsDataLayer.fnExecuteJob(strQuery)
             Next
         Catch ex As Exception
@@ -108,7 +110,9 @@ Public Class clsBLJob
             clsDataLayer = New clsDataLayer("sbyMaster", clsDataLayer.DataBaseType.SqlServerType)
             For i As Integer = 0 To masterScripts.Length - 1
                 fInfo = New FileInfo(strActualPath & masterScripts(i))
-                strQuery = fInfo.OpenText.ReadToEnd
+                Using sr As StreamReader = fInfo.OpenText
+                    strQuery = sr.ReadToEnd
+                End Using
                 clsDataLayer.fnExecuteJob(strQuery)
             Next
         Catch ex As Exception
@@ -130,6 +134,7 @@ Public Class clsBLJob
         Dim idx1 As Integer = 0
         Dim idx2 As Integer = 0
 
+        Try
         While xr.Read()
             If xr.NodeType = Xml.XmlNodeType.Element Then
                 Select Case xr.Name
@@ -160,7 +165,9 @@ Public Class clsBLJob
                 End Select
             End If
         End While
-        xr.Close()
-        xr = Nothing
+        Finally
+            xr.Close()
+            xr = Nothing
+        End Try
     End Sub
 End Class
