@@ -124,8 +124,7 @@ Public Class clsBLMergeAccountsOrItems
     End Function
 
     ''' <summary>
-    ''' An exception returns False and skips the line that copies Message, so ErrorMessage keeps its
-    ''' value from an earlier merge, or Nothing if there was none. On a normal return, ErrorMessage
+    ''' An exception returns False and ErrorMessage holds the exception's Message. On a normal return, ErrorMessage
     ''' holds the data layer's Message, whether the merge succeeded or not.
     ''' </summary>
     Function fnMergeAccounts() As Boolean
@@ -142,6 +141,7 @@ Public Class clsBLMergeAccountsOrItems
             End With
         Catch ex As Exception
             isMerged = False
+            strMsg = ex.Message
         End Try
         Return isMerged
     End Function
