@@ -217,6 +217,7 @@ Public Class clsBLPeriod
                 ds = .fnGetDataSourceForPeriod()
             End With
         Catch ex As Exception
+            strMessage = ex.Message
             ds = Nothing
         End Try
         Return ds
@@ -237,6 +238,8 @@ Public Class clsBLPeriod
                 strMessage = .Message
             End With
         Catch ex As Exception
+            blnStatus = False
+            strMessage = ex.Message
         Finally
 
         End Try
