@@ -101,7 +101,7 @@ Public Class clsBLReportBuilder
             ' For a group company the procedure prefix gains Grp. For example,
             ' Usp_XLRptSrcFor_Stock becomes Usp_XLRptSrcFor_GrpStock. The property itself is
             ' rewritten, so USPName reads back with the new name.
-            If blnIsGroupCompany = True Then
+            If blnIsGroupCompany = True AndAlso InStr(strUSPName, "Usp_XLRptSrcFor_Grp") = 0 Then
                 strUSPName = Replace(strUSPName, "Usp_XLRptSrcFor_", "Usp_XLRptSrcFor_Grp")
             End If
             ' Single quotes in the criteria are doubled so it stays one T-SQL literal: Name = 'A'
