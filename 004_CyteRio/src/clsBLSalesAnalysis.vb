@@ -3257,11 +3257,12 @@ Public Class clsBLSalesAnalysis
             dtColumn.DefaultValue = 0.0
             dtSource.Columns.Add(dtColumn)
             ' Replacing a zero grand total with 1 keeps the expression from dividing by zero.
-            If dblGrandTotal = 0.0 Then dblGrandTotal = 1
+            Dim dblDivisor As Double = dblGrandTotal
+            If dblDivisor = 0.0 Then dblDivisor = 1
             ' The grand total is written into the expression as a constant. For example, 2500
             ' gives "Total /2500*100", so a row whose Total is 500 shows 20. Later changes to
             ' dblGrandTotal do not reach this column.
-            strColName = "Total /" & dblGrandTotal & "*100"
+            strColName = "Total /" & dblDivisor & "*100"
             ' The new column is the last one at this point, which is why it is addressed by Count
             ' - 1. An expression column is read-only, so nothing may write into "%" afterwards.
             dtSource.Columns(dtSource.Columns.Count - 1).Expression = strColName
@@ -3370,9 +3371,11 @@ Public Class clsBLSalesAnalysis
                     Exit For
                 End If
             Next
-            ' Steps five columns at a time, one group per period, and stops before the trailing
-            ' total column.
-            For i = taxTotalIDX To dtSource.Columns.Count - 3 Step 5
+            ' Steps one group per period, three columns for the sample dispatch layout and five
+            ' otherwise, and stops before the trailing total column.
+            Dim iStep As Integer = 5
+            If strReportType = pbstrItemWiseFieldStaffWiseSampleDisp Then iStep = 3
+            For i = taxTotalIDX To dtSource.Columns.Count - 3 Step iStep
                 For j = 0 To dtSource.Rows.Count - 1
                     ' The last column must still be the horizontal total at this point. This is
                     ' why the routine runs before prcCalcHTotPer appends "%".
@@ -3425,9 +3428,17 @@ Public Class clsBLSalesAnalysis
                 ' Worked example: units at index 2, three columns per period over two periods
                 ' (indexes 2-7), then UnitsTotal at 8 and ValueTotal at 9. Count is 10, so i takes
                 ' 2 and 5. UnitsTotal sums columns 2 and 5, and ValueTotal sums columns 3 and 6.
-                For i = iStartColIndex To dtSource.Columns.Count - 4 Step 3
+                ' With ShowPer outside the sample dispatch layout each period spans five columns,
+                ' and the value column is the third of each group.
+                Dim iStep As Integer = 3
+                Dim iValueOffset As Integer = 1
+                If blnShowPer And strReportType <> pbstrItemWiseFieldStaffWiseSampleDisp Then
+                    iStep = 5
+                    iValueOffset = 2
+                End If
+                For i = iStartColIndex To dtSource.Columns.Count - 4 Step iStep
                     strColName = strColName & dtSource.Columns(i).ColumnName & "+"
-                    strColName1 = strColName1 & dtSource.Columns(i + 1).ColumnName & "+"
+                    strColName1 = strColName1 & dtSource.Columns(i + iValueOffset).ColumnName & "+"
 
                 Next
                 ' Drops the trailing "+". With no matching columns both strings stay empty and the
@@ -3468,9 +3479,9 @@ Public Class clsBLSalesAnalysis
                     End If
                 ElseIf blnShowPer Then
                     strColName = ""
-                    ' With ShowPer the other reports add every fourth column, starting from the
+                    ' With ShowPer the other reports add every fifth column, starting from the
                     ' first units column.
-                    For i = iStartColIndex To dtSource.Columns.Count - 4 Step 4
+                    For i = iStartColIndex To dtSource.Columns.Count - 4 Step 5
                         strColName = strColName & dtSource.Columns(i).ColumnName & "+"
                     Next
                 Else
@@ -3500,9 +3511,9 @@ Public Class clsBLSalesAnalysis
                 Next
                 If blnShowPer Then
                     strColName1 = ""
-                    ' With ShowPer every fourth column is summed, stopping three short of the end
+                    ' With ShowPer every fifth column is summed, stopping three short of the end
                     ' so the new "Total" column is not included in its own sum.
-                    For i = taxTotalIDX1 To dtSource.Columns.Count - 3 Step 4
+                    For i = taxTotalIDX1 To dtSource.Columns.Count - 3 Step 5
                         strColName1 = strColName1 & dtSource.Columns(i).ColumnName & "+"
                     Next
                 Else
