@@ -299,6 +299,7 @@ Public Class clsBLSalesPurchReports
                 Return .fnGetFinalAccounts
             End With
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("fnGetFinalAccounts: " & ex.ToString())
             Return Nothing
         End Try
     End Function
@@ -494,6 +495,7 @@ Public Class clsBLSalesPurchReports
         Catch ex As Exception
             ' Any failure discards the partly merged table, so callers get Nothing, never a
             ' partial result.
+            System.Diagnostics.Trace.TraceError("fnGetReportSourceForBalanceAnalysis: " & ex.ToString())
             dtFinal = Nothing
         End Try
         Return dtFinal
