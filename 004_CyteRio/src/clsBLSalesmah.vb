@@ -175,6 +175,7 @@ Public Class clsBLSalesmah
 
     Public Function fnGetPrevTaxAc() As DataTable
         Dim dtData As New DataTable
+        clsDLPayment = New SolleTix.Galnelin.DataLayer.clsDataLayer
         With clsDLPayment
             .DBName = strdbname
             .Ac_Name = strACName
@@ -1366,6 +1367,7 @@ Public Class clsBLSalesmah
     Public Function fnGetItemRate() As Double
         clsDLPayment = New SolleTix.Galnelin.DataLayer.clsDataLayer
         With clsDLPayment
+            .DBName = strdbname
             .ItemName = strItemName
             .Ac_Name = strACName
             Return .fnGetItemRateForMAH
@@ -2320,6 +2322,7 @@ Public Class clsBLSalesmah
         Dim dtData As New DataSet
 
         Try
+            clsDLPayment = New SolleTix.Galnelin.DataLayer.clsDataLayer
             With clsDLPayment
                 .DBName = strdbname
                 .LoggedCompanyId = intLoggedInCompanyId
