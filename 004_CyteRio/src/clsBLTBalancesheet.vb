@@ -181,6 +181,7 @@ Public Class clsBLTBalancesheet
                 TempDs = .fnGetReportSourceForBLS()
             End With
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("fnGetReportSourceForBLS: " & ex.ToString())
             TempDs = Nothing
             Return TempDs
         End Try
