@@ -58,7 +58,7 @@ Public Class clsBLTicker
             Return blnNetWorking
         End Get
         Set(ByVal value As Boolean)
-            blnNetWorking = False
+            blnNetWorking = value
 
         End Set
     End Property
