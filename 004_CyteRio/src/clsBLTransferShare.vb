@@ -174,6 +174,7 @@ Public Class clsBLTransferShare
                 blnScript = .blnScript
             End With
         Catch ex As Exception
+            blnResult = False
         End Try
         Return dsResult
     End Function
@@ -257,6 +258,8 @@ Public Class clsBLTransferShare
                 .Ac_Name = strACName
                 .ACNameTable = dtACName
                 dtResult = .fnTranceFerOS
+                ' fnTranceFerOS leaves Result True when it fails; its failure is a Nothing table.
+                blnResult = .Result AndAlso dtResult IsNot Nothing
                 dtEx = .Ex
             End With
         Catch ex As Exception
