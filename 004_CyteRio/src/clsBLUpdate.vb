@@ -420,7 +420,7 @@ Public Class clsBLUpdate
         sql = System.Text.RegularExpressions.Regex.Replace(sql, "\r(?!\n)", Chr(10))
         ' Split on GO (word on its own line), handle \r\n and \n
         Dim strBatches() As String = System.Text.RegularExpressions.Regex.Split(
-            sql, "\r?\nGO[ \t]*\r?\n", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            sql, "\r?\nGO[ \t]*(?:\r?\n|$)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         Dim strConnString As String = fngetconnectionString(strTargetDb)
         Using conn As New SqlClient.SqlConnection(strConnString)
             conn.Open()
@@ -682,7 +682,7 @@ CheckForRunningApp:
 
         If blnFlag Then
             setStatus("Copy Update...", status.Copy)
-            If fnCopyDirectory(strExtractionPath + "\Personal_Pack\", strApplicationPath + "Personal_Pack\", True) Then
+            If Not fnCopyDirectory(strExtractionPath + "\Personal_Pack\", strApplicationPath + "Personal_Pack\", True) Then
                 blnFlag = False
                 setStatus("Unable to copy update...", status.None)
             End If
@@ -858,7 +858,7 @@ CheckForRunningApp:
 
             If blnFlag Then
                 setStatus("Copy update...", status.Copy)
-                If fnCopyDirectory(strExtractionPath + "\Personal_Pack\", strApplicationPath + "Personal_Pack\", True) Then
+                If Not fnCopyDirectory(strExtractionPath + "\Personal_Pack\", strApplicationPath + "Personal_Pack\", True) Then
                     blnFlag = False
                     setStatus("Unable to copy update...", status.None)
                 End If
@@ -987,12 +987,15 @@ CheckForRunningApp:
                 Next
                 For Each sbdir In Directory.GetDirectories(SourcePath)
                     Dim dirinfo As New DirectoryInfo(sbdir)
-                    fnCopyDirectory(sbdir, DestinationPath & dirinfo.Name, overwriteexisting)
+                    If Not fnCopyDirectory(sbdir, DestinationPath & dirinfo.Name, overwriteexisting) Then
+                        Return False
+                    End If
                 Next
             End If
         Catch ex As Exception
             Return False
         End Try
+        Return True
     End Function
     Private Function FnHasupdateLocal(ByVal clsjob As clsBLJob) As Boolean
         Dim blnFlag As Boolean
