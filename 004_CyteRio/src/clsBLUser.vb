@@ -250,6 +250,7 @@ Public Class clsBLUser
             clsDataLayer.Id = CInt(intUserId)
             Return clsDataLayer.fnGetUserMainRights()
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("fnGetUserMainRights: " & ex.ToString())
             Return Nothing
         End Try
     End Function
@@ -260,6 +261,7 @@ Public Class clsBLUser
             clsDataLayer.DBName = strdbname
             Return clsDataLayer.fnGetUserRights()
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("fnGetUserRights: " & ex.ToString())
             Return Nothing
         End Try
     End Function
@@ -269,6 +271,7 @@ Public Class clsBLUser
             clsDataLayer.DBName = strdbname
             Return clsDataLayer.fnGetUserActAcess(intId)
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("fnGetUserActAcess: " & ex.ToString())
             Return Nothing
         End Try
     End Function
