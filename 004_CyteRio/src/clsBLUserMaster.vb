@@ -303,6 +303,7 @@ Public Class clsBLUserMaster
         Try
             Return Dl.fnGetReminderUsers()
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("fnGetReminderUsers: " & ex.ToString())
             Return Nothing
         End Try
     End Function
@@ -314,6 +315,7 @@ Public Class clsBLUserMaster
                 Return .fnGetProjectDesignation()
             End With
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("fnGetProjectDesignation: " & ex.ToString())
             Return Nothing
         End Try
     End Function
