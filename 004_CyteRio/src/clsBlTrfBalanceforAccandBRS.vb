@@ -73,10 +73,10 @@ Public Class clsBlTrfBalanceforAccandBRS
             .Type = strType
             .UserId = CStr(intUserId)
             .DMID = intDMID
-            If Not strCompanyNames = "" Then
-                strCompanyNames = " WHERE  CO_ShortName in " & strCompanyNames
-            End If
             .CompanyNames = strCompanyNames
+            If Not strCompanyNames = "" Then
+                .CompanyNames = " WHERE  CO_ShortName in " & strCompanyNames
+            End If
 
             Return .fnTransferBalanceforAccandBRS
         End With
@@ -88,7 +88,7 @@ Public Class clsBlTrfBalanceforAccandBRS
         Dim _settings As New AppSettingsReader
         Try
             Dim name As String
-            name = Now.ToString("yyyyMMddhhmmss") & "B4T"
+            name = Now.ToString("yyyyMMddHHmmss") & "B4T"
             clsbackuprestore = New clsBLDatabaseBackup
             With clsbackuprestore
                 .DBName = dbName
