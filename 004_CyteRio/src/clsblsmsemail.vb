@@ -144,7 +144,6 @@ Public Class clsblSmsEmail
                 .UserId = strUserID
                 .Ref = intRef
                 intStatus = .FnAddToQue()
-                Exit For
             Next
         End With
         Return intStatus
