@@ -72,10 +72,9 @@ Public Class Triggers
             fnSetConnection(conn)
 
             If ReadText Then
-                ' The scalar subquery expects at most one syscomments row per trigger. SQL Server
-                ' raises an error when more come back, and that error reaches the caller as the
-                ' rethrown exception below.
-                _strSql = "select so.id,so.name,(select text from syscomments where id in (so.id))as text   from sysobjects so where so.xtype='TR' and so.category=0 and parent_obj =" & tableId
+                ' The subquery joins every syscomments row of a trigger, in colid order, into one
+                ' text value.
+                _strSql = "select so.id,so.name,(select sc.text as [text()] from syscomments sc where sc.id = so.id order by sc.colid for xml path(''), type).value('.','nvarchar(max)')as text   from sysobjects so where so.xtype='TR' and so.category=0 and parent_obj =" & tableId
             Else
                 _strSql = "select so.id,so.name   from sysobjects so where so.xtype='TR' and so.category=0 and parent_obj =" & tableId
             End If
@@ -285,7 +284,7 @@ Public Class View
                 ' chunk, which FillData joins by name.
                 _strSql = "SELECT so.id,so.name ,sc.text from sysobjects so " & _
                           " INNER JOIN syscomments sc ON so.id = sc.id " & _
-                          " WHERE so.xtype='V' AND so.category=0"
+                          " WHERE so.xtype='V' AND so.category=0 ORDER BY so.id, sc.colid"
             Else
                 _strSql = "SELECT so.id,so.name from sysobjects so " & _
                          " WHERE so.xtype='V' AND so.category=0"
