@@ -80,7 +80,7 @@ Public Class Functions
 
                 ' syscomments can hold an object's source in several rows, so one function can
                 ' come back as several rows here.
-                _strSql = "SELECT so.id,so.name,sc.text from sysobjects so 	INNER JOIN syscomments sc ON so.id = sc.id  WHERE so.xtype='FN' AND so.category=0"
+                _strSql = "SELECT so.id,so.name,sc.text from sysobjects so 	INNER JOIN syscomments sc ON so.id = sc.id  WHERE so.xtype='FN' AND so.category=0 ORDER BY so.id, sc.colid"
             Else
                 _strSql = "SELECT so.id,so.name from sysobjects so 	WHERE so.xtype='FN' AND so.category=0"
             End If
