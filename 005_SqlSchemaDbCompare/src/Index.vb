@@ -96,7 +96,7 @@ Public Class Index
                        & ",(select [name] as colName from syscolumns where id =sis.id and colid=sis.Colid )as colName  from  " _
                        & " sysindexkeys sis left outer JOIN sysindexes  si on sis.id = si.id and sis.indid =si.indid " _
                        & "inner join sysobjects so on sis.id =so.id  " _
-                       & "where si.id =" & ParentId
+                       & "where si.id =" & ParentId & " order by sis.indid, sis.keyno"
 
             DtIndex = SqlHelper.ExecuteDataset(conn, CommandType.Text, _strSql)
             If DtIndex Is Nothing Then
