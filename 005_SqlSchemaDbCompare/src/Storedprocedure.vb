@@ -72,7 +72,7 @@ Public Class Storedprocedure
             If ReadText = True Then
                 ' A long procedure spans several syscomments rows, so it returns several rows with
                 ' the same id and name.
-                _strSql = "SELECT so.id,so.name ,sc.text from sysobjects so 	INNER JOIN syscomments sc ON so.id = sc.id  WHERE so.xtype='P' AND so.category=0"
+                _strSql = "SELECT so.id,so.name ,sc.text from sysobjects so 	INNER JOIN syscomments sc ON so.id = sc.id  WHERE so.xtype='P' AND so.category=0 ORDER BY so.id, sc.number, sc.colid"
             Else
                 _strSql = "SELECT so.id,so.name  from sysobjects so   WHERE so.xtype='P' AND so.category=0"
 
