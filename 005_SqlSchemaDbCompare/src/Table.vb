@@ -17,6 +17,7 @@ Public Class Table
     Private _constraints As Constraints
     Private _triggers As Hashtable
     Private _sortedColumns As New List(Of Columns)
+    Private _sortVisiting As New List(Of String)
     ''' <summary>
     ''' Referential action text for which no ON UPDATE or ON DELETE clause is written.
     ''' </summary>
@@ -200,13 +201,17 @@ Public Class Table
                 ' Constraint, index and foreign-key views are all narrowed to this table before
                 ' the single FillData call and cleared only after it.
                 dtConstraints.DefaultView.RowFilter = "parent_obj=" & _Table.Id
+                Dim _dtIndexView As DataTable = Nothing
+                Dim _dtFkeyView As DataTable = Nothing
                 If Not dtIndex Is Nothing Then
                     dtIndex.DefaultView.RowFilter = "id=" & _Table.Id
+                    _dtIndexView = dtIndex.DefaultView.ToTable
                 End If
                 If Not dtFkey Is Nothing Then
                     dtFkey.DefaultView.RowFilter = "parent_obj=" & _Table.Id
+                    _dtFkeyView = dtFkey.DefaultView.ToTable
                 End If
-                _Table._constraints = _Constraint.FillData(dtConstraints.DefaultView.ToTable, conn, dtIndex.DefaultView.ToTable, dtFkey.DefaultView.ToTable)
+                _Table._constraints = _Constraint.FillData(dtConstraints.DefaultView.ToTable, conn, _dtIndexView, _dtFkeyView)
                 If Not dtIndex Is Nothing Then
                     dtIndex.DefaultView.RowFilter = ""
                 End If
@@ -607,12 +612,17 @@ a0:
             Exit Sub
         End If
         If tempTable.Constraints.FOREIGN_KEY.Count <> 0 Then
+            If _sortVisiting.Contains(tempTable.Name) Then
+                Exit Sub
+            End If
+            _sortVisiting.Add(tempTable.Name)
             Dim j As Integer
             For j = 0 To tempTable.Constraints.FOREIGN_KEY.Count - 1
                 If Not tempTable.Name = tempTable.Constraints.FOREIGN_KEY(j).RTableName Then
                     sortR(hTable(tempTable.Constraints.FOREIGN_KEY(j).RTableName), lstTable, hTable)
                 End If
             Next
+            _sortVisiting.Remove(tempTable.Name)
 
             Dim Count As Integer = -1
             Dim i As Integer
