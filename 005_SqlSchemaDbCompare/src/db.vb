@@ -33,6 +33,7 @@ Public Class db
     Private _dtIndex As DataTable
     Private _dtFkey As DataTable
     Private _dtDepends As DataTable
+    Private _dependsInProgress As New List(Of String)
 
 
     'Constructor
@@ -361,6 +362,10 @@ Public Class db
         If fun.Depends Is Nothing Then
             Exit Sub
         End If
+        If _dependsInProgress.Contains("F:" & fun.Name) Then
+            Exit Sub
+        End If
+        _dependsInProgress.Add("F:" & fun.Name)
         For Each depends As depends In fun.Depends.Values
             Select Case depends.Type
                 Case ObjectType.Functions
@@ -390,6 +395,7 @@ Public Class db
                     End If
             End Select
         Next
+        _dependsInProgress.Remove("F:" & fun.Name)
     End Sub
 
 
@@ -398,6 +404,10 @@ Public Class db
         If currentView.Depends Is Nothing Then
             Exit Sub
         End If
+        If _dependsInProgress.Contains("V:" & currentView.Name) Then
+            Exit Sub
+        End If
+        _dependsInProgress.Add("V:" & currentView.Name)
         For Each depends As depends In currentView.Depends.Values
             Select Case depends.Type
                 Case ObjectType.view
@@ -427,6 +437,7 @@ Public Class db
                     End If
             End Select
         Next
+        _dependsInProgress.Remove("V:" & currentView.Name)
     End Sub
 
     'This function compare the dependencies child storedProce and add child object for merge.
@@ -434,6 +445,10 @@ Public Class db
         If storedProc.Depends Is Nothing Then
             Exit Sub
         End If
+        If _dependsInProgress.Contains("P:" & storedProc.Name) Then
+            Exit Sub
+        End If
+        _dependsInProgress.Add("P:" & storedProc.Name)
         For Each depends As depends In storedProc.Depends.Values
             Select Case depends.Type
                 Case ObjectType.StoredProcedure
@@ -463,6 +478,7 @@ Public Class db
                     End If
             End Select
         Next
+        _dependsInProgress.Remove("P:" & storedProc.Name)
     End Sub
 
     'This function drops the triggers of the target DB and recreates the triggers of this DB there.
@@ -663,20 +679,21 @@ Public Class db
                 _conn = StandardFunction.fnSetConnection(_conn, _connString)
                 _conn.Open()
             End If
-            ' Pads every " GO" onto its own line before splitting on "GO", so each batch is run by
-            ' itself. Example: "A GO B GO" splits into "A", "B" and a trailing blank piece.
-            value = Replace(value, " GO", ControlChars.CrLf & " GO " & ControlChars.CrLf)
+            ' Pads every GO keyword onto its own line before splitting on lines holding only GO, so
+            ' each batch is run by itself. Example: "A GO B GO" splits into "A", "B" and a trailing blank piece.
+            value = Regex.Replace(value, "\sGO\b", ControlChars.CrLf & " GO " & ControlChars.CrLf)
             Dim str As Object
-            str = Split(value, "GO")
+            str = Regex.Split(value, "^\s*GO\s*$", RegexOptions.Multiline)
             ' Stops one short of the last piece, so only text that is followed by a GO is
             ' executed. A value that does not end with GO never runs its last batch.
             For i As Integer = 0 To (UBound(str) - 1)
-                ' A failing batch is dropped without logging so the batches after it still run.
+                ' A failing batch is logged and skipped so the batches after it still run.
                 Try
                     value = str(i)
                     ' Runs on Me.Conn, which was opened above, unlike AddObject and Drop.
                     SqlHelper.ExecuteNonQuery(Me.Conn, CommandType.Text, value)
                 Catch ex As Exception
+                    Log.write(ex.Message)
                 End Try
 
             Next
