@@ -47,7 +47,7 @@ Public Class depends
             Dim _ds As New DataSet
             StandardFunction.fnSetConnection(conn)
             ' Returns the objects that parentId depends on, limited to xtypes FN, P and V.
-            _strSql = "select id,name,xtype from sysobjects where id in (select depid from sysdepends where id = @parentId)and xtype in ('FN','P','V')"
+            _strSql = "select id as depid,name,xtype from sysobjects where id in (select depid from sysdepends where id = @parentId)and xtype in ('FN','P','V')"
             Dim p As New SqlParameter("@parentId", SqlDbType.Int)
             p.Value = parentId
 
@@ -124,7 +124,7 @@ Public Class depends
                 temptype = Convert.ToString(_Tempdt.Rows(i)("xtype"))
             End If
             ' An xtype other than these leaves Type at its default value.
-            Select Case temptype.ToLower()
+            Select Case temptype.Trim().ToLower()
                 Case "fn"
                     _objdepends.Type = ObjectType.Functions
                 Case "v"
