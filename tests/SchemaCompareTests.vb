@@ -88,6 +88,16 @@ Public Class SchemaCompareTests
         Assert.Contains("BATCH" & vbTab & "Drop procedure usp_OldReport", sql)
     End Sub
 
+    <Fact>
+    Public Sub TablesThatReferenceEachOtherAreSortedOnceEach()
+        Dim fks = Dt(FkNames, R(1, 11, "FK_A_B", 1, 2, 1, 2, 1, "A", "B", "BId", "Id", "NO_ACTION", "NO_ACTION"),
+                     R(2, 12, "FK_B_A", 2, 1, 1, 2, 1, "B", "A", "AId", "Id", "NO_ACTION", "NO_ACTION"))
+        Dim d As New db("Server=localhost;Database=A")
+        d.Tables = Load(Dt(TabNames, R(1, "A", 0, 0, 0), R(2, "B", 0, 0, 0)), Dt(ColNames), fks:=fks)
+        d.SortTable()
+        Assert.Equal(New List(Of String) From {"A", "B"}, d.SortedTable.ConvertAll(Function(t) t.Name).OrderBy(Function(n) n).ToList())
+    End Sub
+
     <Theory>
     <InlineData("CREATE PROCEDURE dbo.p AS SELECT 1", ObjectType.StoredProcedure, "ALTER PROCEDURE  dbo.p")>
     <InlineData("create proc p as select 1", ObjectType.StoredProcedure, "ALTER PROC  p")>
