@@ -65,14 +65,14 @@ Partial Public Class clsDataLayer
             If dtChqDate = "" Then
                 strQry = strQry & "NULL,"
             Else
-                ' The month abbreviation in dd-MMM-yyyy here uses the invariant culture; the CDate
-                ' parses and the other dd-MMM-yyyy dates below use the current culture.
+                ' The month abbreviation in dd-MMM-yyyy here and at the other dd-MMM-yyyy dates
+                ' below uses the invariant culture; the CDate parses use the current culture.
                 strQry = strQry & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
             End If
             If dtChqClDate = "" Then
                 strQry = strQry & "NULL,"
             Else
-                strQry = strQry & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy") & "',"
+                strQry = strQry & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
             End If
             ' Booleans become the literals 1 and 0. The arguments are positional, so their order
             ' here has to match the procedure's parameter list exactly.
@@ -99,7 +99,7 @@ Partial Public Class clsDataLayer
                 'if not from bankentry formtype BP,BR etc
                 If dtEntryDetails Is Nothing Then
                     strQry = "Usp_SavePaymentDtl  '" & Replace(strTransNo, "'", "''") & "', '" & Replace(Left(strImDrCr, 1), "'", "''") & "', "
-                    strQry = strQry & dblImAmt & ",'" & Replace(strImAc, "'", "''") & "','" & Replace(strACName, "'", "''") & "','" & Replace(strImNarr, "'", "''") & "',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                    strQry = strQry & fnSqlNumber(dblImAmt) & ",'" & Replace(strImAc, "'", "''") & "','" & Replace(strACName, "'", "''") & "','" & Replace(strImNarr, "'", "''") & "',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                     strQry = strQry & ", 0,0,0,0,'','', "
 
                     strQry = strQry & "Null"
@@ -131,7 +131,7 @@ Partial Public Class clsDataLayer
                                     ElseIf drPayrow.Item("Challan_Dt") = "" Then
                                         strQry = strQry & "null,"
                                     Else
-                                        strQry = strQry & "'" & CDate(drPayrow.Item("Challan_Dt")).ToString("dd-MMM-yyyy") & "',"
+                                        strQry = strQry & "'" & CDate(drPayrow.Item("Challan_Dt")).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
                                     End If
                                     If IsDBNull(drPayrow.Item("TDSNature")) Then
                                         strQry = strQry & "null,"
@@ -167,8 +167,8 @@ Partial Public Class clsDataLayer
                                     End If
                                     ' TDSNature was written with a trailing comma, so the document
                                     ' type starts the next argument with no separator of its own.
-                                    strQry = strQry & intDocID & "," & dblCessPer & "," & dblCessAmt & ","
-                                    strQry = strQry & dblTdsSur & ",'" & Replace(IIf(IsDBNull(drPayrow.Item("Cheque_No")), "", drPayrow.Item("Cheque_No")), "'", "''") & "',"
+                                    strQry = strQry & intDocID & "," & fnSqlNumber(dblCessPer) & "," & fnSqlNumber(dblCessAmt) & ","
+                                    strQry = strQry & fnSqlNumber(dblTdsSur) & ",'" & Replace(IIf(IsDBNull(drPayrow.Item("Cheque_No")), "", drPayrow.Item("Cheque_No")), "'", "''") & "',"
                                     'above line for cheque no in payment table
                                     If strMainCC <> "" Then
 
@@ -212,7 +212,7 @@ Partial Public Class clsDataLayer
                                     ElseIf drPayrow.Item("Challan_Dt") = "" Then
                                         strQry = strQry & "null,"
                                     Else
-                                        strQry = strQry & "'" & CDate(drPayrow.Item("Challan_Dt")).ToString("dd-MMM-yyyy") & "',"
+                                        strQry = strQry & "'" & CDate(drPayrow.Item("Challan_Dt")).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
                                     End If
                                     If IsDBNull(drPayrow.Item("TDSNature")) Then
                                         strQry = strQry & "null,"
@@ -236,7 +236,7 @@ Partial Public Class clsDataLayer
                                     Else
                                         dblCessAmt = 0
                                     End If
-                                    strQry = strQry & intDocID & "," & dblCessPer & "," & dblCessAmt & ","
+                                    strQry = strQry & intDocID & "," & fnSqlNumber(dblCessPer) & "," & fnSqlNumber(dblCessAmt) & ","
                                     strQry = strQry & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("sur_amt")), 0, drPayrow.Item("sur_amt"))) & ",'" & Replace(drPayrow.Item("Cheque_No"), "'", "''") & "',"
                                     'above line for cheque no in payment table
                                     If strMainCC <> "" Then
@@ -281,14 +281,14 @@ Partial Public Class clsDataLayer
                         ' narration come from the strIm fields.
                         drPayrow = dtentry.Rows(intentry)
                         strQry = "Usp_SavePaymentDtl  '" & Replace(strTransNo, "'", "''") & "', '" & Replace(Left(strImDrCr, 1), "'", "''") & "', "
-                        strQry = strQry & dblImAmt & ",'" & Replace((strImAc), "'", "''") & "','" & Replace(strACName, "'", "''") & "','" & Replace((strImNarr), "'", "''") & "',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                        strQry = strQry & fnSqlNumber(dblImAmt) & ",'" & Replace((strImAc), "'", "''") & "','" & Replace(strACName, "'", "''") & "','" & Replace((strImNarr), "'", "''") & "',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                         If dtEntryDetails.Columns.Count > 12 Then
                             strQry = strQry & "," & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("Gross_Amt")), 0, drPayrow.Item("Gross_Amt"))) & "," & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("Tds_Per")), 0, drPayrow.Item("Tds_Per"))) & "," & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("Sur_Per")), 0, drPayrow.Item("Sur_Per"))) & "," & fnSqlNumber(IIf(IsDBNull(drPayrow.Item("TDS_Amt")), 0, drPayrow.Item("TDS_Amt")))
                             strQry = strQry & ",'" & Replace(IIf(IsDBNull(drPayrow.Item("Challan_No")), "", drPayrow.Item("Challan_No")), "'", "''") & "','" & Replace(IIf(IsDBNull(drPayrow.Item("Bank")), "", drPayrow.Item("Bank")), "'", "''") & "',"
                             If IsDBNull(drPayrow.Item("Challan_Dt")) OrElse drPayrow.Item("Challan_Dt") = "" Then
                                 strQry = strQry & "null,"
                             Else
-                                strQry = strQry & "'" & CDate(drPayrow.Item("Challan_Dt")).ToString("dd-MMM-yyyy") & "',"
+                                strQry = strQry & "'" & CDate(drPayrow.Item("Challan_Dt")).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
                             End If
                             If IsDBNull(drPayrow.Item("TDSNature")) Then
                                 strQry = strQry & "null,"
@@ -372,16 +372,16 @@ Partial Public Class clsDataLayer
                         blnIsSystemEntry = True
                         ' The journal header amount is dblTds, the last TDS row's amount, or 0
                         ' when no TDS row exists. The header is still saved in that case.
-                        strQry = "Execute Usp_CallSaveDayBookHdr '" & Replace(strTransNoJv, "'", "''") & "', " & intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & dblTds & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
+                        strQry = "Execute Usp_CallSaveDayBookHdr '" & Replace(strTransNoJv, "'", "''") & "', " & intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(dblTds) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
                         If dtChqDate = "" Then
                             strQry = strQry & "NULL,"
                         Else
-                            strQry = strQry & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy") & "',"
+                            strQry = strQry & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
                         End If
                         If dtChqClDate = "" Then
                             strQry = strQry & "NULL,"
                         Else
-                            strQry = strQry & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy") & "',"
+                            strQry = strQry & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
                         End If
 
                         'If cc then take transno=strgrtransno
@@ -440,7 +440,7 @@ Partial Public Class clsDataLayer
                                             If IsDBNull(drjvrow.Item("Challan_Dt")) OrElse drjvrow.Item("Challan_Dt") = "" Then
                                                 strQry = strQry & "null,"
                                             Else
-                                                strQry = strQry & "'" & CDate(drjvrow.Item("Challan_Dt")).ToString("dd-MMM-yyyy") & "',"
+                                                strQry = strQry & "'" & CDate(drjvrow.Item("Challan_Dt")).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
                                             End If
                                             If IsDBNull(drjvrow.Item("TDSNature")) Then
                                                 strQry = strQry & "null,"
@@ -490,14 +490,14 @@ Partial Public Class clsDataLayer
                                 Dim drJvForTdsImport As DataRow
                                 drJvForTdsImport = drJvForTds.Rows(0)
                                 strQry = "Usp_SavePaymentDtl  '" & Replace(strTransNoJv, "'", "''") & "', '" & Replace(Left(strImDrCr, 1), "'", "''") & "', "
-                                strQry = strQry & dblImAmt & ",'" & Replace((strImAc), "'", "''") & "','" & Replace(strACName, "'", "''") & "','" & Replace((strImNarr), "'", "''") & "',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                                strQry = strQry & fnSqlNumber(dblImAmt) & ",'" & Replace((strImAc), "'", "''") & "','" & Replace(strACName, "'", "''") & "','" & Replace((strImNarr), "'", "''") & "',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                                 If dtEntryDetails.Columns.Count > 12 Then
                                     strQry = strQry & "," & fnSqlNumber(IIf(IsDBNull(drJvForTdsImport.Item("Gross_Amt")), 0, drJvForTdsImport.Item("Gross_Amt"))) & "," & fnSqlNumber(IIf(IsDBNull(drJvForTdsImport.Item("Tds_Per")), 0, drJvForTdsImport.Item("Tds_Per"))) & "," & fnSqlNumber(IIf(IsDBNull(drJvForTdsImport.Item("Sur_Per")), 0, drJvForTdsImport.Item("Sur_Per"))) & "," & fnSqlNumber(IIf(IsDBNull(drJvForTdsImport.Item("TDS_Amt")), 0, drJvForTdsImport.Item("TDS_Amt")))
                                     strQry = strQry & ",'" & Replace(IIf(IsDBNull(drJvForTdsImport.Item("Challan_No")), "", drJvForTdsImport.Item("Challan_No")), "'", "''") & "','" & Replace(IIf(IsDBNull(drJvForTdsImport.Item("Bank")), "", drJvForTdsImport.Item("Bank")), "'", "''") & "',"
                                     If IsDBNull(drJvForTdsImport.Item("Challan_Dt")) Or drJvForTdsImport.Item("Challan_Dt") = "" Then
                                         strQry = strQry & "null,"
                                     Else
-                                        strQry = strQry & "'" & CDate(drJvForTdsImport.Item("Challan_Dt")).ToString("dd-MMM-yyyy") & "',"
+                                        strQry = strQry & "'" & CDate(drJvForTdsImport.Item("Challan_Dt")).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
                                     End If
 
                                     'Added for Importing PaymentEntry 
@@ -689,7 +689,7 @@ Partial Public Class clsDataLayer
                                     ' Every ageing line gets the same dblRNetAmt, dblRServTax,
                                     ' dblRCess and dblRKKCess values, not values taken from its
                                     ' own row.
-                                    strQry = "Execute USP_UpdateOSforNetandServTax " & intDocID & ", '" & Replace(strTransNo, "'", "''") & "', '" & Replace(.Item("Account"), "'", "''") & "', " & intLoggedCompanyID & "," & dblRNetAmt & "," & dblRServTax & "," & dblRCess & "," & dblRKKCess
+                                    strQry = "Execute USP_UpdateOSforNetandServTax " & intDocID & ", '" & Replace(strTransNo, "'", "''") & "', '" & Replace(.Item("Account"), "'", "''") & "', " & intLoggedCompanyID & "," & fnSqlNumber(dblRNetAmt) & "," & fnSqlNumber(dblRServTax) & "," & fnSqlNumber(dblRCess) & "," & fnSqlNumber(dblRKKCess)
                                     SqlHelper.ExecuteNonQuery(Transaction, CommandType.Text, strQry)
                                 End With
                             End If
@@ -762,9 +762,9 @@ Partial Public Class clsDataLayer
                             ' The party is always the first detail row's account. dblAmount still
                             ' holds the voucher amount here because the ageing loop below has not
                             ' run yet.
-                            strQry = "Execute USP_InsertOSForProf  '" & Replace(strTransNo, "'", "''") & "', '" & Replace(drProfSuppl.Item("Account"), "'", "''") & "','D'," & dblAmount & " ,0," & intLoggedCompanyID & "," & dblProfNetAmt & "," & dblProfServTax & "," & dblProfCess & "," & dblProfKKCess
+                            strQry = "Execute USP_InsertOSForProf  '" & Replace(strTransNo, "'", "''") & "', '" & Replace(drProfSuppl.Item("Account"), "'", "''") & "','D'," & fnSqlNumber(dblAmount) & " ,0," & intLoggedCompanyID & "," & fnSqlNumber(dblProfNetAmt) & "," & fnSqlNumber(dblProfServTax) & "," & fnSqlNumber(dblProfCess) & "," & fnSqlNumber(dblProfKKCess)
                             SqlHelper.ExecuteNonQuery(Transaction, CommandType.Text, strQry)
-                            strQry = "Execute USP_InsertinDaybookinvoiceProf  '" & Replace(strTransNo, "'", "''") & "', " & intLoggedCompanyID & "," & dblProfNetAmt & "," & dblProfServTax & "," & dblProfCess & ",'" & Replace(drProfSuppl.Item("Account"), "'", "''") & "','0001'," & dblProfKKCess
+                            strQry = "Execute USP_InsertinDaybookinvoiceProf  '" & Replace(strTransNo, "'", "''") & "', " & intLoggedCompanyID & "," & fnSqlNumber(dblProfNetAmt) & "," & fnSqlNumber(dblProfServTax) & "," & fnSqlNumber(dblProfCess) & ",'" & Replace(drProfSuppl.Item("Account"), "'", "''") & "','0001'," & fnSqlNumber(dblProfKKCess)
                             SqlHelper.ExecuteNonQuery(Transaction, CommandType.Text, strQry)
                             drProfSuppl = Nothing
                         End If
@@ -790,7 +790,7 @@ Partial Public Class clsDataLayer
                     ' adjustment, splits it into net and tax parts, then recomputes that account's
                     ' balance.
                     If dblAmount > 0 Then
-                        strQry = "Usp_AgSave  '" & Replace(strTransNo, "'", "''") & "','" & Replace(strDrAc, "'", "''") & "','" & Replace(drAdj.Rows(intentry).Item("Ac_Name"), "'", "''") & "'," & dblAmount & "," & intLoggedCompanyID & ""
+                        strQry = "Usp_AgSave  '" & Replace(strTransNo, "'", "''") & "','" & Replace(strDrAc, "'", "''") & "','" & Replace(drAdj.Rows(intentry).Item("Ac_Name"), "'", "''") & "'," & fnSqlNumber(dblAmount) & "," & intLoggedCompanyID & ""
                         SqlHelper.ExecuteNonQuery(Transaction, CommandType.Text, strQry)
                         strQry = "Usp_UpdateAgingForNetandServTax  '" & Replace(strTransNo, "'", "''") & "','" & Replace(strDrAc, "'", "''") & "','" & Replace(drAdj.Rows(intentry).Item("Ac_Name"), "'", "''") & "'," & intLoggedCompanyID & "," & fnSqlNumber(drAdj.Rows(intentry).Item("RNet")) & "," & fnSqlNumber(drAdj.Rows(intentry).Item("RServTax")) & "," & fnSqlNumber(drAdj.Rows(intentry).Item("RCess")) & "," & fnSqlNumber(drAdj.Rows(intentry).Item("RKKCess"))
                         SqlHelper.ExecuteNonQuery(Transaction, CommandType.Text, strQry)
@@ -818,7 +818,7 @@ Partial Public Class clsDataLayer
                         tmpJv = IIf(IsDBNull(drjemp.Item("JvTransNO")), "", drjemp.Item("JvTransNO"))
                         ' This header takes the date as dd-MMM-yyyy, while the other headers use
                         ' yyyyMMdd.
-                        strQry = "Execute USP_CallSavePaymentHdr     '" & Replace(tmpJv, "'", "''") & "', 7, '" & Format(dtTransDate, "dd-MMM-yyyy") & "', " & fnSqlNumber(drjemp.Item("Amount")) & ",'', "
+                        strQry = "Execute USP_CallSavePaymentHdr     '" & Replace(tmpJv, "'", "''") & "', 7, '" & dtTransDate.ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "', " & fnSqlNumber(drjemp.Item("Amount")) & ",'', "
                         strQry = strQry & "NULL,"
                         strQry = strQry & "NULL,"
                         strQry = strQry & "'" & Replace(strNarration, "'", "''") & "', '" & Replace(strPaidTo, "'", "''") & "', " & IIf(blnMemo = True, 1, 0) & ", '" & Replace(strAuditRemark, "'", "''") & "', " & IIf(blnLock_Status = True, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", '" & Replace(drjemp("Party"), "'", "''") & "'"
@@ -846,7 +846,7 @@ Partial Public Class clsDataLayer
                         If IsDBNull(drjemp.Item("Challan_Dt")) Or drjemp.Item("Challan_Dt") = "" Then
                             strQry = strQry & "null,"
                         Else
-                            strQry = strQry & "'" & CDate(drjemp.Item("Challan_Dt")).ToString("dd-MMM-yyyy") & "',"
+                            strQry = strQry & "'" & CDate(drjemp.Item("Challan_Dt")).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
                         End If
                         If IsDBNull(drjemp.Item("TDSNature")) Then
                             strQry = strQry & "null,"
