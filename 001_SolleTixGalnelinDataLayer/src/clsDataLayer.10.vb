@@ -452,8 +452,8 @@ Partial Public Class clsDataLayer
 
                                             ' intDocID is already 7 here, so these lines record
                                             ' the journal's document type, not the voucher's.
-                                            strQry = strQry & intDocID & "," & fnSqlNumber(drjvrow.Item("cess_per")) & "," & fnSqlNumber(drjvrow.Item("Cess_Amt")) & ","
-                                            strQry = strQry & fnSqlNumber(drjvrow.Item("sur_amt")) & ",'" & Replace(drjvrow.Item("Cheque_No"), "'", "''") & "',"
+                                            strQry = strQry & intDocID & "," & fnSqlNumber(IIf(IsDBNull(drjvrow.Item("cess_per")), 0, drjvrow.Item("cess_per"))) & "," & fnSqlNumber(IIf(IsDBNull(drjvrow.Item("Cess_Amt")), 0, drjvrow.Item("Cess_Amt"))) & ","
+                                            strQry = strQry & fnSqlNumber(IIf(IsDBNull(drjvrow.Item("sur_amt")), 0, drjvrow.Item("sur_amt"))) & ",'" & Replace(drjvrow.Item("Cheque_No"), "'", "''") & "',"
                                             If strMainCC <> "" Then
                                                 strQry = strQry & "'" & Replace(strMainCC, "'", "''") & "'"
                                             Else
@@ -494,7 +494,7 @@ Partial Public Class clsDataLayer
                                 If dtEntryDetails.Columns.Count > 12 Then
                                     strQry = strQry & "," & fnSqlNumber(IIf(IsDBNull(drJvForTdsImport.Item("Gross_Amt")), 0, drJvForTdsImport.Item("Gross_Amt"))) & "," & fnSqlNumber(IIf(IsDBNull(drJvForTdsImport.Item("Tds_Per")), 0, drJvForTdsImport.Item("Tds_Per"))) & "," & fnSqlNumber(IIf(IsDBNull(drJvForTdsImport.Item("Sur_Per")), 0, drJvForTdsImport.Item("Sur_Per"))) & "," & fnSqlNumber(IIf(IsDBNull(drJvForTdsImport.Item("TDS_Amt")), 0, drJvForTdsImport.Item("TDS_Amt")))
                                     strQry = strQry & ",'" & Replace(IIf(IsDBNull(drJvForTdsImport.Item("Challan_No")), "", drJvForTdsImport.Item("Challan_No")), "'", "''") & "','" & Replace(IIf(IsDBNull(drJvForTdsImport.Item("Bank")), "", drJvForTdsImport.Item("Bank")), "'", "''") & "',"
-                                    If IsDBNull(drJvForTdsImport.Item("Challan_Dt")) Or drJvForTdsImport.Item("Challan_Dt") = "" Then
+                                    If IsDBNull(drJvForTdsImport.Item("Challan_Dt")) OrElse drJvForTdsImport.Item("Challan_Dt") = "" Then
                                         strQry = strQry & "null,"
                                     Else
                                         strQry = strQry & "'" & CDate(drJvForTdsImport.Item("Challan_Dt")).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
@@ -508,8 +508,8 @@ Partial Public Class clsDataLayer
                                     Else
                                         strQry = strQry & "'" & Replace(drJvForTdsImport.Item("TDSNature"), "'", "''") & "',"
                                     End If
-                                    strQry = strQry & intDocID & "," & fnSqlNumber(drJvForTdsImport.Item("cess_per")) & "," & fnSqlNumber(drJvForTdsImport.Item("Cess_Amt")) & ","
-                                    strQry = strQry & fnSqlNumber(drJvForTdsImport.Item("sur_amt")) & ",'" & Replace(drJvForTdsImport.Item("Cheque_No"), "'", "''") & "',"
+                                    strQry = strQry & intDocID & "," & fnSqlNumber(IIf(IsDBNull(drJvForTdsImport.Item("cess_per")), 0, drJvForTdsImport.Item("cess_per"))) & "," & fnSqlNumber(IIf(IsDBNull(drJvForTdsImport.Item("Cess_Amt")), 0, drJvForTdsImport.Item("Cess_Amt"))) & ","
+                                    strQry = strQry & fnSqlNumber(IIf(IsDBNull(drJvForTdsImport.Item("sur_amt")), 0, drJvForTdsImport.Item("sur_amt"))) & ",'" & Replace(drJvForTdsImport.Item("Cheque_No"), "'", "''") & "',"
                                     If strMainCC <> "" Then
                                         strQry = strQry & "'" & Replace(strMainCC, "'", "''") & "'"
 
@@ -843,7 +843,7 @@ Partial Public Class clsDataLayer
                         strQry = strQry & fnSqlNumber(drjemp.Item("Amount")) & ",'" & Replace(drjemp.Item("Account"), "'", "''") & "','" & Replace(drjemp.Item("Party"), "'", "''") & "','" & Replace(IIf(IsDBNull(drjemp.Item("Narration")), "", drjemp.Item("Narration")), "'", "''") & "','" & Replace((drjemp("CC_Name")), "'", "''") & "'," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                         strQry = strQry & "," & fnSqlNumber(IIf(IsDBNull(drjemp.Item("Gross_Amt")), 0, drjemp.Item("Gross_Amt"))) & "," & fnSqlNumber(IIf(IsDBNull(drjemp.Item("Tds_Per")), 0, drjemp.Item("Tds_Per"))) & "," & fnSqlNumber(IIf(IsDBNull(drjemp.Item("Sur_Per")), 0, drjemp.Item("Sur_Per"))) & "," & fnSqlNumber(IIf(IsDBNull(drjemp.Item("TDS_Amt")), 0, drjemp.Item("TDS_Amt")))
                         strQry = strQry & ",'" & Replace(IIf(IsDBNull(drjemp.Item("Challan_No")), "", drjemp.Item("Challan_No")), "'", "''") & "','" & Replace(IIf(IsDBNull(drjemp.Item("Bank")), "", drjemp.Item("Bank")), "'", "''") & "',"
-                        If IsDBNull(drjemp.Item("Challan_Dt")) Or drjemp.Item("Challan_Dt") = "" Then
+                        If IsDBNull(drjemp.Item("Challan_Dt")) OrElse drjemp.Item("Challan_Dt") = "" Then
                             strQry = strQry & "null,"
                         Else
                             strQry = strQry & "'" & CDate(drjemp.Item("Challan_Dt")).ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & "',"
@@ -857,8 +857,8 @@ Partial Public Class clsDataLayer
                         End If
                         ' intDocID here is the voucher's own document type, since the TDS journal
                         ' branch sets it back after writing the journal.
-                        strQry = strQry & intDocID & "," & fnSqlNumber(drjemp.Item("cess_per")) & "," & fnSqlNumber(drjemp.Item("Cess_Amt")) & ","
-                        strQry = strQry & fnSqlNumber(drjemp.Item("sur_amt")) & ",'" & Replace(drjemp.Item("Cheque_No"), "'", "''") & "',"
+                        strQry = strQry & intDocID & "," & fnSqlNumber(IIf(IsDBNull(drjemp.Item("cess_per")), 0, drjemp.Item("cess_per"))) & "," & fnSqlNumber(IIf(IsDBNull(drjemp.Item("Cess_Amt")), 0, drjemp.Item("Cess_Amt"))) & ","
+                        strQry = strQry & fnSqlNumber(IIf(IsDBNull(drjemp.Item("sur_amt")), 0, drjemp.Item("sur_amt"))) & ",'" & Replace(drjemp.Item("Cheque_No"), "'", "''") & "',"
                         If strMainCC <> "" Then
 
                             strQry = strQry & "'" & Replace(strMainCC, "'", "''") & "'"
