@@ -65,4 +65,50 @@ Public Class LedgersTests
         Assert.Contains("Execute Usp_getRateOfLastBill 'Steel rod','Ravi & Co',20240415,3", sql)
         Assert.Contains("Usp_GetItemDetailsforTransOrRef 'DN/0005', 'PB-17'", sql)
     End Sub
+
+    <Fact>
+    Public Sub PaymentVoucherKeepsItsSurchargeTaxAndDocumentType()
+        ' The voucher header answers with its number, the TDS journal header with its own.
+        Dim m As Long = StandIn.Mark("== Books2024 Usp_CallSaveDayBookHdr '', 2," & vbLf & "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "7" & vbTab & "CP/0042" & vbLf &
+            "== Books2024 Usp_CallSaveDayBookHdr '', 7," & vbLf & "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "8" & vbTab & "JV/0043")
+        Dim entries As New DataTable
+        For Each c In {"Dr_Cr", "Account", "Narration", "CC_Name", "Challan_No", "Bank", "Challan_Dt", "TDSNature", "Cheque_No"}
+            entries.Columns.Add(c)
+        Next
+        For Each c In {"Amount", "Gross_Amt", "Tds_Per", "Sur_Per", "TDS_Amt", "cess_per", "Cess_Amt", "sur_amt", "Tax_Per", "Tax_Amt"}
+            entries.Columns.Add(c, GetType(Double))
+        Next
+        entries.Columns.Add("IsTDS", GetType(Boolean)) : entries.Columns.Add("Aging", GetType(Boolean))
+        Dim r As DataRow = entries.NewRow()
+        For Each c In {"Narration", "CC_Name", "Challan_No", "Bank", "Challan_Dt", "TDSNature", "Cheque_No"}
+            r(c) = ""
+        Next
+        For Each c In {"Gross_Amt", "Tds_Per", "Sur_Per", "TDS_Amt", "cess_per", "Cess_Amt"}
+            r(c) = 0
+        Next
+        r("Dr_Cr") = "D" : r("Account") = "Rent" : r("Amount") = 1000 : r("sur_amt") = 12.5 : r("Tax_Per") = 18 : r("Tax_Amt") = 180
+        r("IsTDS") = False : r("Aging") = True
+        entries.Rows.Add(r)
+        Dim bl As New CyteRio.clsBLPayment With {.DBName = "Books2024", .FormType = "CP", .DocumentID = 2, .CompanyID = 3,
+            .TransactionDate = #4/10/2024#, .ChequeDate = "", .Ac_Name = "Cash", .EntryTable = entries}
+        Assert.True(bl.fnSaveTrans())
+        Dim sql As String = StandIn.LoggedSince(m)
+        ' The row's surcharge and tax reach its line, and its outstanding keeps the voucher's type.
+        Assert.Contains("Usp_SavePaymentDtl  'CP/0042', 'D', 1000,'Rent','Cash','','',3,0,0,0,0,0,'','',null,null,2,0,0,12.5,'',Null,18,180", sql)
+        Assert.Contains("Execute usp_insertOS 2, 'CP/0042', 'Rent', 3", sql)
+        Assert.DoesNotContain("usp_insertOS 7,", sql)
+    End Sub
+
+    <Fact>
+    Public Sub RefusedDeleteLeavesTheJournalAndOutstanding()
+        Dim m As Long = StandIn.Mark("== Books2024 Usp_DeleteTrans 'CP/0042'" & vbLf & "ErrMsg" & vbLf & "Entry is locked")
+        Dim bl As New CyteRio.clsBLPayment With {.DBName = "Books2024", .TransactionNo = "CP/0042", .TransNoJv = "JV/0043", .DocumentID = 7, .CompanyID = 3, .User = "7"}
+        Assert.False(bl.fnDeleteTrans())
+        Assert.Equal("Entry is locked", bl.Message)
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Usp_DeleteTrans 'CP/0042',3", sql)
+        For Each cmd In {"Usp_DeleteTrans 'JV/0043'", "Usp_DeleteGrTrans", "USP_DELOS"}
+            Assert.DoesNotContain(cmd, sql)
+        Next
+    End Sub
 End Class

@@ -58,4 +58,30 @@ Public Class MastersTests
         Assert.Contains("Books2024" & vbTab & "SQL" & vbTab & "Execute Usp_SaveImport_AccountMaster @TableName, @Ac_Name, @ColValMaster, @CompanyId, @UserID" & vbTab &
                         "@TableName='TmpImport_7', @Ac_Name='Kiran Stores', @ColValMaster='Ac_Name,Group', @CompanyId=3, @UserID='7'", StandIn.LoggedSince(m))
     End Sub
+
+    <Fact>
+    Public Sub OpeningBillKeepsItsDateUnderAMonthFirstCulture()
+        Dim balances As New DataTable
+        balances.Columns.Add("AC_NAME") : balances.Columns.Add("DR", GetType(Double)) : balances.Columns.Add("CR", GetType(Double))
+        Dim bills As New DataTable
+        For Each c In {"op_TransNo", "Ac_name", "Op_BillNo", "Op_DRCR", "OrgDrCr", "OrgTransNo"}
+            bills.Columns.Add(c)
+        Next
+        bills.Columns.Add("Op_transDate", GetType(Date)) : bills.Columns.Add("OP_Billdate", GetType(Date))
+        For Each c In {"Op_billAmt", "Op_OsAmt", "Net", "Serv_Tax", "Cess", "KKCess", "OrgAmt"}
+            bills.Columns.Add(c, GetType(Double))
+        Next
+        bills.Rows.Add("OP/1", "Kiran Stores", "B-17", "D", "", "", #4/1/2024#, #3/7/2024#, 500, 500, 0, 0, 0, 0, 0)
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Dim m As Long = StandIn.Mark()
+            Dim op As New clsBLOpBalAccountOrItem With {.DBName = "Books2024", .LoginCompanyId = 3, .LoginYearID = 8, .UserId = "7", .OpBal = balances, .BrDtl = bills}
+            Assert.True(op.fnInsertOutstandingBreakups())
+            ' The bill of 7 March 2024 goes as 20240307 whatever order the culture writes a date in.
+            Assert.Contains("@BillNo='B-17', @BillDate=20240307,", StandIn.LoggedSince(m))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
 End Class
