@@ -107,7 +107,7 @@ Partial Public Class clsDataLayer
             ' strSql still holds the last command sent, so the log records the statement that
             ' failed before the rollback.
             Call FnLogDlError(ex, strSql, "clsDataLayer.fnSaveAccountImport")
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -364,7 +364,7 @@ Partial Public Class clsDataLayer
             Call FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteAccounts")
             ' Every account deleted earlier in the loop is restored, because all of them share
             ' this transaction.
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             blnStatus = False
         Finally
             conn.Close()
@@ -409,7 +409,7 @@ Partial Public Class clsDataLayer
 
         Catch ex As Exception
             Call FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteUnUsedScripts")
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             blnStatus = False
         Finally
             conn.Close()
@@ -451,7 +451,7 @@ Partial Public Class clsDataLayer
             End If
         Catch ex As Exception
             Call FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteUnUsedShareBroker")
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             blnStatus = False
         Finally
             conn.Close()
