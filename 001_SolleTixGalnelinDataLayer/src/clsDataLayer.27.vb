@@ -64,7 +64,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteUser")
             fnDeleteUser = False
-            objTran.Rollback()
+            If objTran IsNot Nothing Then objTran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -273,7 +273,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnSaveOpBalInsurancePol")
             fnSaveOpBalInsurancePol = False
-            objTran.Rollback()
+            If objTran IsNot Nothing Then objTran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -337,7 +337,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnEditOpBalInsurancePol")
             fnEditOpBalInsurancePol = False
-            objTran.Rollback()
+            If objTran IsNot Nothing Then objTran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -365,7 +365,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteOpBalInsu")
             fnDeleteOpBalInsu = False
-            objTran.Rollback()
+            If objTran IsNot Nothing Then objTran.Rollback()
         Finally
             conn.Close()
         End Try
