@@ -270,7 +270,7 @@ Partial Public Class clsDataLayer
             ' are built inline and never stored in strSql.
             modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteApplication")
             fnDeleteApplication = False
-            trn.Rollback()
+            If trn IsNot Nothing Then trn.Rollback()
         Finally
             conn.Close()
         End Try
@@ -395,7 +395,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnDeletePurchase")
             fnDeletePurchase = False
-            trn.Rollback()
+            If trn IsNot Nothing Then trn.Rollback()
         Finally
             conn.Close()
         End Try
@@ -582,7 +582,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteRA")
             fnDeleteRA = False
-            trn.Rollback()
+            If trn IsNot Nothing Then trn.Rollback()
         Finally
             conn.Close()
         End Try
