@@ -377,11 +377,11 @@ Partial Public Class clsDataLayer
                 Dim R As DataRow
                 If StrMsg = "" Then
                     For Each R In dt.Rows
-                        ' StrMsg is reassigned on every pass, so once the loop ends it holds
-                        ' the ErrMsg of the last linked transaction only, and that value alone
-                        ' decides between commit and rollback.
+                        ' The first linked transaction that returns an ErrMsg ends the loop, and
+                        ' that message decides for rollback.
                         ds = SqlHelper.ExecuteDataset(trn, CommandType.Text, "Usp_DeleteTrans '" & R("DBH_transNo") & "'," & intCompanyId)
                         StrMsg = ds.Tables(0).Rows(0).Item("ErrMsg").ToString
+                        If StrMsg <> "" Then Exit For
                     Next
                 End If
             End If
@@ -569,6 +569,7 @@ Partial Public Class clsDataLayer
                     For Each R In dt.Rows
                         ds = SqlHelper.ExecuteDataset(trn, CommandType.Text, "Usp_DeleteTrans '" & R("DBH_transNo") & "'," & intCompanyId)
                         StrMsg = ds.Tables(0).Rows(0).Item("ErrMsg").ToString
+                        If StrMsg <> "" Then Exit For
                     Next
                 End If
             End If
