@@ -84,4 +84,12 @@ Public Class MastersTests
             Threading.Thread.CurrentThread.CurrentCulture = culture
         End Try
     End Sub
+
+    <Fact>
+    Public Sub DuplicateShortNameCheckSendsTheShortAndThePersonName()
+        Dim m As Long = StandIn.Mark("== Books2024 Usp_DuplicateShortName" & vbLf & "ShortName")
+        Dim company As New CyteRio.clsBLCompany With {.DBName = "Books2024", .ShortName = "RK", .PersonName = "Ravi Kumar"}
+        Assert.False(company.fnDuplicateShortName())
+        Assert.Contains("Execute Usp_DuplicateShortName @ShortName, @PersonName" & vbTab & "@ShortName='RK', @PersonName='Ravi Kumar'", StandIn.LoggedSince(m))
+    End Sub
 End Class
