@@ -107,4 +107,22 @@ Public Class JoinsTests
         Assert.Contains("Books2024" & vbTab & "SQL" & vbTab & "Execute USP_AddDateRange @p0, @p1, @p2, @p3, @p4, @p5, @p6" & vbTab & "@p0='Q', @p1='20240401', @p2='20240630', @p3='Q1', @p4=1, @p5=0, @p6='7'", sql)
         Assert.Contains("Execute USP_UpdateDateRange @p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9" & vbTab & "@p0='Q', @p1='20240401', @p2='20240630', @p3='Q', @p4='20240401', @p5='20240629', @p6='Q1', @p7=1, @p8=1, @p9='7'", sql)
     End Sub
+
+    <Fact>
+    Public Sub DateRangeEditSavesTheRowsAfterAnUnchangedOne()
+        Dim m As Long = StandIn.Mark()
+        Dim ranges As New DataTable
+        With ranges.Columns
+            .Add("Type") : .Add("Start Date", GetType(Date)) : .Add("End Date", GetType(Date)) : .Add("Range Name")
+            .Add("Order No", GetType(Integer)) : .Add("Lock", GetType(Boolean))
+        End With
+        ranges.Rows.Add("Q", #4/1/2024#, #6/30/2024#, "Q1", 1, False)
+        ranges.AcceptChanges()
+        ranges.Rows.Add("Q", #7/1/2024#, #9/30/2024#, "Q2", 2, False)
+        Dim dr As New CyteRio.clsBLDateRangeMaster With {.DBName = "Books2024", .UserID = 7, .DateRange = ranges}
+        Assert.True(dr.fnAddEditDateRange())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Execute USP_AddDateRange @p0, @p1, @p2, @p3, @p4, @p5, @p6" & vbTab & "@p0='Q', @p1='20240701', @p2='20240930', @p3='Q2', @p4=2, @p5=0, @p6='7'", sql)
+        Assert.DoesNotContain("'Q1'", sql)
+    End Sub
 End Class
