@@ -129,4 +129,20 @@ Public Class FixesTests
         Dim tds = AISJSONParser.ParseAISJSON(json, Password).Single()
         Assert.Equal(("MUMS12345A", "MUMS12345A"), (tds.Deductor_TAN, tds.Source_TAN))
     End Sub
+
+    <Fact>
+    Public Sub InvestmentDeleteRollsBackWhenAnEarlierLinkedEntryCannotGo()
+        Dim m As Long = StandIn.Mark("== Books2024 Usp_DeleteTrans 'DB/1'" & vbLf & "ErrMsg" & vbLf & "Entry is locked" & vbLf &
+                                     "== Books2024 Usp_DeleteTrans 'DB/2'" & vbLf & "ErrMsg" & vbLf & "NULL" & vbLf &
+                                     "== Books2024 Usp_Delete_SH" & vbLf & "Msg" & vbLf & "NULL" & vbLf & "--" & vbLf & "DBH_transNo" & vbLf & "DB/1" & vbLf & "DB/2")
+        Dim decrease As New clsBLInvestment With {.DBName = "Books2024", .CompanyID = 3, .TRHTransNo = "SD/9"}
+        Assert.False(decrease.fnDeleteDecrease())
+        Assert.Equal("Entry is locked", decrease.Message)
+        Assert.False(New clsBLInvestment With {.DBName = "Books2024", .CompanyID = 3, .TRHTransNo = "SP/4"}.fnDeletePurchase())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Usp_Delete_SHDecrease 'SD/9',3,", sql)
+        Assert.Contains("Usp_Delete_SHPurchase 'SP/4',3,", sql)
+        Assert.Contains("TRAN" & vbTab & "ROLLBACK", sql)
+        Assert.DoesNotContain("TRAN" & vbTab & "COMMIT", sql)
+    End Sub
 End Class
