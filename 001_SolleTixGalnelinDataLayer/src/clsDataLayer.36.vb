@@ -347,9 +347,9 @@ Partial Public Class clsDataLayer
                 ' If Number comes back DBNull, strTransNo stays empty and this row gets no detail
                 ' lines, even though its header call already ran in the transaction.
                 If strTransNo <> "" Then
-                    ' The sign of the gross interest picks the side. Below 1, both lines are
+                    ' The sign of the gross interest picks the side. Below 0, both lines are
                     ' posted as Cr; otherwise both are posted as Dr.
-                    If dblGrossInt < 1 Then
+                    If dblGrossInt < 0 Then
                         mstrSql = "USP_DeletePaymentEntryDtl  '" & Replace(strTran, "'", "''") & "'," & intLoggedCompanyID & ""
                         SqlHelper.ExecuteNonQuery(trnSave, CommandType.Text, mstrSql)
 
