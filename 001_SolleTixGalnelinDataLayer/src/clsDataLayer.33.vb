@@ -86,7 +86,7 @@ Partial Public Class clsDataLayer
 
         Catch sqlexc As Exception
             Call FnLogDlError(sqlexc, StrOpBSMAtchSQL, "clsDataLayer.fnSaveOpBalShareEntry")
-            trnShare.Rollback()
+            If trnShare IsNot Nothing Then trnShare.Rollback()
             Return ""
         Finally
             ' The connection is closed even if it was already open when the method was called.
@@ -115,7 +115,7 @@ Partial Public Class clsDataLayer
             Call FnLogDlError(sqlexc, strSql, "clsDataLayer.fnDeleteOpShareEntry")
             ' Returns False after the error is logged and the delete is rolled back.
             fnDeleteOpShareEntry = False
-            trnShare.Rollback()
+            If trnShare IsNot Nothing Then trnShare.Rollback()
         Finally
             conn.Close()
         End Try
@@ -156,7 +156,7 @@ Partial Public Class clsDataLayer
         Catch sqlexc As Exception
             Call FnLogDlError(sqlexc, strSql, "clsDataLayer.fnDeletePurchaseForIncrease")
             fnDeletePurchaseForIncrease = False
-            trnShare.Rollback()
+            If trnShare IsNot Nothing Then trnShare.Rollback()
         Finally
             conn.Close()
         End Try
@@ -194,7 +194,7 @@ Partial Public Class clsDataLayer
         Catch sqlexc As Exception
             Call FnLogDlError(sqlexc, strSql, "clsDataLayer.fnDeletePurchaseForRA")
             fnDeletePurchaseForRA = False
-            trnShare.Rollback()
+            If trnShare IsNot Nothing Then trnShare.Rollback()
         Finally
             conn.Close()
         End Try
@@ -230,7 +230,7 @@ Partial Public Class clsDataLayer
         Catch sqlexc As Exception
             Call FnLogDlError(sqlexc, strSql, "clsDataLayer.fnDeletePurchaseForRAforOp")
             fnDeletePurchaseForRAforOp = False
-            trnShare.Rollback()
+            If trnShare IsNot Nothing Then trnShare.Rollback()
         Finally
             conn.Close()
         End Try
@@ -379,7 +379,7 @@ Partial Public Class clsDataLayer
             trnCust.Commit()
         Catch sqlexc As Exception
             Call FnLogDlError(sqlexc, strSql, "clsDataLayer.fnSaveOpShareEntryImport")
-            trnCust.Rollback()
+            If trnCust IsNot Nothing Then trnCust.Rollback()
         Finally
             conn.Close()
         End Try
