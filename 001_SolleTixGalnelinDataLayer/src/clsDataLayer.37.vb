@@ -329,13 +329,13 @@ Partial Public Class clsDataLayer
             ' The exception is logged together with the text of the statement that was last
             ' built.
             modDlErrorLog.FnLogDlError(ex, strSQL, "clsDataLayer.fnSaveAutoExp") 'TRACEERR
-            Trans.Rollback()
+            If Trans IsNot Nothing Then Trans.Rollback()
             fnSaveAutoExp = False
         Finally
             conn.Close()
         End Try
         ' Disposal comes after the connection is closed, whether commit or rollback ran.
-        Trans.Dispose()
+        If Trans IsNot Nothing Then Trans.Dispose()
         Return fnSaveAutoExp
     End Function
 #End Region
@@ -423,7 +423,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnSaveScriptinSbyMaster") 'TRACEERR
             fnSaveScriptinSbyMaster = False
-            Trans.Rollback()
+            If Trans IsNot Nothing Then Trans.Rollback()
         Finally
             conn.Close()
         End Try
@@ -480,7 +480,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             modDlErrorLog.FnLogDlError(ex, strSql, "clsDataLayer.fnSaveScriptBSE") 'TRACEERR
             fnSaveScriptBSE = False
-            Trans.Rollback()
+            If Trans IsNot Nothing Then Trans.Rollback()
         Finally
             conn.Close()
         End Try
