@@ -489,7 +489,7 @@ Partial Public Class clsDataLayer
         End Try
     End Function
     ''' <summary>
-    ''' Splits on every occurrence of GO, not only on separator lines. The first failing batch stops
+    ''' Splits on every GO word, not only on separator lines. The first failing batch stops
     ''' the run and is rethrown with its message only. As above, text after the last GO is not run.
     ''' </summary>
     Public Function fnRunScriptAfterCreate(ByVal scriptpath As String) As Boolean
@@ -502,7 +502,7 @@ Partial Public Class clsDataLayer
             Dim FileInfo As New FileInfo(scriptpath)
             Dim strData As Object
             Using reader As StreamReader = FileInfo.OpenText()
-                strData = Split(reader.ReadToEnd(), "GO")
+                strData = System.Text.RegularExpressions.Regex.Split(reader.ReadToEnd(), "\bGO\b")
             End Using
             For i As Integer = 0 To UBound(strData) - 1
                 strSql = CStr(strData(i))
