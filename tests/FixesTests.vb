@@ -145,4 +145,29 @@ Public Class FixesTests
         Assert.Contains("TRAN" & vbTab & "ROLLBACK", sql)
         Assert.DoesNotContain("TRAN" & vbTab & "COMMIT", sql)
     End Sub
+
+    <Fact>
+    Public Sub InterestBelowOneUnitIsPostedPositiveOnTheDrSide()
+        Dim m As Long = StandIn.Mark("== Books2024 Usp_CallSaveDayBookHdr" & vbLf & "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "7" & vbTab & "JV/0009")
+        Dim interest As New DataTable
+        interest.Columns.Add("a/c Head") : interest.Columns.Add("Interest", GetType(Double))
+        interest.Columns.Add("Net Interest", GetType(Double)) : interest.Columns.Add("TDS Amount", GetType(Double))
+        interest.Rows.Add("Kiran Stores", 0.5, 0.5, 0)
+        Dim calc As New clsBLInterestCalc With {.DBName = "Books2024", .CompanyID = 3, .InterestAC = "Interest Received",
+            .IntTDSAC = "TDS on Interest", .InterestDate = #3/31/2025#, .InterestAcDt = interest, .UserId = "7"}
+        Assert.True(calc.fnSaveTransforIntCalc())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Execute Usp_CallSaveDayBookHdr '', 7, '20250331', 0.5, ", sql)
+        Assert.Contains("Usp_SavePaymentDtl  'JV/0009', 'Dr', 0.5,'Kiran Stores','Interest Received'", sql)
+    End Sub
+
+    <Fact>
+    Public Sub CompanyTransferGivesTheScriptMasterRowTheNextId()
+        Dim m As Long = StandIn.Mark("== Books2024 Usp_GetMaxScriptID" & vbLf & "MaxId:int" & vbLf & "41")
+        Dim rows As New DataTable
+        rows.Columns.Add("Name") : rows.Rows.Add("insert into Script_Master (Id,Name) values(17,'Acme Ltd')")
+        Dim transfer As New clsBlTransferTables("Books2024") With {.UpdateMasterTbl = rows, .IsCompany = True, .companyDb = "Books2025"}
+        Assert.True(transfer.fnInsertMasterTable())
+        Assert.Contains("Execute Usp_InsertMasterTablesforcompany 'insert into Script_Master (Id,Name) values(42,''Acme Ltd'')', 'Books2025'", StandIn.LoggedSince(m))
+    End Sub
 End Class

@@ -92,4 +92,32 @@ Public Class MastersTests
         Assert.False(company.fnDuplicateShortName())
         Assert.Contains("Execute Usp_DuplicateShortName @ShortName, @PersonName" & vbTab & "@ShortName='RK', @PersonName='Ravi Kumar'", StandIn.LoggedSince(m))
     End Sub
+
+    <Fact>
+    Public Sub ImportedAccountAndGroupWithoutRemarksAreSaved()
+        Dim m As Long = StandIn.Mark("== Books2024 Execute Usp_ImportAccount_Master" & vbLf & "Column1")
+        Dim accounts As New DataTable
+        For Each c As String In {"Select", "IsCap", "SysDefined", "SummaryLedger", "Hidden", "Posting"}
+            accounts.Columns.Add(c, GetType(Boolean))
+        Next
+        For Each c As String In {"Account Name", "InterestRate", "InterestDays", "DepRate", "Type", "Remarks", "Group", "OpBal", "Lock"}
+            accounts.Columns.Add(c)
+        Next
+        accounts.Rows.Add(True, False, False, False, False, True, "Kiran Stores", "0", "0", "0", "Party", DBNull.Value, "Sundry Debtors", "0", "0")
+        Dim groups As New DataTable
+        For Each c As String In {"Name", "Belongs", "Remarks", "DisplayOrder", "Parent"}
+            groups.Columns.Add(c)
+        Next
+        For Each c As String In {"Schedule", "Ask", "Snap", "Lock"}
+            groups.Columns.Add(c, GetType(Boolean))
+        Next
+        groups.Rows.Add("Local Debtors", "Assets", DBNull.Value, "1", "Sundry Debtors", False, False, False, False)
+        Dim import As New CyteRio.clsBLImportAccountMaster("Books2024") With {.AccountDetails = accounts, .GroupDetails = groups, .CoId = 3, .UserId = "7"}
+        Assert.Equal("", import.fnImportAccountMaster())
+        Assert.True(import.fnSaveGroup())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("@AccountName='Kiran Stores',", sql)
+        Assert.Contains("@Type='Party', @Remarks='', @Group='Sundry Debtors',", sql)
+        Assert.Contains("@Name='Local Debtors', @Belongs='Assets', @Remarks='', @DisplayOrder='1',", sql)
+    End Sub
 End Class
