@@ -110,7 +110,7 @@ Partial Public Class clsDataLayer
                             End If
                             ' A positive total is posted as C, and a loss or zero as D.
                             strSql = "Usp_SavePaymentDtl  '" & Replace(strTransNo, "'", "''") & "', '" & IIf(dblGainLoss > 0, "C", "D") & "',"
-                            strSql = strSql & Math.Abs(dblGainLoss) & ",'" & Replace(strServiceParty, "'", "''") & "','" & Replace(strInvest, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId
+                            strSql = strSql & Math.Abs(dblGainLoss) & ",'" & strServiceParty & "','" & Replace(strInvest, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId
                             strSql = strSql & ", 0,0,0,0,'','', "
                             strSql = strSql & "Null"
                             strSql = strSql + ",'',0,0,0,0,0,'' "
