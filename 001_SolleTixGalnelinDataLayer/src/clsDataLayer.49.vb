@@ -99,6 +99,7 @@ Partial Public Class clsDataLayer
                                 SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
 
                             Catch ex As Exception
+                                blnRowFailed = True
                             End Try
                         Else
                             Try
@@ -166,6 +167,7 @@ Partial Public Class clsDataLayer
                                     SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
 
                                 Catch ex As Exception
+                                    blnRowFailed = True
                                 End Try
                             End If
                         End If
@@ -182,6 +184,7 @@ Partial Public Class clsDataLayer
 
                                 SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
                             Catch ex As Exception
+                                blnRowFailed = True
                             End Try
                         Else
                             Try
@@ -224,6 +227,7 @@ Partial Public Class clsDataLayer
                             strSql = "Execute Usp_SaveScriptForMapping '" & Replace(selcode, "'", "''") & "','" & Replace(strScript, "'", "''") & "','" & Replace(strBroker, "'", "''") & "'"
                             SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
                         Catch ex As Exception
+                            blnRowFailed = True
                         End Try
 
                     End If
@@ -256,6 +260,7 @@ Partial Public Class clsDataLayer
                                         SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
 
                                     Catch ex As Exception
+                                        blnRowFailed = True
                                     End Try
                                 End If
                             End If
@@ -273,6 +278,7 @@ Partial Public Class clsDataLayer
                                     SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
 
                                 Catch ex As Exception
+                                    blnRowFailed = True
                                 End Try
                             Else
                                 Try
@@ -281,6 +287,7 @@ Partial Public Class clsDataLayer
                                     SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
 
                                 Catch ex As Exception
+                                    blnRowFailed = True
                                 End Try
                             End If
                         Else
@@ -311,8 +318,8 @@ Partial Public Class clsDataLayer
 
             End If
 
-            ' True means the loop finished. A failed mapping call lets the loop carry on but
-            ' makes the function return False; the other calls swallow their own exception.
+            ' True means the loop finished with every call saved. A failed call lets the loop
+            ' carry on but makes the function return False.
             Return Not blnRowFailed
 
         Catch ex As Exception
