@@ -103,16 +103,16 @@ Partial Public Class clsDataLayer
 
             strSql = "Execute Usp_InsertScript_MasterForMapping      '" & Replace(strscript, "'", "''") & "'," & decUnit & ",'" & Replace(strSecurityType, "'", "''") & "','" & Replace(strGroup, "'", "''") & "','" & Replace(strSector, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & decFaceValue & "','" & intMarLot & "'," & IIf(blnConvertible, 1, 0) & ",NULL,NULL,'" & Replace(stradd1, "'", "''") & "','" & Replace(stradd2, "'", "''") & "','" & Replace(stradd3, "'", "''") & "','" & Replace(stradd4, "'", "''") & "','" & Replace(strBSEcode, "'", "''") & "'," & IIf(blnExempted, 1, 0) & ",'" & Replace(strISINNo, "'", "''") & "','" & Replace(strNSEcode, "'", "''") & "'," & IIf(blnlock, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "'," & IIf(blnQuoted, 1, 0) & "," & IIf(blnShowInTicker, 1, 0)
             SqlHelper.ExecuteNonQuery(trans, CommandType.Text, strSql)
-            fnAddUpdateScript = True
             trans.Commit()
+            fnAddUpdateScript = True
         Catch excp As Exception
             FnLogDlError(excp, strSql, "clsDataLayer.fnAddUpdateScript")
-            trans.Rollback()
+            If trans IsNot Nothing AndAlso trans.Connection IsNot Nothing Then trans.Rollback()
             blnResult = False
         Finally
             conn.Close()
         End Try
-        trans.Dispose()
+        If trans IsNot Nothing Then trans.Dispose()
     End Function
     Public Function fnGetShareBillByEntryNo() As DataSet
         Try
@@ -189,7 +189,7 @@ Partial Public Class clsDataLayer
         Catch excp As Exception
             FnLogDlError(excp, strSql, "clsDataLayer.fnDeleteShareBill")
             fnDeleteShareBill = False
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
         Finally
             conn.Close()
         End Try
