@@ -314,7 +314,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnUpdateReminderUser")
             fnUpdateReminderUser = False
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -364,7 +364,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnCheckDuplicateReminderUser")
             fnCheckDuplicateReminderUser = False
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -396,7 +396,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnCheckReminderUserExistInReminder")
             fnCheckReminderUserExistInReminder = False
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -428,7 +428,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnCheckReminderUserExistInMaster")
             fnCheckReminderUserExistInMaster = False
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -448,7 +448,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteReminderUser")
             fnDeleteReminderUser = False
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -485,7 +485,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnSaveReminder")
             fnSaveReminder = False
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -520,7 +520,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnUpdateReminder")
             fnUpdateReminder = False
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -577,7 +577,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnUpdateReminderFromPopUp")
             fnUpdateReminderFromPopUp = False
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -598,7 +598,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnUpdateReminderTime")
             fnUpdateReminderTime = False
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
         Finally
             conn.Close()
         End Try
@@ -618,7 +618,7 @@ Partial Public Class clsDataLayer
         Catch ex As Exception
             FnLogDlError(ex, strSql, "clsDataLayer.fnDeleteReminder")
             fnDeleteReminder = False
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
         Finally
             conn.Close()
         End Try
