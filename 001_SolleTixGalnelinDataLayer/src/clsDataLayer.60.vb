@@ -66,7 +66,7 @@ Partial Public Class clsDataLayer
             ' The commit happens only after every line has been inserted.
             sqlTransaction.Commit()
         Catch ex As Exception
-            sqlTransaction.Rollback()
+            If sqlTransaction IsNot Nothing Then sqlTransaction.Rollback()
             Me.StrMsg = "Error.... Failed To Save Changes."
             fnSaveChallan = False
         Finally
@@ -121,7 +121,7 @@ Partial Public Class clsDataLayer
             fnSaveFGProduced_MaterialIssue = True
             sqlTransaction.Commit()
         Catch ex As Exception
-            sqlTransaction.Rollback()
+            If sqlTransaction IsNot Nothing Then sqlTransaction.Rollback()
             Me.StrMsg = "Error.... Failed To Save Changes."
             fnSaveFGProduced_MaterialIssue = False
         Finally
