@@ -270,6 +270,8 @@ Partial Public Class clsDataLayer
                 SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
             End If
             If pbstrCompany <> "PROF" Or pbstrCompany = "PROF" Then
+                strSQLQuery = "Execute Usp_DeleteDayBook_ItemDtl '" & Replace(strOrgSaveTransNo, "'", "''") & "'," & intLoggedCompanyID
+                SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
                 strSQLQuery = "Execute Usp_DeleteDayBook_ItemDtl '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID
                 SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
                 Dim strChallanNo As String = ""
