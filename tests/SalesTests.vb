@@ -108,4 +108,32 @@ Public Class SalesTests
         Assert.Contains("@Item='Steel rod', @Units=2, @Basic=50, @CompanyID=3", sql)
         Assert.Contains("COMMIT", sql)
     End Sub
+
+    <Fact>
+    Public Sub SalesResaveClearsItemsUnderBothNumbersAndARejectedHeaderIsNotCommitted()
+        ' The header hands back a new number: the old number's item lines go too.
+        Dim m As Long = StandIn.Mark("== Books2024 Execute Usp_CallSaveDayBookHdr 'S/0046'" & vbLf &
+                                     "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "7" & vbTab & "SR/0046")
+        Dim bl As New CyteRio.clsBLSales
+        bl.DBName = "Books2024" : bl.TransactionNo = "S/0046" : bl.Doc_ID = 11 : bl.TransactionDate = #4/18/2024#
+        bl.HdrAmt = 500 : bl.BillNo = "INV-46" : bl.Ac_Name = "Ravi & Co" : bl.LoggedInCompanyId = 3
+        Assert.True(bl.fnSaveInvoiceEntry())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Execute Usp_DeleteDayBook_ItemDtl 'S/0046',3", sql)
+        Assert.Contains("Execute Usp_DeleteDayBook_ItemDtl 'SR/0046',3", sql)
+
+        ' The header refuses the bill; the cash voucher after it saves, yet the bill rolls back.
+        m = StandIn.Mark("== Books2024 Execute Usp_CallSaveDayBookHdr 'S/0047'" & vbLf &
+                         "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & "Bill No. already exists" & vbTab & "0" & vbTab & "S/0047" & vbLf &
+                         "== Books2024 Execute USP_CallSavePaymentHdr" & vbLf &
+                         "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "9" & vbTab & "C/0009")
+        bl = New CyteRio.clsBLSales
+        bl.DBName = "Books2024" : bl.TransactionNo = "S/0047" : bl.Doc_ID = 11 : bl.TransactionDate = #4/18/2024#
+        bl.HdrAmt = 500 : bl.BillNo = "INV-47" : bl.Ac_Name = "Ravi & Co" : bl.LoggedInCompanyId = 3
+        bl.CashRecd = True : bl.CashAc = "Cash"
+        Assert.False(bl.fnSaveInvoiceEntry())
+        sql = StandIn.LoggedSince(m)
+        Assert.Contains("ROLLBACK", sql)
+        Assert.DoesNotContain("COMMIT", sql)
+    End Sub
 End Class
