@@ -120,4 +120,18 @@ Public Class MastersTests
         Assert.Contains("@Type='Party', @Remarks='', @Group='Sundry Debtors',", sql)
         Assert.Contains("@Name='Local Debtors', @Belongs='Assets', @Remarks='', @DisplayOrder='1',", sql)
     End Sub
+
+    <Fact>
+    Public Sub GrossProfitPercentGoesWithADotUnderACommaCulture()
+        Dim m As Long = StandIn.Mark()
+        Dim saved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim company As New CyteRio.clsBLCompany With {.DBName = "Books2024", .CompanyId = 3, .GpPercent = 12.5}
+            Assert.True(company.fnSaveGPPercent())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = saved
+        End Try
+        Assert.Contains("EXECUTE Usp_SaveGpPercent 12.5,3", StandIn.LoggedSince(m))
+    End Sub
 End Class
