@@ -170,4 +170,37 @@ Public Class FixesTests
         Assert.True(transfer.fnInsertMasterTable())
         Assert.Contains("Execute Usp_InsertMasterTablesforcompany 'insert into Script_Master (Id,Name) values(42,''Acme Ltd'')', 'Books2025'", StandIn.LoggedSince(m))
     End Sub
+
+    <Fact>
+    Public Sub CapitalGainPostsEachAccountOnceWithItsOwnLotsAndName()
+        Dim m As Long = StandIn.Mark("== Shares2024 Execute Usp_CallSaveDayBookHdr" & vbLf &
+                                     "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "4" & vbTab & "JV/0004")
+        Dim sale As New DataTable
+        sale.Columns.Add("Trd_ScriptName") : sale.Columns.Add("Trd_TransNo") : sale.Columns.Add("Trd_Rate", GetType(Decimal)) : sale.Columns.Add("Trade_TransDt", GetType(Date))
+        sale.Rows.Add("Tata Steel", "T/0001", 120D, #5/20/2024#)
+        Dim lots As New DataTable
+        For Each c In "Script,TransNo,Account".Split(","c)
+            lots.Columns.Add(c)
+        Next
+        lots.Columns.Add("Deal Date", GetType(Date))
+        For Each c In "Sales No.(s),Rate,Gain/Loss,Sales Amount".Split(","c)
+            lots.Columns.Add(c, GetType(Double))
+        Next
+        lots.Rows.Add("Tata Steel", "L/1", "Asha's Gains", #1/10/2024#, 10, 100, 200, 1200)
+        lots.Rows.Add("Tata Steel", "L/2", "Gains", #2/12/2024#, 5, 110, 50, 600)
+        Dim dl As New SolleTix.Galnelin.DataLayer.clsDataLayer("Shares2024") With {.LoggedCompanyId = 3}
+        Using conn As New SqlClient.SqlConnection("Server=localhost,14331;Database=Shares2024;User Id=appuser;Password=placeholder")
+            conn.Open()
+            Using tr = conn.BeginTransaction()
+                Assert.True(dl.fnSaveCapgainEntry(tr, sale.Rows(0), lots, "Investments"))
+            End Using
+        End Using
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("'T/0001','Asha''s Gains'", sql)
+        Assert.Contains("'T/0001','Gains'", sql)
+        Assert.Contains("'Tata Steel Qty: 10 Pur Rate: 100 Sale Rate: 120', ", sql)
+        Assert.Contains("'Tata Steel Qty: 5 Pur Rate: 110 Sale Rate: 120', ", sql)
+        Assert.Contains("Usp_SavePaymentDtl  'JV/0004', 'C',200,'Asha''s Gains','Investments',", sql)
+        Assert.Contains("Usp_SavePaymentDtl  'JV/0004', 'C',50,'Gains','Investments',", sql)
+    End Sub
 End Class
