@@ -350,7 +350,7 @@ Partial Public Class clsDataLayer
                 StrQry = "Execute USP_CallSavePaymentHdr " & _
                             "'" & Replace(strCashTransNo, "'", "''") & "', " & _
                             "2, " & _
-                            "'" & Format(dtTransDate, "dd-MMM-yyyy") & "', " & _
+                            "'" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', " & _
                             dblHdrAmt & ",'', "
 
                 StrQry &= "NULL,"
