@@ -49,9 +49,9 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             Dim strSql As String = ""
-            ' The MMM month abbreviation is taken from the current thread culture, so the server
-            ' must be able to parse that culture's month names.
-            strSql = "Execute Usp_GetStkItemRollsGodown " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & Replace(strJobType, "'", "''") & "','" & Replace(strItemType, "'", "''") & "','" & dtTransDate.ToString("dd-MMM-yyyy") & "','" & Replace(strTransNo, "'", "''") & "'"
+            ' The MMM month abbreviation is taken from the invariant culture, so the server
+            ' always gets English month names.
+            strSql = "Execute Usp_GetStkItemRollsGodown " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & Replace(strJobType, "'", "''") & "','" & Replace(strItemType, "'", "''") & "','" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strTransNo, "'", "''") & "'"
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
             FnLogDlError(ex, Nothing, "clsDataLayer.fnGetStockinHandItemRollsMAH")
@@ -70,7 +70,7 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             Dim strSql As String = ""
-            strSql = "Execute Usp_GetItemsForSale " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & Replace(strJobType, "'", "''") & "','" & Replace(strItemType, "'", "''") & "','" & dtTransDate.ToString("dd-MMM-yyyy") & "'"
+            strSql = "Execute Usp_GetItemsForSale " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & Replace(strJobType, "'", "''") & "','" & Replace(strItemType, "'", "''") & "','" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
             FnLogDlError(ex, Nothing, "clsDataLayer.fnGetItemsForSaleMAH")
@@ -109,7 +109,7 @@ Partial Public Class clsDataLayer
                 Call fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            strSql = " USP_GenerateInvoiceNo " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & Replace(strSalesHead, "'", "''") & "', '" & dtTransDate.ToString("dd-MMM-yyyy") & "','" & Replace(strPrefixEntryNo, "'", "''") & "'"
+            strSql = " USP_GenerateInvoiceNo " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & Replace(strSalesHead, "'", "''") & "', '" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strPrefixEntryNo, "'", "''") & "'"
             ' The Finally block still runs after this Return, closing the connection once the
             ' table is filled.
             Return ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
@@ -147,7 +147,7 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             Dim strSql As String = ""
-            strSql = "Execute Usp_GetReportSourceForPendingSOForEdit  " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", '" & Format(dtTransDate, "dd-MMM-yyyy") & "', '" & Replace(strACName, "'", "''") & "', '" & Replace(strTransNo, "'", "''") & "'"
+            strSql = "Execute Usp_GetReportSourceForPendingSOForEdit  " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", '" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strACName, "'", "''") & "', '" & Replace(strTransNo, "'", "''") & "'"
             dt = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
             Return dt
         Catch ex As Exception
