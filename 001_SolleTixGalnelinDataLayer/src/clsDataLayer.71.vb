@@ -28,14 +28,14 @@ Partial Public Class clsDataLayer
 
             OldTransNo = strTransNo
             strSql = "Execute USP_CallSaveSaleDaybookHdr '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & _
-                         Format(dtTransDate, "dd-MMM-yyyy") & "', " & _
+                         dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', " & _
                          dblAmount & ", '" & _
                          Replace(strBillNo, "'", "''") & "', "
 
             If dtBillDate = "" Then
                 strSql = strSql & "NULL,"
             Else
-                strSql = strSql & "'" & CDate(dtBillDate).ToString("dd-MMM-yyyy") & "',"
+                strSql = strSql & "'" & CDate(dtBillDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             End If
 
             strSql = strSql & "'" & _
