@@ -117,9 +117,9 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             ' This date is quoted and written as dd-MMM-yyyy, e.g. 05-Apr-2024. MMM takes the
-            ' month name from the current culture. The three quantities and three label counts are
+            ' month name from the invariant culture. The three quantities and three label counts are
             ' integers passed without quotes.
-            Dim strQuery As String = "Execute Usp_GetReportSourceforItemLabel '" & Replace(strItemName, "'", "''") & "', " & intqty1 & "," & intqty2 & "," & intqty3 & "," & intLbl1 & "," & intLbl2 & "," & intLbl3 & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Replace(strChallanNo, "'", "''") & "','" & Replace(strSubItemName, "'", "''") & "'"
+            Dim strQuery As String = "Execute Usp_GetReportSourceforItemLabel '" & Replace(strItemName, "'", "''") & "', " & intqty1 & "," & intqty2 & "," & intqty3 & "," & intLbl1 & "," & intLbl2 & "," & intLbl3 & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strChallanNo, "'", "''") & "','" & Replace(strSubItemName, "'", "''") & "'"
             Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery)
         Catch ex As Exception
             Return Nothing
