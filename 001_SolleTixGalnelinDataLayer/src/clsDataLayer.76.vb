@@ -234,12 +234,12 @@ Partial Public Class clsDataLayer
                 If dtChqDate = "" Then
                     strSQL = strSQL & "NULL,"
                 Else
-                    strSQL = strSQL & "'" & CDate(dtChqDate).ToString(format:="dd-MMM-yyyy") & "',"
+                    strSQL = strSQL & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
                 If dtChqClDate = "" Then
                     strSQL = strSQL & "NULL,"
                 Else
-                    strSQL = strSQL & "'" & CDate(dtChqClDate).ToString(format:="dd-MMM-yyyy") & "',"
+                    strSQL = strSQL & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
 
                 strSQL = strSQL & "'', '" & Replace(strPaidTo, "'", "''") & "', " &
