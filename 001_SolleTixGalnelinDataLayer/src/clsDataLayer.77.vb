@@ -50,7 +50,7 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            Dim strSql As String = " Execute USP_GetReportSourceForTaxSummary " & intLoggedCompanyID & ", '" & Format(dtStartDate, "dd-MMM-yyyy") & "', '" & Format(dtEndDate, "dd-MMM-yyyy") & "'," & intDocID & ", '" & Replace(strCriteria, "'", "''") & "'," & intIncludeE
+            Dim strSql As String = " Execute USP_GetReportSourceForTaxSummary " & intLoggedCompanyID & ", '" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intDocID & ", '" & Replace(strCriteria, "'", "''") & "'," & intIncludeE
             Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
             Return Nothing
@@ -67,7 +67,7 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            Dim strSql As String = " Execute USP_GetReportSourceForTaxSummary_Dtl " & intLoggedCompanyID & ", '" & Format(dtStartDate, "dd-MMM-yyyy") & "', '" & Format(dtEndDate, "dd-MMM-yyyy") & "'," & intDocID & ", '" & Replace(strCriteria, "'", "''") & "'"
+            Dim strSql As String = " Execute USP_GetReportSourceForTaxSummary_Dtl " & intLoggedCompanyID & ", '" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intDocID & ", '" & Replace(strCriteria, "'", "''") & "'"
             Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
             Return Nothing
@@ -508,7 +508,7 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            strSql = "USP_GetReportSourceReceiptStatement '" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "','" & Replace(stracCriteria, "'", "''") & "'"
+            strSql = "USP_GetReportSourceReceiptStatement '" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "','" & Replace(stracCriteria, "'", "''") & "'"
             dsDataSet = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             Return dsDataSet.Tables(0)
         Catch ex As Exception
