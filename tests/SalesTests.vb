@@ -136,4 +136,50 @@ Public Class SalesTests
         Assert.Contains("ROLLBACK", sql)
         Assert.DoesNotContain("COMMIT", sql)
     End Sub
+
+    <Fact>
+    Public Sub MahSalesEditWithADeletedItemLineAndNoBillDateSavesTheRest()
+        Dim m As Long = StandIn.Mark("== Books2024 USP_CallSaveSaleDaybookHdr" & vbLf & "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "1" & vbTab & "S/0060")
+        Dim bl As New CyteRio.clsBLSalesmah
+        bl.DBName = "Books2024" : bl.TransactionNo = "S/0060" : bl.DocumentID = 10 : bl.TransactionDate = #4/15/2024#
+        bl.BillNo = "INV-60" : bl.BillDate = "" : bl.ChallanDate = "2024-04-15" : bl.Ac_Name = "Ravi & Co" : bl.CompanyID = 3 : bl.ItemType = "F"
+        bl.EntryTable = New DataTable
+        For Each c In "Dr_Cr,Amount,Account,Narration,CC_Name".Split(","c)
+            bl.EntryTable.Columns.Add(c, GetType(Object))
+        Next
+        bl.EntryTable.Rows.Add("Cr", 500, "Sales A/c", "Bill INV-60", DBNull.Value)
+        Dim items As New DataTable
+        For Each c In "Sr. No,Item,ROLLS,UNITS,Rate,BoxQty,BoxSrNo,NoPerBox,Packing,ChheadNo,NameOfGoods,RateFrmDB,Amount".Split(","c)
+            items.Columns.Add(c, GetType(Object))
+        Next
+        items.Rows.Add(1, "Steel rod", 0, 2, 250, 0, "", 0, "", "", "Rods", 250, 500)
+        items.Rows.Add(2, "Bolt 8mm", 0, 100, 5, 0, "", 0, "Box", "", "Bolts", 5, 500)
+        items.AcceptChanges()
+        items.Rows(0).Delete()
+        bl.ItemDetails = items
+        Assert.True(bl.fnEditSales())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Execute Usp_UpdateStock_Hdr 'F','S/0060', '', '', 10, '', '20240415', 'Ravi & Co', 'INV-60', NULL, 3,", sql)
+        Assert.Contains("@ItemName='Bolt 8mm'", sql)
+        Assert.DoesNotContain("@ItemName='Steel rod'", sql)
+        Assert.Contains("COMMIT", sql)
+    End Sub
+
+    <Fact>
+    Public Sub MahPendingOrdersAndItemsForSaleSendEnglishMonthsUnderAFrenchCulture()
+        Dim m As Long = StandIn.Mark()
+        Dim saved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fr-FR")
+        Try
+            Dim bl As New CyteRio.clsBLSalesmah
+            bl.DBName = "Books2024" : bl.CompanyID = 3 : bl.PeriodID = 8 : bl.TransactionDate = #2/15/2024# : bl.Ac_Name = "Ravi & Co" : bl.ItemType = "G" : bl.JobType = "S"
+            bl.fnGetPendingOrderDetails()
+            bl.fnGetItemsForSale()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = saved
+        End Try
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Execute Usp_GetReportSourceForPendingSO 3, 8, @JobType, '15-Feb-2024','Y','Y',@ACName,''", sql)
+        Assert.Contains("Execute Usp_GetItemsForSale 3,8,'S','G','15-Feb-2024'", sql)
+    End Sub
 End Class
