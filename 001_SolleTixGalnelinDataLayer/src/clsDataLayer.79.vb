@@ -185,7 +185,7 @@ Partial Public Class clsDataLayer
             strQuery = strQuery & " " & intLoggedCompanyID & ","
             ' Dates go in as text with a month name, so the server's day and month order setting
             ' does not apply, provided its language accepts that month name.
-            strQuery = strQuery & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strQuery = strQuery & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strQuery = strQuery & "'" & Replace(strMemo, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'"
             Return ExecuteDataset(conn, CommandType.Text, strQuery)
         Catch ex As Exception
@@ -211,7 +211,7 @@ Partial Public Class clsDataLayer
             End If
             strQuery = strQuery & " " & intLoggedCompanyID & ","
             ' The ignore flag goes in as the quoted text '1' or '0'.
-            strQuery = strQuery & "'" & Format(dtEndDate, "dd-MMM-yyyy") & "','" & IIf(blnIgnoreOpBal, 1, 0) & "',"
+            strQuery = strQuery & "'" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & IIf(blnIgnoreOpBal, 1, 0) & "',"
             strQuery = strQuery & "'" & Replace(strMemo, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'"
             Return ExecuteDataset(conn, CommandType.Text, strQuery)
         Catch ex As Exception
