@@ -118,7 +118,7 @@ Partial Public Class clsDataLayer
                 strIX = "STD"
             End If
 
-            strQuery = "usp_GetreportsourceforGSTR1_CSV " & intLoggedInCompanyId & ",'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "','" & strIX & "'"
+            strQuery = "usp_GetreportsourceforGSTR1_CSV " & intLoggedInCompanyId & ",'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & strIX & "'"
 
 
             dsGSTR1Data = libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery)
@@ -181,7 +181,7 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             Dim strQuery As String
-            strQuery = "usp_GetreportsourceforGSTR2 " & intLoggedInCompanyId & ",'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "'"
+            strQuery = "usp_GetreportsourceforGSTR2 " & intLoggedInCompanyId & ",'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             dsGSTR2Data = libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery)
             Return dsGSTR2Data
         Catch ex As Exception
