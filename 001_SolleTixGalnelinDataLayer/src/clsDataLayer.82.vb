@@ -27,7 +27,7 @@ Partial Public Class clsDataLayer
             ' The arguments are positional: company, period, start date, end date, document ID.
             ' The dates are written as day, three-letter month and four-digit year with no
             ' separators, such as 01Jan2020.
-            Dim strSQLGetDataSource As String = "USP_GetEinvoiceDetailsForJson " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & dtpSdate.ToString("ddMMMyyyy") & "','" & dtpEDate.ToString("ddMMMyyyy") & "'," & intDocID & ""
+            Dim strSQLGetDataSource As String = "USP_GetEinvoiceDetailsForJson " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & dtpSdate.ToString("ddMMMyyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("ddMMMyyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intDocID & ""
             Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQLGetDataSource)
         Catch ex As Exception
             Return Nothing
@@ -779,11 +779,11 @@ Partial Public Class clsDataLayer
             ' Arguments are positional and must follow the header procedure's parameter order
             ' exactly. Dates use a month name, so day and month cannot be swapped by the server's
             ' date settings.
-            strSql = "Usp_callSaveOrderHdr  '" & Replace(strTransNo, "'", "''") & "', " & "'" & dtTransDate.ToString("dd-MMM-yyyy") & "'," & "'" & Replace(strACName, "'", "''") & "'," & "'" & Replace(strPartyOrderNo, "'", "''") & "'," & "'" & Replace(strDeliverySch, "'", "''") & "'," & "'"
+            strSql = "Usp_callSaveOrderHdr  '" & Replace(strTransNo, "'", "''") & "', " & "'" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & "'" & Replace(strACName, "'", "''") & "'," & "'" & Replace(strPartyOrderNo, "'", "''") & "'," & "'" & Replace(strDeliverySch, "'", "''") & "'," & "'"
             strSql = strSql & Replace(strBornBy, "'", "''") & "',"
             ' An empty due date becomes a bare NULL. Otherwise the value is quoted as a
             ' dd-MMM-yyyy date, and an unparsable value throws and rolls back.
-            strSql = strSql & If(dtDueDate = "", "NULL,", "" & "'" & CDate(dtDueDate).ToString("dd-MMM-yyyy") & "',")
+            strSql = strSql & If(dtDueDate = "", "NULL,", "" & "'" & CDate(dtDueDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',")
             strSql = strSql & "'" & Replace(strValidFor, "'", "''") & "'," & "'" & Replace(strPaymentTerms, "'", "''") & "',"
             strSql = strSql & "'" & Replace(strInspectionAt, "'", "''") & "'," & "'"
             ' The lock flag goes as 1 or 0, followed by the user ID.
