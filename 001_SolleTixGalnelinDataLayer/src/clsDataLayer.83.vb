@@ -39,7 +39,7 @@ Partial Public Class clsDataLayer
             ' wrapped in quotes, so O'Neil is sent as 'O''Neil'. ErrString is both the
             ' statement that runs and the text logged if anything fails.
             ErrString = "Usp_callSaveOrderHdr  '" & Replace(strTransNo, "'", "''") & "', " &
-            "'" & dtTransDate.ToString("dd-MMM-yyyy") & "'," &
+            "'" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," &
             "'" & Replace(strACName, "'", "''") & "'," &
             "'" & Replace(strPartyOrderNo, "'", "''") & "'," &
             "'" & Replace(strDeliverySch, "'", "''") & "','"
@@ -50,7 +50,7 @@ Partial Public Class clsDataLayer
             If dtDueDate = "" Then
                 ErrString = ErrString & "NULL,"
             Else
-                ErrString = ErrString & "'" & CDate(dtDueDate).ToString("dd-MMM-yyyy") & "',"
+                ErrString = ErrString & "'" & CDate(dtDueDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             End If
 
             ErrString = ErrString & "'" & Replace(strValidFor, "'", "''") & "','" & Replace(strPaymentTerms, "'", "''") & "',"
