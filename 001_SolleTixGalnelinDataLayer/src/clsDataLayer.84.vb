@@ -35,7 +35,7 @@ Partial Public Class clsDataLayer
                      "EXEC brarevo.Usp_SaveTaxComputation " & _
                      "@Comp_ID = @SavedCompID OUTPUT, " & _
                      "@ComID = " & CStr(intCompanyId) & ", " & _
-                     "@AsOnDate = '" & Format(dtAsOnDate, "dd-MMM-yyyy") & "', " & _
+                     "@AsOnDate = '" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', " & _
                      "@Asst_Year = '" & Replace(strAsstYear, "'", "''") & "', " & _
                      "@Financial_Year = '" & Replace(strFinancialYear, "'", "''") & "', " & _
                      "@Tax_Regime = '" & Replace(strTaxRegime, "'", "''") & "', " & _
@@ -209,13 +209,13 @@ Partial Public Class clsDataLayer
             Dim strFromDateSql As String
             ' A date bound without a value is sent as NULL, leaving that end of the range open.
             If dtFromDate.HasValue Then
-                strFromDateSql = "'" & Format(dtFromDate.Value, "dd-MMM-yyyy") & "'"
+                strFromDateSql = "'" & dtFromDate.Value.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             Else
                 strFromDateSql = "NULL"
             End If
             Dim strToDateSql As String
             If dtToDate.HasValue Then
-                strToDateSql = "'" & Format(dtToDate.Value, "dd-MMM-yyyy") & "'"
+                strToDateSql = "'" & dtToDate.Value.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             Else
                 strToDateSql = "NULL"
             End If
