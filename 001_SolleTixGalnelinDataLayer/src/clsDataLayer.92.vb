@@ -95,7 +95,7 @@ Partial Public Class clsDataLayer
             End If
 
             ' The date goes into the query as text, for example 31-Mar-2025.
-            Dim strQuery As String = "SELECT * FROM brarevo.fn_GetTaxTrialBalance(" & coID & ", '" & Format(asOnDate, "dd-MMM-yyyy") & "') " &
+            Dim strQuery As String = "SELECT * FROM brarevo.fn_GetTaxTrialBalance(" & coID & ", '" & asOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "') " &
                      "ORDER BY IT_Head, IT_Schedule, GroupHead, Ac_Name"
 
             Dim ds As DataSet = SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery)
