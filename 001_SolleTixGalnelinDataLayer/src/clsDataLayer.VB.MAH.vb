@@ -36,7 +36,7 @@ Partial Public Class clsDataLayer
                 If strTransNo = "" And strPrefixEntryNo = "D" Then
                     ' Get Invoice No
 
-                    cmd = fnCreateProcCommand(trans, "USP_GenerateInvoiceNo", intLoggedCompanyID, intLoggedPeriodID, strSalesHead, dtTransDate.ToString("dd-MMM-yyyy"), strPrefixEntryNo)
+                    cmd = fnCreateProcCommand(trans, "USP_GenerateInvoiceNo", intLoggedCompanyID, intLoggedPeriodID, strSalesHead, dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture), strPrefixEntryNo)
                     ' strSQL is kept only so the Catch can log the last command text with the
                     ' error.
                     strSQL = cmd.CommandText
@@ -82,11 +82,11 @@ Partial Public Class clsDataLayer
                 objBillDate = DBNull.Value
             Else
                 ' Dates are sent as dd-MMM-yyyy text. The month abbreviation comes from the
-                ' current culture.
-                objBillDate = CDate(dtBillDate).ToString("dd-MMM-yyyy")
+                ' invariant culture.
+                objBillDate = CDate(dtBillDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture)
             End If
 
-            cmd = fnCreateProcCommand(trans, "USP_CallSaveSaleDaybookHdr", strTransNo, intDocID, Format(dtTransDate, "dd-MMM-yyyy"), dblAmount, strBillNo, objBillDate, _
+            cmd = fnCreateProcCommand(trans, "USP_CallSaveSaleDaybookHdr", strTransNo, intDocID, dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture), dblAmount, strBillNo, objBillDate, _
                     strNarration, strPaidTo, If(blnMemo = True, 1, 0), strAuditRemark, If(blnLock_Status = True, 1, 0), _
                     strUserID, intLoggedCompanyID, intLoggedPeriodID, strACName, strPrefixEntryNo, "N", strChequeNo)
             strSQL = cmd.CommandText
