@@ -43,14 +43,14 @@ Partial Public Class clsDataLayer
                     Else
                         If blnentrywiseNetAmt Then
                             strQryForLoad = "USP_GetReportSourceForLEDGERFromTreeGridview_NETAMT_Club " & intLoggedCompanyID & ","
-                            strQryForLoad = strQryForLoad & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                            strQryForLoad = strQryForLoad & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                             strQryForLoad = strQryForLoad & "'" & Replace(strCriteria, "'", "''") & "',"
                             strQryForLoad = strQryForLoad & "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
                             strQryForLoad = strQryForLoad & "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1)
                             strQryForLoad = strQryForLoad & ",'" & Replace(strAccounts, "'", "''") & "'," & IIf(blnTreegrid = False, 0, 1) & ""
                         Else
                             strQryForLoad = "USP_GetReportSourceForLEDGERFromTreeGridview_NETAMT " & intLoggedCompanyID & ","
-                            strQryForLoad = strQryForLoad & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                            strQryForLoad = strQryForLoad & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                             strQryForLoad = strQryForLoad & "'" & Replace(strCriteria, "'", "''") & "',"
                             strQryForLoad = strQryForLoad & "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
                             strQryForLoad = strQryForLoad & "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1)
@@ -61,7 +61,7 @@ Partial Public Class clsDataLayer
                     ' In this non-tree branch the tree-grid flag sent below is always 0.
                     If Not blnShowNetAmtForGrpEntry Then
                         strQryForLoad = "EXEC USP_GetReportSourceForLEDGER_CrystalReport " & intLoggedCompanyID & ","
-                        strQryForLoad = strQryForLoad & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                        strQryForLoad = strQryForLoad & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                         strQryForLoad = strQryForLoad & "'" & Replace(strCriteria, "'", "''") & "',"
                         strQryForLoad = strQryForLoad & "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
                         strQryForLoad = strQryForLoad & "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1)
@@ -69,14 +69,14 @@ Partial Public Class clsDataLayer
                     Else
                         If blnentrywiseNetAmt Then
                             strQryForLoad = "USP_GetReportSourceForSummaryLEDGER_NetAmt_Club " & intLoggedCompanyID & ","
-                            strQryForLoad = strQryForLoad & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                            strQryForLoad = strQryForLoad & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                             strQryForLoad = strQryForLoad & "'" & Replace(strCriteria, "'", "''") & "',"
                             strQryForLoad = strQryForLoad & "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
                             strQryForLoad = strQryForLoad & "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1)
                             strQryForLoad = strQryForLoad & ",'" & Replace(strAccounts, "'", "''") & "'," & IIf(blnTreegrid = False, 0, 1) & ""
                         Else
                             strQryForLoad = "USP_GetReportSourceForSummaryLEDGER_NetAmt " & intLoggedCompanyID & ","
-                            strQryForLoad = strQryForLoad & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                            strQryForLoad = strQryForLoad & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                             strQryForLoad = strQryForLoad & "'" & Replace(strCriteria, "'", "''") & "',"
                             strQryForLoad = strQryForLoad & "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
                             strQryForLoad = strQryForLoad & "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1)
@@ -88,7 +88,7 @@ Partial Public Class clsDataLayer
                 ' The single-ledger procedure takes seven arguments. The account name replaces
                 ' the final-account-wise, accounts and tree-grid values.
                 strQryForLoad = "USP_GetReportSourceForSINGLELEDGER " & intLoggedCompanyID & ","
-                strQryForLoad = strQryForLoad & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                strQryForLoad = strQryForLoad & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 strQryForLoad = strQryForLoad & "'" & Replace(strCriteria, "'", "''") & "',"
                 strQryForLoad = strQryForLoad & "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
                 strQryForLoad = strQryForLoad & "," & IIf(blnIsIndiSumm = False, 0, 1) & ",'" & Replace(strACName, "'", "''") & "'"
@@ -119,7 +119,7 @@ Partial Public Class clsDataLayer
             End If
 
             strQryForLoad = "EXEC USP_GetReportSourceForLEDGER_CrystalReport " & intLoggedCompanyID & ","
-            strQryForLoad = strQryForLoad & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strQryForLoad = strQryForLoad & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strQryForLoad = strQryForLoad & "'" & Replace(strCriteria, "'", "''") & "',"
             strQryForLoad = strQryForLoad & "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
             strQryForLoad = strQryForLoad & "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1)
@@ -149,7 +149,7 @@ Partial Public Class clsDataLayer
             ' The argument list starts with the start date because there is no company
             ' argument.
             strQryForLoad = "USP_GetReportSourceFormultiCoLEDGER "
-            strQryForLoad = strQryForLoad & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strQryForLoad = strQryForLoad & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strQryForLoad = strQryForLoad & "'" & Replace(strCriteria, "'", "''") & "',"
             strQryForLoad = strQryForLoad & "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
             strQryForLoad = strQryForLoad & "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1)
@@ -178,7 +178,7 @@ Partial Public Class clsDataLayer
             ' Only the first eight positional values are sent. There are no accounts or
             ' tree-grid flag.
             strQryForLoad = "USP_GetReportSourceForLedgerforNav " & intLoggedCompanyID & ","
-            strQryForLoad = strQryForLoad & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strQryForLoad = strQryForLoad & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strQryForLoad = strQryForLoad & "'" & Replace(strCriteria, "'", "''") & "',"
             strQryForLoad = strQryForLoad & "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
             strQryForLoad = strQryForLoad & "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1)
@@ -204,7 +204,7 @@ Partial Public Class clsDataLayer
             ' The query is built in the shared strQry field, so its text stays on the instance
             ' after the call.
             strQry = "USP_GetReportSourceForLEDGERGroupByLedgerHead " & intLoggedCompanyID & ","
-            strQry = strQry & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strQry = strQry & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strQry = strQry & "'" & Replace(strCriteria, "'", "''") & "',"
             strQry = strQry & "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
             strQry = strQry & "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1)
@@ -232,7 +232,7 @@ Partial Public Class clsDataLayer
             ' previous value.
             blnIsIndiSumm = True
             strQry = "USP_GetReportSourceForLEDGERStatementGroupByLedgerHead " & intLoggedCompanyID & ","
-            strQry = strQry & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strQry = strQry & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strQry = strQry & "'" & Replace(strCriteria, "'", "''") & "',"
             strQry = strQry & "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal, 1, 0)
             strQry = strQry & "," & IIf(blnIsIndiSumm = False, 0, 1) & "," & IIf(blnIsFinalACWise = False, 0, 1)
