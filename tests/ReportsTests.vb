@@ -157,4 +157,24 @@ Public Class ReportsTests
         Assert.NotNull(finals.fnGetDataSourcePnlCC())
         Assert.Contains("Books2024" & vbTab & "SQL" & vbTab & "Execute Usp_BalancesForMultipleYearPnLTCC @CompanyID, @PeriodID, @StartDate, @AsOnDate, @IsSchedule, @Memo, @CostCenter" & vbTab & "@CompanyID=3, @PeriodID=8, @StartDate='2024-04-01 00:00:00.000', @AsOnDate='2025-03-31 00:00:00.000', @IsSchedule=0, @Memo='E', @CostCenter='Pune Branch'", StandIn.LoggedSince(m))
     End Sub
+
+    <Fact>
+    Public Sub GstAndLedgerReportsSendEnglishMonthsUnderAnotherCulture()
+        Dim saved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fr-FR")
+        Try
+            Dim m As Long = StandIn.Mark()
+            Dim gst As New CyteRio.clsBLGSTR1 With {.DBName = "Books2024", .LoggedInCompanyId = 3, .StartDate = #4/1/2024#, .EndDate = #6/30/2024#}
+            gst.GetreportsourceforGSTR1()
+            Dim book As New CyteRio.ClsBLDaybook
+            book.DBName = "Books2024" : book.CompanyID = 3 : book.StartDate = #4/1/2024# : book.EndDate = #6/30/2024#
+            book.Ac_Name = "" : book.TreeGrid = True : book.Criteria = "" : book.Memo = "" : book.Accounts = ""
+            book.fnGetReportSourceLedger_CrystalReport()
+            Dim sql As String = StandIn.LoggedSince(m)
+            Assert.Contains("usp_GetreportsourceforGSTR1 3,'01-Apr-2024','30-Jun-2024'", sql)
+            Assert.Contains("USP_GetReportSourceForLEDGERFromTreeGridview 3,'01-Apr-2024','30-Jun-2024',", sql)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = saved
+        End Try
+    End Sub
 End Class

@@ -182,4 +182,22 @@ Public Class SalesTests
         Assert.Contains("Execute Usp_GetReportSourceForPendingSO 3, 8, @JobType, '15-Feb-2024','Y','Y',@ACName,''", sql)
         Assert.Contains("Execute Usp_GetItemsForSale 3,8,'S','G','15-Feb-2024'", sql)
     End Sub
+
+    <Fact>
+    Public Sub MahSaleWithItemsAndNoBillDateSendsNullForTheStockHeader()
+        Dim m As Long = StandIn.Mark("== Books2024 USP_CallSaveSaleDaybookHdr" & vbLf & "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "1" & vbTab & "S/0051")
+        Dim bl As New CyteRio.clsBLSalesForMBP With {.DBName = "Books2024", .TransactionNo = "S/0051", .Doc_ID = 5, .TransactionDate = #4/15/2024#,
+            .BillNo = "INV-51", .BillDate = "", .ChallanDate = "2024-04-15", .Amount = 590, .Ac_Name = "Ravi & Co", .CompanyID = 3, .PeriodID = 8,
+            .ItemType = "F", .ItemDetails = New DataTable}
+        bl.EntryTable = New DataTable
+        For Each c In "Dr_Cr,Amount,Account,Narration,CC_Name".Split(","c)
+            bl.EntryTable.Columns.Add(c, GetType(Object))
+        Next
+        bl.EntryTable.Rows.Add("Cr", 590, "Sales A/c", "Bill INV-51", DBNull.Value)
+        Assert.True(bl.fnSaveSales())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Execute Usp_SaveSaleStockFGHdr @p0,", sql)
+        Assert.Contains("@p7='INV-51', @p8=NULL, @p9=3, @p10=8,", sql)
+        Assert.Contains("TRAN" & vbTab & "COMMIT", sql)
+    End Sub
 End Class

@@ -137,4 +137,14 @@ Public Class ServicesTests
         Assert.Contains("Execute Usp_DeleteTickerScript", sql)
         Assert.Contains("Execute Usp_SaveTickerScript @Name, @ScriptId" & vbTab & "@Name='Tata Steel', @ScriptId='500470'", sql)
     End Sub
+
+    <Fact>
+    Public Sub BackupDatabaseIsDetachedNotMaster()
+        Dim m As Long = StandIn.Mark("== * sys.dm_exec_sessions" & vbLf & "Kill")
+        Dim attach As New CyteRio.clsBLAttachDb With {.DBName = "Books2024", .BackupDBName = "Books2024_Bak"}
+        Assert.True(attach.fnDetachSbyMaster())
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("EXEC sp_detach_db @dbname = N'Books2024_Bak'", sql)
+        Assert.DoesNotContain("@dbname = N'master'", sql)
+    End Sub
 End Class
