@@ -379,7 +379,7 @@ Public Class clblBuildITR
         creationInfo.Add("JSONCreatedBy", If(Not String.IsNullOrEmpty(strCompanyName), strCompanyName, "TAXPAYER"))
         ' This stamps the local machine date at generation time, not any date taken from stored
         ' data.
-        creationInfo.Add("JSONCreationDate", Format(Now, "dd/MM/yyyy"))
+        creationInfo.Add("JSONCreationDate", Now.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
         creationInfo.Add("IntermediaryCity", If(Not String.IsNullOrEmpty(strIntermediaryCity), strIntermediaryCity, "PUNE"))
         ' Digest is left empty here.
         creationInfo.Add("Digest", "")
@@ -1119,13 +1119,13 @@ Public Class clblBuildITR
                 New JProperty("AssesseeVerName", GetSafeString(taxpayerRow, "Full_Name")),
                 New JProperty("FatherName", GetSafeString(taxpayerRow, "Father_Name")),
                 New JProperty("Place", If(Not String.IsNullOrEmpty(strIntermediaryCity), strIntermediaryCity, "PUNE")),
-                New JProperty("Date", Format(Now, "dd/MM/yyyy"))
+                New JProperty("Date", Now.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
             )
 
             verification.Add("Declaration", declaration)
             ' Capacity is fixed as SELF.
             verification.Add("Capacity", "SELF")
-            verification.Add("Date", Format(Now, "dd/MM/yyyy"))
+            verification.Add("Date", Now.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
             verification.Add("Place", If(Not String.IsNullOrEmpty(strIntermediaryCity), strIntermediaryCity, "PUNE"))
         End If
 
