@@ -203,4 +203,50 @@ Public Class FixesTests
         Assert.Contains("Usp_SavePaymentDtl  'JV/0004', 'C',200,'Asha''s Gains','Investments',", sql)
         Assert.Contains("Usp_SavePaymentDtl  'JV/0004', 'C',50,'Gains','Investments',", sql)
     End Sub
+
+    <Fact>
+    Public Sub InterestAndShortNameCheckSendWhatTheCallerSet()
+        Dim m As Long = StandIn.Mark("== Books2024 Execute Usp_CallSaveDayBookHdr" & vbLf & "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "7" & vbTab & "JV/0007")
+        Dim interest As New DataTable
+        interest.Columns.Add("a/c Head") : interest.Columns.Add("Interest", GetType(Double))
+        interest.Columns.Add("Net Interest", GetType(Double)) : interest.Columns.Add("TDS Amount", GetType(Double))
+        interest.Rows.Add("Ravi & Co", 1200, 1080, 120)
+        ' The period is no group company: the header goes out under no group company.
+        Assert.True(New clsBLInterestCalc With {.DBName = "Books2024", .CompanyID = 3, .PeriodID = 8, .InterestAC = "Interest Received",
+            .IntTDSAC = "TDS Receivable", .InterestDate = #3/31/2025#, .InterestAcDt = interest, .UserId = "7"}.fnSaveTransforIntCalc())
+        ' The person name no longer overwrites the short name.
+        Call New clsBLCompany With {.DBName = "Books2024", .ShortName = "RAVI", .PersonName = "Ravi Kumar"}.fnDuplicateShortName()
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("'Ravi & Co', 0, '', 'Interest Received', 3, 0, 0, 0, '7',", sql)
+        Assert.Contains("@ShortName='RAVI', @PersonName='Ravi Kumar'", sql)
+    End Sub
+
+    <Fact>
+    Public Sub BankReconciliationSavesAnEntryWithoutAChequeNumber()
+        Dim m As Long = StandIn.Mark()
+        Dim changed As New DataTable
+        changed.Columns.Add("Trh_Id", GetType(Integer)) : changed.Columns.Add("Entry No") : changed.Columns.Add("Clearing Date") : changed.Columns.Add("cheque No")
+        changed.Rows.Add(41, "JV/0007", "05-Apr-2024", DBNull.Value)
+        changed.Rows.Add(42, "P/0012", DBNull.Value, "000123")
+        Dim brs As New clsBLBrs("Books2024") With {.DBName = "Books2024", .LogInCompanyID = 3, .BankAcName = "State Bank", .ChangedEntries = changed}
+        Assert.True(brs.fnSaveBRS())
+        Assert.Equal(0, brs.FailuerCounter)
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Usp_UpdateClearingDate 41,'JV/0007','05-Apr-2024','', 3", sql)
+        Assert.Contains("Usp_UpdateClearingDate 42,'P/0012',NULL,'000123', 3", sql)
+    End Sub
+
+    <Fact>
+    Public Sub LedgerStatementPivotStartsAfreshOnEachCall()
+        StandIn.Mark("== Books2024 USP_GetReportSourceForLEDGERStatementGroupByLedgerHead" & vbLf & "A/c Head" & vbTab & "LEDGER_HEAD" & vbTab & "Debit:decimal" & vbTab & "Credit:decimal" & vbLf &
+            "Cash" & vbTab & "Sales" & vbTab & "100" & vbTab & "0" & vbLf & "Cash" & vbTab & "Rent" & vbTab & "0" & vbTab & "40" & vbLf & "Bank" & vbTab & "Rent" & vbTab & "10" & vbTab & "0")
+        Dim names As New DataTable
+        names.Columns.Add("Name") : names.Rows.Add("Cash") : names.Rows.Add("Bank")
+        Dim book As New ClsBLDaybook With {.DBName = "Books2024", .CompanyID = 3, .PeriodID = 8, .StartDate = #4/1/2024#, .EndDate = #3/31/2025#, .AccName = names}
+        book.prcShowReportforLedgerStatement()
+        Dim pivot As DataTable = book.prcShowReportforLedgerStatement()
+        Assert.Equal({"Cash", "Bank"}, pivot.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("A/c Head"))))
+        Assert.Equal(40D, pivot.Rows(0)("Rent Cr"))
+        Assert.Equal(10D, pivot.Rows(1)("Rent Dr"))
+    End Sub
 End Class
