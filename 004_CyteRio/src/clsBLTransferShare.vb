@@ -162,13 +162,12 @@ Public Class clsBLTransferShare
                 .NewDbName = strNewDbName
                 .DMID = intDMId
                 .UserId = strUserID
-                ' CompanyNames is rewritten in place into a WHERE ... IN clause. It must hold a
-                ' ready IN list such as "('A','B')". Because the field itself changes, set it
-                ' again before any further call on this instance. An empty value means no filter.
-                If strCompanyNames <> "" Then
-                    strCompanyNames = " WHERE  CO_ShortName in " & strCompanyNames
-                End If
+                ' CompanyNames goes on as a WHERE ... IN clause. It must hold a ready IN list
+                ' such as "('A','B')". An empty value means no filter.
                 .CompanyNames = strCompanyNames
+                If strCompanyNames <> "" Then
+                    .CompanyNames = " WHERE  CO_ShortName in " & strCompanyNames
+                End If
                 dsResult = .fnTranceFerShares
                 blnResult = .Result
                 blnScript = .blnScript
@@ -212,11 +211,11 @@ Public Class clsBLTransferShare
             dl = New clsDataLayer(strdbname, clsDataLayer.DataBaseType.AccessType)
             With dl
                 .NewDbName = strNewDbName
+                .CompanyNames = strCompanyNames
                 If strCompanyNames <> "" Then
                     ' The NOT IN form selects companies that are absent from the given list.
-                    strCompanyNames = " WHERE co_shortName not in " & strCompanyNames
+                    .CompanyNames = " WHERE co_shortName not in " & strCompanyNames
                 End If
-                .CompanyNames = strCompanyNames
                 Return .fnGetMissingCompany
             End With
         Catch ex As Exception
@@ -243,10 +242,10 @@ Public Class clsBLTransferShare
                 .DBName = strdbname
                 .DMID = intDMId
                 .UserId = strUserID
-                If strCompanyNames <> "" Then
-                    strCompanyNames = " WHERE  CO_ShortName in " & strCompanyNames
-                End If
                 .CompanyNames = strCompanyNames
+                If strCompanyNames <> "" Then
+                    .CompanyNames = " WHERE  CO_ShortName in " & strCompanyNames
+                End If
                 ' Only the period end date is passed on; PeriodStartDate is not used by this
                 ' transfer.
                 .PeriodEndDate = dtPeriodEndDate
