@@ -184,9 +184,8 @@ Public Class clsBLTransferShare
         Dim appSetting As New AppSettingsReader
         Try
             Dim strbackupdate As String
-            ' "hh" is the 12-hour clock hour. The stamp is 14 digits followed by "B4T", so backups
-            ' taken twelve hours apart can share a name.
-            strbackupdate = Now.ToString("yyyyMMddhhmmss") & "B4T"
+            ' The stamp is 14 digits on the 24-hour clock followed by "B4T".
+            strbackupdate = Now.ToString("yyyyMMddHHmmss") & "B4T"
             clsbackuprestore = New clsBLDatabaseBackup
             With clsbackuprestore
                 .DBName = dbName
