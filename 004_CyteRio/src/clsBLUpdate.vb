@@ -1070,7 +1070,7 @@ CheckForRunningApp:
         Try
 
             Dim strBackupPath, strBackupName, strBackupTime As String
-            strBackupTime = Now.ToString("yyyyMMddhhmmss") & "B4U"
+            strBackupTime = Now.ToString("yyyyMMddHHmmss") & "B4U"
             clsbackuprestore = New clsBLDatabaseBackup()
             With clsbackuprestore
                 .DBName = dbName
