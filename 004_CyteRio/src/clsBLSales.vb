@@ -2544,11 +2544,11 @@ Public Class clsBLSales
     End Function
 
     ''' <summary>
-    ''' No DBName is set here, so it must come from an earlier call. The company is passed through
-    ''' CompanyId from CompanyID, and SDate is the date sent as Date1.
+    ''' The company is passed through CompanyId from CompanyID, and SDate is the date sent as Date1.
     ''' </summary>
     Public Function fnGetItemRateOfLastBill() As DataTable
         With clsDLPayment
+            .DBName = strDBName
             .ItemName = strItemName
             .Ac_Name = strACName
             .CompanyId = intComID
@@ -2597,11 +2597,12 @@ Public Class clsBLSales
     End Function
 
     ''' <summary>
-    ''' Sets only ItemName and Ac_Name. DBName and the company reach the data layer only from an
-    ''' earlier call on this instance, so call this after one that set them.
+    ''' Sets DBName, ItemName and Ac_Name. The company reaches the data layer only from an earlier
+    ''' call on this instance.
     ''' </summary>
     Public Function fnGetItemRate() As Double
         With clsDLPayment
+            .DBName = strDBName
             .ItemName = strItemName
             .Ac_Name = strACName
             Return .fnGetItemRateForMAH()
