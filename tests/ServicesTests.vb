@@ -147,4 +147,14 @@ Public Class ServicesTests
         Assert.Contains("EXEC sp_detach_db @dbname = N'Books2024_Bak'", sql)
         Assert.DoesNotContain("@dbname = N'master'", sql)
     End Sub
+
+    <Fact>
+    Public Sub SmsToSeveralNumbersIsQueuedForEach()
+        Dim m As Long = StandIn.Mark("== Books2024 usp_addTomessageQueue" & vbLf & "Id:int" & vbLf & "1")
+        Dim sms As New CyteRio.clsblSmsEmail With {.DBName = "Books2024", .UserID = "asha", .Msg = "Bill due", .MsgTo = "098765 43210, 91234 56789", .Subject = ""}
+        sms.fnAddSMSToQue()
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("Execute usp_addTomessageQueue 'Bill due', '9876543210', ", sql)
+        Assert.Contains("Execute usp_addTomessageQueue 'Bill due', '9123456789', ", sql)
+    End Sub
 End Class

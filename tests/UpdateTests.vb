@@ -66,4 +66,27 @@ Public Class UpdateTests
         Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() New clsBLJob(root & "\Personal_Pack\Jobs.xml", Nothing))
         Assert.Equal("There is no Job file present", ex.Message)
     End Sub
+
+    <Fact>
+    Public Sub UpdateWhoseCopyFailsRaisesNoVersion()
+        For Each web As Boolean In {False, True}
+            Dim root As String = MakePackage(True)
+            ' A file where the Personal_Pack folder goes, so the update's files can't be copied.
+            Dim app As String = Path.Combine(root, "app") & Path.DirectorySeparatorChar
+            Directory.CreateDirectory(app)
+            File.WriteAllText(Path.Combine(app, "Personal_Pack"), "")
+            Dim m As Long = StandIn.Mark(Rows)
+            Dim upd As New clsBLUpdate("SelsaraModel")
+            upd.Worker = New ComponentModel.BackgroundWorker With {.WorkerReportsProgress = True}
+            Dim extract As String = Path.Combine(root, "extract")
+            If web Then
+                Assert.False(upd.UpdateApplicationThroughWeb("file://" & root & "/", Path.Combine(root, "dl") & Path.DirectorySeparatorChar, extract, app))
+            Else
+                Assert.False(upd.UpdateApplicationThroughLocal(Path.Combine(root, "9.1.zip"), extract, app))
+            End If
+            Dim sql As String = StandIn.LoggedSince(m)
+            Assert.DoesNotContain("@Value='9.2'", sql)
+            Assert.DoesNotContain("Usp_updateMasterVersion   1,'9.1'", sql)
+        Next
+    End Sub
 End Class
