@@ -177,4 +177,26 @@ Public Class ReportsTests
             Threading.Thread.CurrentThread.CurrentCulture = saved
         End Try
     End Sub
+
+    <Fact>
+    Public Sub SalesAnalysisWithPercentagesTotalsEachPeriodsUnitsAndValues()
+        ' With percentages each period has five columns: units, their share, value, its share, rate.
+        Dim period = Function(q As String, units As String, value As String) As String
+                         Dim amounts As String = String.Join(vbTab, {"Units", "UnitsPer", "Value", "ValuePer", "Rate"}.Select(Function(c) c & q & ":float"))
+                         Return "== Books2024 '" & q & "'," & vbLf & "Party" & vbTab & "Item" & vbTab & amounts & vbLf &
+                             String.Join(vbTab, {"Ravi & Co", "Gold", units, "0", value, "0", "500"}) & vbLf & "--" & vbLf & "Unit" & vbTab & amounts & vbLf
+                     End Function
+        Dim m As Long = StandIn.Mark(period("Q1", "2", "1000") & period("Q2", "3", "1800"))
+        Dim ranges As New DataTable
+        ranges.Columns.Add("RangeName") : ranges.Columns.Add("Start Date", GetType(Date)) : ranges.Columns.Add("End Date", GetType(Date))
+        ranges.Rows.Add("Q1", #4/1/2024#, #6/30/2024#) : ranges.Rows.Add("Q2", #7/1/2024#, #9/30/2024#)
+        Dim sa As New CyteRio.clsBLSalesAnalysis With {.DBName = "Books2024", .CompanyID = 3, .PeriodID = 8, .FormType = "Sales Analysis",
+            .ReportType = "Party Item wise Sales", .ShowPer = True, .Criteria = "", .DateRange = ranges, .ValueType = "Include"}
+        Dim dt As DataTable = sa.fnGetReportSourceForPartyItemWiseSales()
+        Assert.Equal(5.0, CDbl(dt.Rows(0)("UnitsTotal")))
+        Assert.Equal(2800.0, CDbl(dt.Rows(0)("ValueTotal")))
+        sa.ValueType = "Only"
+        dt = sa.fnGetReportSourceForPartyItemWiseSales()
+        Assert.Equal(2800.0, CDbl(dt.Rows(0)("Total")))
+    End Sub
 End Class
