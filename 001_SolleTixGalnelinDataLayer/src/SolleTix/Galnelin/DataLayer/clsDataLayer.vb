@@ -39,7 +39,7 @@ Namespace SolleTix.Galnelin.DataLayer
                     conn.Open()
                 End If
                 If blnOp = False Then
-                    strQryString = "Exec Usp_getScriptSumForTotalHold '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
+                    strQryString = "Exec Usp_getScriptSumForTotalHold '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
                 Else
                     strQryString = "Exec Usp_getOpScriptSumForTotalHold '" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
                 End If
@@ -66,13 +66,13 @@ Namespace SolleTix.Galnelin.DataLayer
                 End If
                 If blnForPrintRep Then
                     If blnOp = False Then
-                        strQryString = "Exec Usp_getScriptDtlForTotalHoldForPrintRep  '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'"
+                        strQryString = "Exec Usp_getScriptDtlForTotalHoldForPrintRep  '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'"
                     Else
                         strQryString = "Exec Usp_getOpScriptDtlForTotalHoldForPrintRep  '" & Replace(strCriteria, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'"
                     End If
                 Else
                     If blnOp = False Then
-                        strQryString = "Exec Usp_getScriptSumForTotalHoldBySecurityType '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'," & intHoldingType & ""
+                        strQryString = "Exec Usp_getScriptSumForTotalHoldBySecurityType '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'," & intHoldingType & ""
                     Else
                         strQryString = "Exec Usp_getOpScriptSumForTotalHoldBySecurityType '" & Replace(strCriteria, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'," & intHoldingType & ""
                     End If
@@ -109,7 +109,7 @@ Namespace SolleTix.Galnelin.DataLayer
 
                 If intRepType = 1 Then
                     If blnOp = False Then
-                        strQryString = "Exec Usp_getScriptDtlForTotalHold '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'"
+                        strQryString = "Exec Usp_getScriptDtlForTotalHold '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'"
                     Else
                         strQryString = "Exec Usp_getOpScriptDtlForTotalHold '" & Replace(strCriteria, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'"
                     End If
@@ -118,7 +118,7 @@ Namespace SolleTix.Galnelin.DataLayer
 
                     If blnForPrintRep = True Then
                         If blnOp = False Then
-                            strQryString = "Exec Usp_GetReportSourceForLotWiseHoldingforPrintReport     '" & Replace(strSecurityType, "'", "''") & "','" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
+                            strQryString = "Exec Usp_GetReportSourceForLotWiseHoldingforPrintReport     '" & Replace(strSecurityType, "'", "''") & "','" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
 
                         Else
                             strQryString = "Exec Usp_GetReportSourceForOPLotWiseHoldingForPrintReport '" & Replace(strSecurityType, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
@@ -130,7 +130,7 @@ Namespace SolleTix.Galnelin.DataLayer
                             Else
                                 strCriteria = strCriteria & " (Qty <>0 or AMOUNT<>0)"
                             End If
-                            strQryString = "Exec Usp_GetReportSourceForLotWiseHolding '" & Replace(strScriptType, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "','" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
+                            strQryString = "Exec Usp_GetReportSourceForLotWiseHolding '" & Replace(strScriptType, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "','" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
 
                         Else
                             strQryString = "Exec Usp_GetReportSourceForOPLotWiseHolding '" & Replace(strScriptType, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
@@ -162,7 +162,7 @@ Namespace SolleTix.Galnelin.DataLayer
                 End If
 
                 If blnOp = False Then
-                    strQryString = "Exec  Usp_getDetailForLotWiseHold '" & Replace(strCriteria, "'", "''") & "','" & Replace(strCriteria1, "'", "''") & "' ," & intHoldingType & "," & IIf(blnOp = True, 1, 0) & " , " & dlbinvabove & "," & intHoldingType & ""
+                    strQryString = "Exec  Usp_getDetailForLotWiseHold '" & Replace(strCriteria, "'", "''") & "','" & Replace(strCriteria1, "'", "''") & "' ," & intHoldingType & "," & IIf(blnOp = True, 1, 0) & " , " & fnSqlNumber(dlbinvabove) & "," & intHoldingType & ""
                 Else
                     strQryString = "Exec Usp_getOpPersonSumForTotalHold '" & Replace(strCriteria, "'", "''") & "','" & Replace(strCriteria1, "'", "''") & "' ," & IIf(blnOp = True, 1, 0) & "," & intHoldingType & " "
                 End If
@@ -223,9 +223,9 @@ Namespace SolleTix.Galnelin.DataLayer
                                 strCriteria = strCriteria & " (Qty <>0 or Amount <> 0)"
                             End If
 
-                            strQryString = "Exec Usp_GetReportSourceForLotWiseHoldingWithPersonforUS88 " & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "','" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
+                            strQryString = "Exec Usp_GetReportSourceForLotWiseHoldingWithPersonforUS88 " & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "','" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
                         Else
-                            strQryString = "Exec Usp_getLotForInvestmentIncreaseforNavforUS88 '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intCompanyId & ",'" & Replace(strScriptType, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & IIf(blnOp = True, 1, 0) & ""
+                            strQryString = "Exec Usp_getLotForInvestmentIncreaseforNavforUS88 '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intCompanyId & ",'" & Replace(strScriptType, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & IIf(blnOp = True, 1, 0) & ""
 
                         End If
                     Else
@@ -241,9 +241,9 @@ Namespace SolleTix.Galnelin.DataLayer
                                 End If
 
 
-                                strQryString = "Exec Usp_GetReportSourceForLotWiseHoldingWithPerson " & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "','" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
+                                strQryString = "Exec Usp_GetReportSourceForLotWiseHoldingWithPerson " & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "','" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
                             Else
-                                strQryString = "Exec Usp_getLotForInvestmentIncreaseforNav '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intCompanyId & ",'" & Replace(strScriptType, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & IIf(blnOp = True, 1, 0) & ""
+                                strQryString = "Exec Usp_getLotForInvestmentIncreaseforNav '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intCompanyId & ",'" & Replace(strScriptType, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & IIf(blnOp = True, 1, 0) & ""
 
                             End If
                         Else
@@ -251,7 +251,7 @@ Namespace SolleTix.Galnelin.DataLayer
                             If blnfornavnew = True Then
                                 strQryString = "Exec Usp_GetReportSourceForOPLotWiseHoldingWithPerson " & intCompanyId & ",'" & Replace(strSecurityType, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
                             Else
-                                strQryString = "Exec Usp_getLotForInvestmentIncreaseforNav '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intCompanyId & ",'" & Replace(strScriptType, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & IIf(blnOp = True, 1, 0) & ""
+                                strQryString = "Exec Usp_getLotForInvestmentIncreaseforNav '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intCompanyId & ",'" & Replace(strScriptType, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & IIf(blnOp = True, 1, 0) & ""
 
                             End If
 
@@ -263,10 +263,10 @@ Namespace SolleTix.Galnelin.DataLayer
 
                 ElseIf intRepType = 2 Then
                     If blnUS88 = True Then
-                        strQryString = "Exec Usp_getLotForInvestmentIncreaseforNavforUS88    '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intCompanyId & ",'" & Replace(strScriptType, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & IIf(blnOp = True, 1, 0) & ""
+                        strQryString = "Exec Usp_getLotForInvestmentIncreaseforNavforUS88    '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intCompanyId & ",'" & Replace(strScriptType, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & IIf(blnOp = True, 1, 0) & ""
 
                     Else
-                        strQryString = "Exec Usp_getLotForInvestmentIncreaseforNav '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intCompanyId & ",'" & Replace(strScriptType, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & IIf(blnOp = True, 1, 0) & ""
+                        strQryString = "Exec Usp_getLotForInvestmentIncreaseforNav '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intCompanyId & ",'" & Replace(strScriptType, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & IIf(blnOp = True, 1, 0) & ""
 
                     End If
                 End If
@@ -294,12 +294,12 @@ Namespace SolleTix.Galnelin.DataLayer
 
                 If intRepType = 1 Then
                     If blnOp = False Then
-                        strQryString = "Exec Usp_getScriptDtlForTotalHoldforNav '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "' ,'" & Replace(strSecurityType, "'", "''") & "'"
+                        strQryString = "Exec Usp_getScriptDtlForTotalHoldforNav '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "' ,'" & Replace(strSecurityType, "'", "''") & "'"
                     Else
                         strQryString = "Exec Usp_getOpScriptDtlForTotalHoldforNav '" & Replace(strCriteria, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'"
                     End If
                 ElseIf intRepType = 2 Then
-                    strQryString = "Exec Usp_getLotForInvestmentIncreaseforNav '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intCompanyId & ",'" & Replace(strScriptType, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & IIf(blnOp = True, 1, 0) & ""
+                    strQryString = "Exec Usp_getLotForInvestmentIncreaseforNav '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intCompanyId & ",'" & Replace(strScriptType, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'," & IIf(blnOp = True, 1, 0) & ""
 
                 End If
 
@@ -363,10 +363,10 @@ Namespace SolleTix.Galnelin.DataLayer
                 End If
 
                 If blnOp = False Then
-                    strQryString = "Exec Usp_GetReportSourceForMarketValuationScriptwiseAsOn '" & Replace(strScriptType, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "','" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'"
+                    strQryString = "Exec Usp_GetReportSourceForMarketValuationScriptwiseAsOn '" & Replace(strScriptType, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "','" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
                 Else
-                    strQryString = "Exec Usp_GetReportSourceForMarketValuationScriptwiseOp '" & Replace(strScriptType, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'"
+                    strQryString = "Exec Usp_GetReportSourceForMarketValuationScriptwiseOp '" & Replace(strScriptType, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
                 End If
 
