@@ -72,8 +72,8 @@ Partial Public Class clsDataLayer
                         Dim strTransNo As String = CStr(drRow.Item("op_TransNo"))
                         Dim strAcName As String = CStr(drRow.Item("Ac_name"))
                         ' The transaction date is sent as text, e.g. 05-Mar-2021. The month
-                        ' abbreviation follows the current culture.
-                        Dim strTransDate As String = Format(drRow.Item("Op_transDate"), "dd-MMM-yyyy")
+                        ' abbreviation comes from the invariant culture.
+                        Dim strTransDate As String = CDate(drRow.Item("Op_transDate")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture)
                         Dim strBillNo As String
                         If IsDBNull(drRow.Item("Op_BillNo")) Then
                             strBillNo = ""
@@ -213,7 +213,7 @@ Partial Public Class clsDataLayer
                     Case Is <> DataRowState.Deleted
                         Dim strTransNo As String = CStr(drRow.Item("op_TransNo"))
                         Dim strAcName As String = CStr(drRow.Item("Ac_name"))
-                        Dim strTransDate As String = Format(drRow.Item("Op_transDate"), "dd-MMM-yyyy")
+                        Dim strTransDate As String = CDate(drRow.Item("Op_transDate")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture)
                         Dim strBillNo As String
                         If IsDBNull(drRow.Item("Op_BillNo")) Then
                             strBillNo = ""
