@@ -36,7 +36,7 @@ Partial Public Class clsDataLayer
                     CrTotal = CrTotal + decCr
                     DrTotal = DrTotal + decDr
                 End With
-                strSql = "Execute Usp_UpdateOpening_BalanceAc '" & Replace(strName, "'", "''") & "', " & intLoggedCompanyID & "," & decCr & ", " & decDr & ",'" & Replace(strUserID, "'", "''") & "'"
+                strSql = "Execute Usp_UpdateOpening_BalanceAc '" & Replace(strName, "'", "''") & "', " & intLoggedCompanyID & "," & fnSqlNumber(decCr) & ", " & fnSqlNumber(decDr) & ",'" & Replace(strUserID, "'", "''") & "'"
                 SqlHelper.ExecuteNonQuery(trans, CommandType.Text, strSql)
             Next
 
@@ -62,7 +62,7 @@ Partial Public Class clsDataLayer
                     Throw New Exception("There aren't any account marked as Capital A/c.")
                 End If
 
-                strSql = "Execute Usp_UpdateOpening_BalanceAc '" & Replace(CapAcc, "'", "''") & "', " & intLoggedCompanyID & "," & DrTotal & ", " & CrTotal & ",'" & Replace(strUserID, "'", "''") & "'"
+                strSql = "Execute Usp_UpdateOpening_BalanceAc '" & Replace(CapAcc, "'", "''") & "', " & intLoggedCompanyID & "," & fnSqlNumber(DrTotal) & ", " & fnSqlNumber(CrTotal) & ",'" & Replace(strUserID, "'", "''") & "'"
                 SqlHelper.ExecuteNonQuery(trans, CommandType.Text, strSql)
             End If
             trans.Commit()
@@ -118,14 +118,14 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            strSql = "Usp_SaveOpeningBrs '" & dtAsOnDate.ToString("dd-MMM-yyyy") & "','" & Replace(strACName, "'", "''") & "','" _
-                    & Replace(strChequeNo, "'", "''") & "','" & CDate(dtChqDate).ToString("dd-MMM-yyyy") & "',"
+            strSql = "Usp_SaveOpeningBrs '" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strACName, "'", "''") & "','" _
+                    & Replace(strChequeNo, "'", "''") & "','" & CDate(dtChqDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             If dtChqClDate = "" Then
                 strSql = strSql & "NULL"
             Else
-                strSql = strSql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy") & "'"
+                strSql = strSql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             End If
-            strSql = strSql & ",'" & Replace(strDRCR, "'", "''") & "','" & Replace(strPaidTo, "'", "''") & "'," & dblAmount & ",'" & Replace(strUserID, "'", "''") & "'," & intLoggedCompanyID & "," & intGrpCompanyId
+            strSql = strSql & ",'" & Replace(strDRCR, "'", "''") & "','" & Replace(strPaidTo, "'", "''") & "'," & fnSqlNumber(dblAmount) & ",'" & Replace(strUserID, "'", "''") & "'," & intLoggedCompanyID & "," & intGrpCompanyId
             SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
             fnSaveOpeningBRS = True
         Catch ex As Exception
@@ -142,14 +142,14 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
 
-            strSql = "usp_UpdateBRS '" & dtAsOnDate.ToString("dd-MMM-yyyy") & "','" _
-            & Replace(strChequeNo, "'", "''") & "','" & CDate(dtChqDate).ToString("dd-MMM-yyyy") & "',"
+            strSql = "usp_UpdateBRS '" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" _
+            & Replace(strChequeNo, "'", "''") & "','" & CDate(dtChqDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             If dtChqClDate = "" Then
                 strSql = strSql & "NULL"
             Else
-                strSql = strSql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy") & "'"
+                strSql = strSql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             End If
-            strSql = strSql & ",'" & Replace(strDRCR, "'", "''") & "','" & Replace(strPaidTo, "'", "''") & "'," & dblAmount & ",'" & Replace(strUserID, "'", "''") & "'," & intLoggedCompanyID & "," & intId & "," & intGrpCompanyId
+            strSql = strSql & ",'" & Replace(strDRCR, "'", "''") & "','" & Replace(strPaidTo, "'", "''") & "'," & fnSqlNumber(dblAmount) & ",'" & Replace(strUserID, "'", "''") & "'," & intLoggedCompanyID & "," & intId & "," & intGrpCompanyId
 
             SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
             fnUpdateBRS = True
@@ -917,7 +917,7 @@ Partial Public Class clsDataLayer
 
             strSql = "Usp_CalulateBalanceAsOn " _
                       & "'" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID
-            strSql = strSql & ",'" & DateAdd(DateInterval.Day, -1, dtStartDate).ToString("dd-MMM-yyyy") & "','" & Replace(strMemo, "'", "''") & "'"
+            strSql = strSql & ",'" & DateAdd(DateInterval.Day, -1, dtStartDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strMemo, "'", "''") & "'"
 
             Dim objBal As Object = SqlHelper.ExecuteScalar(conn, CommandType.Text, strSql)
             Return If(objBal Is Nothing OrElse IsDBNull(objBal), 0, CDbl(objBal))
@@ -1048,7 +1048,7 @@ Partial Public Class clsDataLayer
             End If
 
 
-            strSql = "Execute USP_GetSingleLedger " & intLoggedCompanyID & ", '" & Replace(strACName, "'", "''") & "', '" & Format(dtStartDate, "dd-MMM-yyyy") & "', '" & Format(dtAsOnDate, "dd-MMM-yyyy") & "', " & IIf(blnMonthly, 1, 0) & ""
+            strSql = "Execute USP_GetSingleLedger " & intLoggedCompanyID & ", '" & Replace(strACName, "'", "''") & "', '" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', " & IIf(blnMonthly, 1, 0) & ""
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
 
 
