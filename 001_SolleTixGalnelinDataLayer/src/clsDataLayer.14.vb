@@ -122,7 +122,7 @@ Partial Public Class clsDataLayer
             ' Arguments are positional, so this order must match the procedure's parameter
             ' list: company ID, as-on date, ignore-opening-balance flag as 1 or 0, memo,
             ' criteria.
-            strSQL = strSQL & "'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "',"
+            strSQL = strSQL & "'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strSQL = strSQL & IIf(blnIgnoreOpBal = True, 1, 0) & ",'"
             ' Doubling each single quote keeps the value inside its literal: a memo of ab'c is
             ' sent as 'ab''c'.
@@ -152,7 +152,7 @@ Partial Public Class clsDataLayer
             strSQl = strSQl & intLoggedCompanyID & " ,"
             ' Unlike the as-on trial balance, this takes a start and end date and no
             ' ignore-opening-balance flag.
-            strSQl = strSQl & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "','" & Replace(strMemo, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'"
+            strSQl = strSQl & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strMemo, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'"
             dsData = (SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQl))
         Catch ex As Exception
             ' As in the trial balance, a failure shows a message box and returns the empty
@@ -173,7 +173,7 @@ Partial Public Class clsDataLayer
             End If
             ' Positional order is start date, period ID, criteria, memo, ignore flag, type,
             ' then company ID last. Only dtStartDate is sent; dtEndDate is not used here.
-            strSQL = "Usp_GetBlsDetails '" & Format(dtStartDate, "dd-MMM-yyyy") & "'" & "," & intLoggedPeriodID & ",'" & Replace(strCriteria, "'", "''") & "', '" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal = True, 1, 0) & ",'" & Replace(strType, "'", "''") & "'," & intLoggedCompanyID
+            strSQL = "Usp_GetBlsDetails '" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'" & "," & intLoggedPeriodID & ",'" & Replace(strCriteria, "'", "''") & "', '" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal = True, 1, 0) & ",'" & Replace(strType, "'", "''") & "'," & intLoggedCompanyID
             Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQL)
 
         Catch ex As Exception
@@ -193,7 +193,7 @@ Partial Public Class clsDataLayer
             ' The profit and loss procedures take the period ID first, not the company ID,
             ' followed by start date, end date, memo and criteria.
             strSQL = "Usp_GetPnlDetails " & intLoggedPeriodID & ",'"
-            strSQL = strSQL & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "','" & Replace(strMemo, "'", "''") & "'"
+            strSQL = strSQL & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strMemo, "'", "''") & "'"
             strSQL = strSQL & ",'" & Replace(strCriteria, "'", "''") & "'"
             Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQL)
 
@@ -214,7 +214,7 @@ Partial Public Class clsDataLayer
             ' Same argument list as the profit and loss call above; only the procedure
             ' differs.
             strSQL = "Usp_GetTPnlDetails " & intLoggedPeriodID & ",'"
-            strSQL = strSQL & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "','" & Replace(strMemo, "'", "''") & "'"
+            strSQL = strSQL & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strMemo, "'", "''") & "'"
             strSQL = strSQL & ",'" & Replace(strCriteria, "'", "''") & "'"
             Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQL)
 
@@ -323,9 +323,9 @@ Partial Public Class clsDataLayer
             ' In schedule mode only the company ID and last-year flag are sent. The as-on
             ' date, working-capital flag, GP percent and memo flag are then ignored.
             If Me.blnIsSchedule = False Then
-                strSQL = " Execute Usp_GetReportSourceForStatAffairs " & intLoggedCompanyID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "',"
+                strSQL = " Execute Usp_GetReportSourceForStatAffairs " & intLoggedCompanyID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 strSQL = strSQL & IIf(Me.blnLastYr = True, 1, 0) & ","
-                strSQL = strSQL & IIf(Me.blnShowWorkingCap = True, 1, 0) & ", " & dblGpPercent & ""
+                strSQL = strSQL & IIf(Me.blnShowWorkingCap = True, 1, 0) & ", " & fnSqlNumber(dblGpPercent) & ""
                 strSQL = strSQL & ","
                 strSQL = strSQL & IIf(Me.blnMemo = True, 1, 0) & "" & ""
             Else
@@ -368,7 +368,7 @@ Partial Public Class clsDataLayer
             ' the statement of affairs and capital.
             If Me.blnIsSchedule = False Then
 
-                strSQL = " Execute Usp_GetReportSourceForInComeExpenditure " & intLoggedCompanyID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "','" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+                strSQL = " Execute Usp_GetReportSourceForInComeExpenditure " & intLoggedCompanyID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
                 strSQL = strSQL & ","
                 strSQL = strSQL & IIf(Me.blnMemo = True, 1, 0) & "" & ""
             Else
@@ -394,7 +394,7 @@ Partial Public Class clsDataLayer
             ' Schedule mode calls the same schedule procedure as the statement of affairs,
             ' with the same two arguments.
             If Me.blnIsSchedule = False Then
-                strSQL = " Execute Usp_GetReportSourceForStatCapital " & intLoggedCompanyID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "'"
+                strSQL = " Execute Usp_GetReportSourceForStatCapital " & intLoggedCompanyID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
                 strSQL = strSQL & ","
                 strSQL = strSQL & IIf(Me.blnMemo = True, 1, 0) & "" & ""
             Else
@@ -419,7 +419,7 @@ Partial Public Class clsDataLayer
             ' The detail procedure receives only the company ID and as-on date, with no memo
             ' flag, unlike the summary above.
             If Me.blnIsSchedule = False Then
-                strSQL = " Execute Usp_GetReportSourceForStatCapitalDTL " & intLoggedCompanyID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "'"
+                strSQL = " Execute Usp_GetReportSourceForStatCapitalDTL " & intLoggedCompanyID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
             Else
                 strSQL = "usp_GetOnlySchedules  " & intLoggedCompanyID & ","
@@ -527,7 +527,7 @@ Partial Public Class clsDataLayer
         ' The procedure is schema-qualified and gets the company ID, end date, three fixed
         ' zeros and the memo flag, all by position.
         strSQl = "Execute brarevo.Usp_BalancesForMultipleYearT " & intLoggedCompanyID
-        strSQl = strSQl & ",'" & Format(dtEndDate, "dd-MMM-yyyy") & "'"
+        strSQl = strSQl & ",'" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
         strSQl = strSQl & ",0,0,0,"
         ' The memo flag is 1 only when Memo is exactly "1"; any other text sends 0. The other
         ' methods pass Memo as quoted text instead.
@@ -539,8 +539,8 @@ Partial Public Class clsDataLayer
         ' Like the balance sheet call, but it sends both start and end dates followed by one
         ' fixed zero before the memo flag.
         strSQl = "Execute brarevo.Usp_BalancesForMultipleYearPnLT " & intLoggedCompanyID
-        strSQl = strSQl & ",'" & Format(dtStartDate, "dd-MMM-yyyy") & "'"
-        strSQl = strSQl & ",'" & Format(dtEndDate, "dd-MMM-yyyy") & "'"
+        strSQl = strSQl & ",'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
+        strSQl = strSQl & ",'" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
         strSQl = strSQl & ",0,"
         strSQl = strSQl & IIf(strMemo = "1", 1, 0)
         Return fnFinalAcsExec(strSQl, "fnGetFinalAcsPnl")
