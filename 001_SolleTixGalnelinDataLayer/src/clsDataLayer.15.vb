@@ -17,7 +17,7 @@ Partial Public Class clsDataLayer
         strSql = "Execute brarevo.Usp_GetReportSourceForStatCapital " & intLoggedCompanyID
         ' The end date goes as a quoted string: two-digit day, month abbreviation, four-digit
         ' year.
-        strSql = strSql & ",'" & Format(Me.dtEndDate, "dd-MMM-yyyy") & "'"
+        strSql = strSql & ",'" & Me.dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
         ' The flag is 1 only when strMemo is exactly "1". Any other value, including Nothing,
         ' gives 0.
         strSql = strSql & "," & IIf(Me.strMemo = "1", 1, 0)
@@ -27,7 +27,7 @@ Partial Public Class clsDataLayer
     Public Function fnGetFinalAcsTrialBalance() As DataSet
         Dim strSql As String
         strSql = "Execute brarevo.Usp_MakeCoTrialBalanceForTrialBal " & intLoggedCompanyID
-        strSql = strSql & ",'" & Format(Me.dtEndDate, "dd-MMM-yyyy") & "'"
+        strSql = strSql & ",'" & Me.dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
         strSql = strSql & "," & IIf(Me.blnIgnoreOpBal = True, 1, 0)
         ' Here the memo flag goes as a quoted '1' or '0', unlike the bare 1 or 0 sent to the
         ' capital report.
@@ -396,11 +396,11 @@ Partial Public Class clsDataLayer
             ' go as 1 or 0, some quoted and some not.
             strSql = "Execute Usp_InsertAccount_Master  '" & Replace(strName, "'", "''") & "','" & intCompanyId & "','" & IIf(blnSysDefine = True, 1, 0) & "','" _
              & IIf(blnSummaryLedger = True, 1, 0) & "'," & IIf(blnHidden = True, 1, 0) & "," & IIf(blnCapitalAc = True, 1, 0) & "," & IIf(blnPosting = True, 1, 0) & ",'" _
-             & decInterestRate & "',' " & intInterestdays & "','" & decDepreciation & "','" _
+             & fnSqlNumber(decInterestRate) & "',' " & intInterestdays & "','" & fnSqlNumber(decDepreciation) & "','" _
              & Replace(strremark, "'", "''") & "','" & Replace(strGroup, "'", "''") & "','" _
-             & decOpBal & "'," & IIf(blnlock = True, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "','" & Replace(strInterestType, "'", "''") & "'," & dblTDSPer & ",'"
+             & fnSqlNumber(decOpBal) & "'," & IIf(blnlock = True, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "','" & Replace(strInterestType, "'", "''") & "'," & fnSqlNumber(dblTDSPer) & ",'"
             strSql = strSql & IIf(blnExempted = True, 1, 0) & "'"
-            strSql = strSql & "," & decacperc
+            strSql = strSql & "," & fnSqlNumber(decacperc)
             strSql = strSql & "," & IIf(blnAC_IT_Override = True, 1, 0)
             ' In VB a Nothing string equals "", so an empty or missing IT head is sent as NULL.
             strSql = strSql & "," & IIf(strAC_IT_Head = "", "NULL", "'" & Replace(strAC_IT_Head, "'", "''") & "'")
@@ -476,9 +476,9 @@ Partial Public Class clsDataLayer
             ' No id is read back.
             strSql = "Execute Usp_InsertAccountInAllPerson_Master  '" & Replace(strName, "'", "''") & "','" & intCompanyId & "'," & intGrpCoId & ",'" & IIf(blnSysDefine = True, 1, 0) & "','" _
              & IIf(blnSummaryLedger = True, 1, 0) & "'," & IIf(blnHidden = True, 1, 0) & "," & IIf(blnCapitalAc = True, 1, 0) & "," & IIf(blnPosting = True, 1, 0) & ",'" _
-             & decInterestRate & "',' " & intInterestdays & "','" & decDepreciation & "','" _
+             & fnSqlNumber(decInterestRate) & "',' " & intInterestdays & "','" & fnSqlNumber(decDepreciation) & "','" _
              & Replace(strremark, "'", "''") & "','" & Replace(strGroup, "'", "''") & "','" _
-             & decOpBal & "'," & IIf(blnlock = True, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "','" & Replace(strInterestType, "'", "''") & "'," & decacperc & ""
+             & fnSqlNumber(decOpBal) & "'," & IIf(blnlock = True, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "','" & Replace(strInterestType, "'", "''") & "'," & fnSqlNumber(decacperc) & ""
             SqlHelper.ExecuteNonQuery(tran, CommandType.Text, strSql)
             tran.Commit()
             Return True
