@@ -39,20 +39,20 @@ Partial Public Class clsDataLayer
                               & IIf(blnHidden = True, 1, 0) & "','" _
                               & IIf(blnCapitalAc = True, 1, 0) & "','" _
                               & IIf(blnPosting = True, 1, 0) & "','" _
-                              & decInterestRate & "',' " _
+                              & fnSqlNumber(decInterestRate) & "',' " _
                               & intInterestdays & "','" _
-                              & decDepreciation & "','" _
+                              & fnSqlNumber(decDepreciation) & "','" _
                               & Replace(strremark, "'", "''") & "','" _
                               & Replace(strGroup, "'", "''") & "','" _
-                              & decOpBal & "'," _
+                              & fnSqlNumber(decOpBal) & "'," _
                               & IIf(blnlock = True, 1, 0) & ",'" _
                               & Replace(strUserID, "'", "''") & "', '" _
                               & Replace(strInterestType, "'", "''") & "'," _
-                              & dblTDSPer & ",'" _
+                              & fnSqlNumber(dblTDSPer) & ",'" _
                               & IIf(blnExempted = True, 1, 0) & "'"
             ' These trailing arguments follow the exempted flag, so their order must match
             ' too.
-            strSql = strSql & "," & decacperc
+            strSql = strSql & "," & fnSqlNumber(decacperc)
 
 
             strSql = strSql & "," & IIf(blnAC_IT_Override = True, 1, 0)
