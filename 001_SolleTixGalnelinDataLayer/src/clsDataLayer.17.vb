@@ -84,9 +84,9 @@ Partial Public Class clsDataLayer
                     ' Arguments are positional and must match the procedure's parameter order.
                     ' Text values have single quotes doubled so they stay inside their SQL
                     ' literals.
-                    strSql = "Execute Usp_InsertAccount_Master  '" & Replace(strName, "'", "''") & "','" & intCompanyId & "','" & IIf(blnSysDefine, 1, 0) & "','" & IIf(blnSummaryLedger, 1, 0) & "'," & IIf(blnHidden, 1, 0) & "," & IIf(blnCapitalAc, 1, 0) & "," & IIf(blnPosting, 1, 0) & ",'" & decInterestRate & "',' " & intInterestdays & "','" & decDepreciation & "','" & Replace(strremark, "'", "''") & "','" & Replace(strGroup, "'", "''") & "','" & decOpBal & "'," & IIf(blnlock, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "','" & Replace(strInterestType, "'", "''") & "'," & dblTDSPer & " "
+                    strSql = "Execute Usp_InsertAccount_Master  '" & Replace(strName, "'", "''") & "','" & intCompanyId & "','" & IIf(blnSysDefine, 1, 0) & "','" & IIf(blnSummaryLedger, 1, 0) & "'," & IIf(blnHidden, 1, 0) & "," & IIf(blnCapitalAc, 1, 0) & "," & IIf(blnPosting, 1, 0) & ",'" & fnSqlNumber(decInterestRate) & "',' " & intInterestdays & "','" & fnSqlNumber(decDepreciation) & "','" & Replace(strremark, "'", "''") & "','" & Replace(strGroup, "'", "''") & "','" & fnSqlNumber(decOpBal) & "'," & IIf(blnlock, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "','" & Replace(strInterestType, "'", "''") & "'," & fnSqlNumber(dblTDSPer) & " "
                     strSql = strSql & "," & IIf(blnExempted, 1, 0)
-                    strSql = strSql & "," & decacperc
+                    strSql = strSql & "," & fnSqlNumber(decacperc)
                     SqlHelper.ExecuteNonQuery(tran, CommandType.Text, strSql)
 
                     strSql = "Select CO_GrpCoId from Company_Master where CO_Id =" & Me.intCompanyId.ToString
