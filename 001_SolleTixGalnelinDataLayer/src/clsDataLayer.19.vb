@@ -1074,9 +1074,9 @@ Partial Public Class clsDataLayer
 
 
             ' dd-MMM-yyyy gives a two-digit day, the month abbreviation and a four-digit year.
-            ' ToString takes the month abbreviation from the current culture, and SQL Server
-            ' parses it under its own language setting, so both must agree on month names.
-            strsql = "Execute Usp_ValidateStartDate '" & dtStartDate.ToString("dd-MMM-yyyy") & "','" & Replace(strdbname, "'", "''") & "'"
+            ' ToString takes the month abbreviation from the invariant culture, whatever the
+            ' current culture, and SQL Server parses it under its own language setting.
+            strsql = "Execute Usp_ValidateStartDate '" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strdbname, "'", "''") & "'"
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strsql)
             ' Only the first cell of the first row is read. A value above zero means valid. An
             ' empty result raises an index error, which the Catch turns into False.
@@ -1105,9 +1105,9 @@ Partial Public Class clsDataLayer
             End If
 
 
-            ' Format uses the same dd-MMM-yyyy pattern, and the same culture dependence, as the
+            ' This uses the same dd-MMM-yyyy pattern, from the invariant culture, as the
             ' period-master check. The id is sent unquoted before the date.
-            strsql = "Execute usp_CallValidateEditCompany " & intId & ",'" & Format(dtStartDate, "dd-MMM-yyyy") & "'"
+            strsql = "Execute usp_CallValidateEditCompany " & intId & ",'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strsql)
             ' The first cell is returned as text. A database NULL gives an empty string.
             strReturn = ds.Tables(0).Rows(0).Item(0).ToString
