@@ -47,22 +47,22 @@ Partial Public Class clsDataLayer
                             Replace(strwebsite, "'", "''") & "', '" & Replace(strRemarks, "'", "''") & "', '" & Replace(strPan, "'", "''") & "', '" & Replace(strCircle, "'", "''") & "', " & _
                             IIf(blnActive_Status, 1, 0) & ", " & IIf(blnLock_Status, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "', '" & Format(dtStartDate, "yyyyMMdd") & "', " & IIf(blnGroupCompany, 1, 0) & ", " & intGrpCoId & ", " & _
                             IIf(IsNri, 1, 0) & ", '" & Replace(strregaddr, "'", "''") & _
-                            "','" & Replace(strVATNO, "'", "''") & "','" & Replace(strCSTNO, "'", "''") & "','" & Replace(strauthhead, "'", "''") & "'," & dblauthamt & ",'" & Replace(strTan, "'", "''") & "','" & Replace(strTDSPerson, "'", "''") & "','" & Replace(strTDSDesig, "'", "''") & "', '" & Replace(strBSRCode, "'", "''") & "'"
+                            "','" & Replace(strVATNO, "'", "''") & "','" & Replace(strCSTNO, "'", "''") & "','" & Replace(strauthhead, "'", "''") & "'," & fnSqlNumber(dblauthamt) & ",'" & Replace(strTan, "'", "''") & "','" & Replace(strTDSPerson, "'", "''") & "','" & Replace(strTDSDesig, "'", "''") & "', '" & Replace(strBSRCode, "'", "''") & "'"
             Else
                 strSql &= ",Null,'" & Replace(strTelephone, "'", "''") & "', '" & Replace(strfax, "'", "''") & "', '" & Replace(stremailid, "'", "''") & "', '" & _
                            Replace(strwebsite, "'", "''") & "', '" & Replace(strRemarks, "'", "''") & "', '" & Replace(strPan, "'", "''") & "', '" & Replace(strCircle, "'", "''") & "', " & _
                            IIf(blnActive_Status, 1, 0) & ", " & IIf(blnLock_Status, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "', '" & Format(dtStartDate, "yyyyMMdd") & "', " & IIf(blnGroupCompany, 1, 0) & ", " & intGrpCoId & ", " & _
                            IIf(IsNri, 1, 0) & ", '" & Replace(strregaddr, "'", "''") & _
-                           "','" & Replace(strVATNO, "'", "''") & "','" & Replace(strCSTNO, "'", "''") & "','" & Replace(strauthhead, "'", "''") & "'," & dblauthamt & ",'" & Replace(strTan, "'", "''") & "','" & Replace(strTDSPerson, "'", "''") & "','" & Replace(strTDSDesig, "'", "''") & "', '" & Replace(strBSRCode, "'", "''") & "'"
+                           "','" & Replace(strVATNO, "'", "''") & "','" & Replace(strCSTNO, "'", "''") & "','" & Replace(strauthhead, "'", "''") & "'," & fnSqlNumber(dblauthamt) & ",'" & Replace(strTan, "'", "''") & "','" & Replace(strTDSPerson, "'", "''") & "','" & Replace(strTDSDesig, "'", "''") & "', '" & Replace(strBSRCode, "'", "''") & "'"
             End If
             strSql &= ",'" & IIf(blnIsExcise, 1, 0) & "','" & Replace(strServiceTaxNo, "'", "''") & "','" & Replace(strCoDivCode, "'", "''") & "','" & Replace(strCoRangeCode, "'", "''") & _
                     "','" & Replace(strCoCommCode, "'", "''") & "','" & Replace(strCoAcCode, "'", "''") & "','" & Replace(strCoECessCode, "'", "''") & "','" & Replace(strCoHCessCode, "'", "''") & "','" & Replace(strCoCatgCode, "'", "''") & "','" & Replace(strEccCodeNo, "'", "''") & "'   ,'" & _
                     Replace(strRegn, "'", "''") & "'   ,'" & Replace(strCommissionrate, "'", "''") & "'   ,'" & Replace(strDivisions, "'", "''") & "'   ,'" & Replace(strRangeNo, "'", "''") & "'   ,'" & _
-                    Replace(strPLACurrent, "'", "''") & "'," & dblRG23II & ", " & dblRG23IIAddlEx & ", " & dblRG23IICess & ", " & dblRG23IIHSECess & ", " & dblPLAOpBal & ","
+                    Replace(strPLACurrent, "'", "''") & "'," & fnSqlNumber(dblRG23II) & ", " & fnSqlNumber(dblRG23IIAddlEx) & ", " & fnSqlNumber(dblRG23IICess) & ", " & fnSqlNumber(dblRG23IIHSECess) & ", " & fnSqlNumber(dblPLAOpBal) & ","
             strSql &= "'" & Replace(strMfgrsOf, "'", "''") & "','" & Replace(strCo_Place, "'", "''") & "','" & Replace(strSTExempt, "'", "''") & "','" & Replace(strTerms1, "'", "''") & "','" & Replace(strTerms2, "'", "''") & "','" & Replace(strTinNo, "'", "''") & "','"
             strSql &= Replace(strLogoImg, "'", "''") & "','" & Replace(strLetterHeadimg, "'", "''") & "'"
             strSql &= ",'" & Replace(strServiceAcCode, "'", "''") & "'"
-            strSql &= ",'" & Replace(strGSTINNo, "'", "''") & "'," & CStr(dblGSTPer)
+            strSql &= ",'" & Replace(strGSTINNo, "'", "''") & "'," & fnSqlNumber(dblGSTPer)
             strSql &= ",'" & Replace(strStateCode, "'", "''") & "'"
             strSql &= ",'" & Replace(strBankCo1, "'", "''") & "'"
             strSql &= ",'" & Replace(strBankCo2, "'", "''") & "'"
