@@ -88,7 +88,7 @@ Partial Public Class clsDataLayer
                         Else
                             strSql = strSql & "'" & Format(.Item("TIN Date"), "yyyyMMdd") & "',"
                         End If
-                        strSql = strSql & dblDisPer & "," & intCrLmt & "," & intOMS & ","
+                        strSql = strSql & fnSqlNumber(dblDisPer) & "," & intCrLmt & "," & intOMS & ","
                         strSql = strSql & IIf(IsDBNull(.Item("Tax A/c")), "null", IIf(IsDBNull(.Item("Tax A/c")), "", "'" & Replace(.Item("Tax A/c") & "", "'", "''") & "'")) & ", '"
                         strSql = strSql & Replace(.Item("State"), "'", "''") & "', '" & Replace(.Item("Area"), "'", "''") & "'," & intCrDays & ",'"
                         strSql = strSql & Replace(.Item("Country"), "'", "''") & "','"
@@ -135,8 +135,8 @@ Partial Public Class clsDataLayer
                         ExecuteNonQuery(trMasterDetailsEdit, CommandType.Text, strSql)
 
                         strUpdateSql = "Execute Usp_UpdateAccount_MasterFromMasterDtlEdit '" & Replace(.Item("Ac_Name"), "'", "''") & "'," & intCompanyId & "," & intGrpCompanyId & "," & IIf(.Item("Summary Ledger") = True, 1, 0) & ","
-                        strUpdateSql = strUpdateSql & IIf(.Item("Capital Account") = True, 1, 0) & "," & IIf(.Item("Posting To Capital A/c") = True, 1, 0) & ", " & douIntRate & ",'" & Replace(.Item("AC_Type1"), "'", "''") & "'," & douDep & ",'" & Replace(.Item("Group"), "'", "''") & "'," & douObBal & "," & intLoggedId & " "
-                        strUpdateSql = strUpdateSql & "," & IIf(IsDBNull(.Item("TDS %")), 0, IIf(IsDBNull(.Item("TDS %")), 0, .Item("TDS %"))) & ""
+                        strUpdateSql = strUpdateSql & IIf(.Item("Capital Account") = True, 1, 0) & "," & IIf(.Item("Posting To Capital A/c") = True, 1, 0) & ", " & fnSqlNumber(douIntRate) & ",'" & Replace(.Item("AC_Type1"), "'", "''") & "'," & fnSqlNumber(douDep) & ",'" & Replace(.Item("Group"), "'", "''") & "'," & fnSqlNumber(douObBal) & "," & intLoggedId & " "
+                        strUpdateSql = strUpdateSql & "," & fnSqlNumber(IIf(IsDBNull(.Item("TDS %")), 0, IIf(IsDBNull(.Item("TDS %")), 0, .Item("TDS %")))) & ""
                         strUpdateSql = strUpdateSql & "," & IIf(IsDBNull(.Item("Exempted U/S 88")), 0, IIf(IsDBNull(.Item("Exempted U/S 88")), 0, .Item("Exempted U/S 88"))) & ""
                         strUpdateSql = strUpdateSql & "," & IIf(IsDBNull(.Item("Remarks")), "Null", "'" & Replace(IIf(IsDBNull(.Item("Remarks")), "Null", .Item("Remarks")), "'", "''") & "'") & ""
                         ExecuteNonQuery(trMasterDetailsEdit, CommandType.Text, strUpdateSql)
