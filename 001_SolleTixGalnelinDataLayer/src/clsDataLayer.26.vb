@@ -415,9 +415,9 @@ Partial Public Class clsDataLayer
             If strProjectDesignation = "" Then
                 ' In VB, a Nothing string compares equal to "", so an unset project designation
                 ' also sends SQL null.
-                strSql = strSql + ",null," & dblRatePerHour
+                strSql = strSql + ",null," & fnSqlNumber(dblRatePerHour)
             Else
-                strSql = strSql + ",'" & Replace(strProjectDesignation, "'", "''") & "'," & dblRatePerHour
+                strSql = strSql + ",'" & Replace(strProjectDesignation, "'", "''") & "'," & fnSqlNumber(dblRatePerHour)
             End If
             'end 394
             intUserId = SqlHelper.ExecuteScalar(trans, CommandType.Text, strSql)
@@ -547,9 +547,9 @@ Partial Public Class clsDataLayer
             strSql = strSql + ",'" & Replace(strUserMobNo, "'", "''") & "'"
             'ALPS-394 start
             If strProjectDesignation = "" Then
-                strSql = strSql + ",null," & dblRatePerHour
+                strSql = strSql + ",null," & fnSqlNumber(dblRatePerHour)
             Else
-                strSql = strSql + ",'" & Replace(strProjectDesignation, "'", "''") & "'," & dblRatePerHour
+                strSql = strSql + ",'" & Replace(strProjectDesignation, "'", "''") & "'," & fnSqlNumber(dblRatePerHour)
             End If
             'end 394
             Call SqlHelper.ExecuteNonQuery(trans, CommandType.Text, strSql)
