@@ -250,7 +250,7 @@ Partial Public Class clsDataLayer
             ' Arguments are positional and must match the procedure's parameter order exactly. The
             ' lock flag goes unquoted as 1 or 0, and the balance is sent with a space on each side
             ' inside its quotes.
-            strSql = "Execute  Usp_InsertOpening_BalancePol   '" & Replace(strName, "'", "''") & "','" & intCompanyId & "', '" & Replace(strPoNo, "'", "''") & "','" & Format(datePolicy, "yyyyMMdd ") & "','" & strMaturity & "','" & dblAmount & "',' " & dbBal & " ','" & Replace(strremark, "'", "''") & "'," & IIf(blnlock = True, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "','" & Replace(strPeriodicity, "'", "''") & "','" & dlbPremium & "','" & strDueDate & "','" & Replace(strNominee, "'", "''") & "', '" & dlbRecdBack & "', '" & intreminderbefore & "'"
+            strSql = "Execute  Usp_InsertOpening_BalancePol   '" & Replace(strName, "'", "''") & "','" & intCompanyId & "', '" & Replace(strPoNo, "'", "''") & "','" & Format(datePolicy, "yyyyMMdd ") & "','" & strMaturity & "','" & fnSqlNumber(dblAmount) & "',' " & fnSqlNumber(dbBal) & " ','" & Replace(strremark, "'", "''") & "'," & IIf(blnlock = True, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "','" & Replace(strPeriodicity, "'", "''") & "','" & fnSqlNumber(dlbPremium) & "','" & strDueDate & "','" & Replace(strNominee, "'", "''") & "', '" & fnSqlNumber(dlbRecdBack) & "', '" & intreminderbefore & "'"
             ' The insert must return a result set whose first cell is the new policy id. If it
             ' returns no row, this line throws and the whole save rolls back.
             intId = SqlHelper.ExecuteDataset(objTran, CommandType.Text, strSql).Tables(0).Rows(0).Item(0)
@@ -264,7 +264,7 @@ Partial Public Class clsDataLayer
                 With dtpolicyReminder.Rows(i)
                     ' Each reminder row needs a date in DueDate and a numeric Premium. The premium
                     ' is sent unquoted, so it must format as a plain number.
-                    strSql = "Execute  Usp_InsertPolicyReminder " & intId & ", '" & Format(.Item("DueDate"), "yyyyMMdd") & "', " & .Item("Premium") & " "
+                    strSql = "Execute  Usp_InsertPolicyReminder " & intId & ", '" & Format(.Item("DueDate"), "yyyyMMdd") & "', " & fnSqlNumber(.Item("Premium")) & " "
                     SqlHelper.ExecuteNonQuery(objTran, CommandType.Text, strSql)
                 End With
             Next
@@ -314,7 +314,7 @@ Partial Public Class clsDataLayer
 
             ' The update is keyed by the Id field. Name and company are not sent, unlike the
             ' insert, so those columns are left as the procedure handles them.
-            strSql = "Execute  Usp_UpdateOpening_BalancePol  '" & intId & "','" & Replace(strPoNo, "'", "''") & "','" & Format(datePolicy, "yyyyMMdd ") & "','" & strMaturity & "','" & dblAmount & "',' " & dbBal & " ','" & Replace(strremark, "'", "''") & "'," & IIf(blnlock = True, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "','" & Replace(strPeriodicity, "'", "''") & "','" & dlbPremium & "','" & strDueDate & "','" & Replace(strNominee, "'", "''") & "','" & dlbRecdBack & "', '" & intreminderbefore & "'"
+            strSql = "Execute  Usp_UpdateOpening_BalancePol  '" & intId & "','" & Replace(strPoNo, "'", "''") & "','" & Format(datePolicy, "yyyyMMdd ") & "','" & strMaturity & "','" & fnSqlNumber(dblAmount) & "',' " & fnSqlNumber(dbBal) & " ','" & Replace(strremark, "'", "''") & "'," & IIf(blnlock = True, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "','" & Replace(strPeriodicity, "'", "''") & "','" & fnSqlNumber(dlbPremium) & "','" & strDueDate & "','" & Replace(strNominee, "'", "''") & "','" & fnSqlNumber(dlbRecdBack) & "', '" & intreminderbefore & "'"
             SqlHelper.ExecuteNonQuery(objTran, CommandType.Text, strSql)
 
             ' The reminders are deleted and re-added in the same transaction as the update. A
@@ -326,7 +326,7 @@ Partial Public Class clsDataLayer
             If dtpolicyReminder IsNot Nothing Then
                 For i As Integer = 0 To dtpolicyReminder.Rows.Count - 1
                     With dtpolicyReminder.Rows(i)
-                        strSql = "Execute  Usp_InsertPolicyReminder " & intId & ", '" & Format(.Item("DueDate"), "yyyyMMdd") & "', " & .Item("Premium") & " "
+                        strSql = "Execute  Usp_InsertPolicyReminder " & intId & ", '" & Format(.Item("DueDate"), "yyyyMMdd") & "', " & fnSqlNumber(.Item("Premium")) & " "
                         SqlHelper.ExecuteNonQuery(objTran, CommandType.Text, strSql)
                     End With
                 Next
