@@ -70,7 +70,7 @@ Partial Public Class clsDataLayer
                 If dtChqDate = "" Then
                     strsql = strsql & "NULL,"
                 Else
-                    strsql = strsql & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy") & "',"
+                    strsql = strsql & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
 
                 If dtChqClDate = "" Then
@@ -80,7 +80,7 @@ Partial Public Class clsDataLayer
                     If blnaddoninv Then
                         strsql = strsql & "NULL,"
                     Else
-                        strsql = strsql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy") & "',"
+                        strsql = strsql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                     End If
 
                 End If
@@ -189,9 +189,9 @@ Partial Public Class clsDataLayer
 
             strsql = strsql + ", '" & Replace(strShh_OfferType, "'", "''") & "'," & Format(dtShh_Trans, "yyyyMMdd") & "," & _
                 IIf(dtShh_Deal = nulldate, "NULL", Format(dtShh_Deal, "yyyyMMdd")) & ", '" & Replace(strShh_IssueType, "'", "''") & "', '" & Replace(strShh_PS, "'", "''") & "', " & _
-                IIf(dblShh_Qty = -1, "NULL", dblShh_Qty) & ", '" & Replace(strShh_Remarks, "'", "''") & "', " & _
-                dblShh_Rate & ", " & dblShh_Amount & ", " & IIf(intShh_RefundQty = -1, "NULL", intShh_RefundQty) & _
-                ", " & IIf(dblShh_RefundAmt = -1, "NULL", dblShh_RefundAmt) & ", " & _
+                IIf(dblShh_Qty = -1, "NULL", fnSqlNumber(dblShh_Qty)) & ", '" & Replace(strShh_Remarks, "'", "''") & "', " & _
+                fnSqlNumber(dblShh_Rate) & ", " & fnSqlNumber(dblShh_Amount) & ", " & IIf(intShh_RefundQty = -1, "NULL", intShh_RefundQty) & _
+                ", " & IIf(dblShh_RefundAmt = -1, "NULL", fnSqlNumber(dblShh_RefundAmt)) & ", " & _
                 IIf(blnShh_Allotted, 1, 0) & ", " & IIf(dtShh_RePurchaseDt = nulldate, "NULL", Format(dtShh_RePurchaseDt, "yyyyMMdd")) & ", " & IIf(dtShh_MaturityDt = nulldate, "NULL", Format(dtShh_MaturityDt, "yyyyMMdd")) & ","
             If strShh_RefTransNo = "" Then
                 strsql = strsql & " NuLL "
