@@ -94,10 +94,10 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             ' The dates are sent as quoted "dd MMM yyyy" text, and the month abbreviation
-            ' comes from the current culture, so the server must be able to parse that
-            ' culture's month names. Doubling single quotes keeps each value inside its
+            ' comes from the invariant culture, so the names are the same whatever the
+            ' client culture. Doubling single quotes keeps each value inside its
             ' literal.
-            strSql = "Execute Usp_getLotForInvestment  '" & startdate.ToString("dd MMM yyyy") & "','" & Enddate.ToString("dd MMM yyyy") & "' ," & intLoggedInCompanyId & ",'" & Replace(strScript, "'", "''") & "','" & Replace(escId, "'", "''") & "','" & Replace(strDPName, "'", "''") & "','" & Replace(strIB, "'", "''") & "'"
+            strSql = "Execute Usp_getLotForInvestment  '" & startdate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Enddate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' ," & intLoggedInCompanyId & ",'" & Replace(strScript, "'", "''") & "','" & Replace(escId, "'", "''") & "','" & Replace(strDPName, "'", "''") & "','" & Replace(strIB, "'", "''") & "'"
             Dim ds As DataSet = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
 
             Dim dd As DataTable = ds.Tables(0)
@@ -119,7 +119,7 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            strSql = "Execute Usp_getLotForInvestmentIncrease  '" & startdate.ToString("dd MMM yyyy") & "','" & Enddate.ToString("dd MMM yyyy") & "' ," & intLoggedInCompanyId & ",'" & Replace(strScript, "'", "''") & "','" & Replace(escId, "'", "''") & "','" & Replace(strDpName, "'", "''") & "','" & Replace(strIB, "'", "''") & "'"
+            strSql = "Execute Usp_getLotForInvestmentIncrease  '" & startdate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Enddate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' ," & intLoggedInCompanyId & ",'" & Replace(strScript, "'", "''") & "','" & Replace(escId, "'", "''") & "','" & Replace(strDpName, "'", "''") & "','" & Replace(strIB, "'", "''") & "'"
             Dim ds As DataSet = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
 
             Dim dd As DataTable = ds.Tables(0)
@@ -166,7 +166,7 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            strSql = "Execute Usp_getLotForIncreaseDecrease  '" & startdate.ToString("dd MMM yyyy") & "','" & Enddate.ToString("dd MMM yyyy") & "' ," & intLoggedInCompanyId & ",'" & Replace(strScript, "'", "''") & "','" & Replace(escId, "'", "''") & "','" & Replace(strDPName, "'", "''") & "'"
+            strSql = "Execute Usp_getLotForIncreaseDecrease  '" & startdate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Enddate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' ," & intLoggedInCompanyId & ",'" & Replace(strScript, "'", "''") & "','" & Replace(escId, "'", "''") & "','" & Replace(strDPName, "'", "''") & "'"
             Dim ds As DataSet = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
 
             Dim dd As DataTable = ds.Tables(0)
