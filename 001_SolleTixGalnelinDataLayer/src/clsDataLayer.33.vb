@@ -42,7 +42,7 @@ Partial Public Class clsDataLayer
             ' repurchase dates are always sent as literals.
             StrOpBSMAtchSQL = "Execute Usp_InsertOpening_BalanceShareEntry '" & Replace(strACName, "'", "''") & "'," & IIf(blnShh_IsOp = True, 1, 0) & ",'" & Replace(strShh_TRHTransNo, "'", "''") & _
                                 "','" & Replace(strShh_ScriptName, "'", "''") & "','" & Replace(strShh_OfferType, "'", "''") & "','" & Format(dtShh_Trans, "yyyyMMdd") & "'," & IIf(dtShh_Deal = nulldate, "NULL", Format(dtShh_Deal, "yyyyMMdd")) & _
-                                ",'" & Replace(strShh_IssueType, "'", "''") & "','" & Replace(strShh_PS, "'", "''") & "','" & Shh_Qty & "','" & Replace(strShh_Remarks, "'", "''") & "','" & Shh_Rate & "','" & Shh_Amount & "'," & IIf(blnShh_Allotted = True, 1, 0) & _
+                                ",'" & Replace(strShh_IssueType, "'", "''") & "','" & Replace(strShh_PS, "'", "''") & "','" & fnSqlNumber(Shh_Qty) & "','" & Replace(strShh_Remarks, "'", "''") & "','" & fnSqlNumber(Shh_Rate) & "','" & fnSqlNumber(Shh_Amount) & "'," & IIf(blnShh_Allotted = True, 1, 0) & _
                                 ",'" & Format(dtShh_RePurchaseDt, "yyyyMMdd") & "'," & IIf(dtShh_MaturityDt = nulldate, "NULL", Format(dtShh_MaturityDt, "yyyyMMdd")) & ","
 
             ' An empty reference transaction number is sent as NULL, while an empty settlement
@@ -345,7 +345,7 @@ Partial Public Class clsDataLayer
                 End With
                 strSql = "Execute Usp_InsertOpening_BalanceShareEntry '" & Replace(strACName, "'", "''") & "'," & IIf(blnShh_IsOp = True, 1, 0) & ",'" & Replace(strShh_TRHTransNo, "'", "''") & _
                                 "','" & Replace(strShh_ScriptName, "'", "''") & "','" & Replace(strShh_OfferType, "'", "''") & "','" & Format(dtShh_Trans, "yyyyMMdd") & "'," & IIf(dtShh_Deal = nulldate, "NULL", Format(dtShh_Deal, "yyyyMMdd")) & _
-                                ",'" & Replace(strShh_IssueType, "'", "''") & "','" & Replace(strShh_PS, "'", "''") & "','" & Shh_Qty & "','" & Replace(strShh_Remarks, "'", "''") & "','" & Shh_Rate & "','" & Shh_Amount & "'," & IIf(blnShh_Allotted = True, 1, 0) & _
+                                ",'" & Replace(strShh_IssueType, "'", "''") & "','" & Replace(strShh_PS, "'", "''") & "','" & fnSqlNumber(Shh_Qty) & "','" & Replace(strShh_Remarks, "'", "''") & "','" & fnSqlNumber(Shh_Rate) & "','" & fnSqlNumber(Shh_Amount) & "'," & IIf(blnShh_Allotted = True, 1, 0) & _
                                 ",'" & Format(dtShh_RePurchaseDt, "yyyyMMdd") & "'," & IIf(dtShh_MaturityDt = nulldate, "NULL", Format(dtShh_MaturityDt, "yyyyMMdd")) & ","
 
                 If strShh_RefTransNo = "" Then
