@@ -73,8 +73,8 @@ Partial Public Class clsDataLayer
                         ' If direct insert in script master where above script is not present in database then 
                         'change isexempted value to 0
                         strSql = "Execute Usp_InsertScript_Master  '" & _
-                            Replace(strName, "'", "''") & "'," & decUnit & ",'" & Replace(strSecurityType, "'", "''") & "','" & _
-                            Replace(strGroup, "'", "''") & "','" & Replace(strSector, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & decFaceValue & "','" & intMarLot & "'," & _
+                            Replace(strName, "'", "''") & "'," & fnSqlNumber(decUnit) & ",'" & Replace(strSecurityType, "'", "''") & "','" & _
+                            Replace(strGroup, "'", "''") & "','" & Replace(strSector, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & fnSqlNumber(decFaceValue) & "','" & intMarLot & "'," & _
                             IIf(blnConvertible, 1, 0) & "," & strSecurityTypeCode & "," & _
                             strSectorCode & ",'" & Replace(stradd1, "'", "''") & "','" & Replace(stradd2, "'", "''") & "','" & Replace(stradd3, "'", "''") & "','" & _
                             Replace(stradd4, "'", "''") & "','" & Replace(strBSEcode, "'", "''") & "'," & _
@@ -163,8 +163,8 @@ Nexti:          Next
                 strDateClosure = Format(dateClo, "yyyyMMdd")
             End If
             strSql = "Execute Usp_UpdateScript_Master   '" & intId & "','" & _
-                Replace(strName, "'", "''") & "'," & decUnit & ",'" & Replace(strSecurityType, "'", "''") & "','" & _
-                Replace(strGroup, "'", "''") & "','" & Replace(strSector, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & decFaceValue & "','" & intMarLot & "'," & _
+                Replace(strName, "'", "''") & "'," & fnSqlNumber(decUnit) & ",'" & Replace(strSecurityType, "'", "''") & "','" & _
+                Replace(strGroup, "'", "''") & "','" & Replace(strSector, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & fnSqlNumber(decFaceValue) & "','" & intMarLot & "'," & _
                 IIf(blnConvertible, 1, 0) & "," & strDateRedemption & "," & _
                 strDateClosure & ",'" & Replace(stradd1, "'", "''") & "','" & Replace(stradd2, "'", "''") & "','" & Replace(stradd3, "'", "''") & "','" & _
                 Replace(stradd4, "'", "''") & "','" & Replace(strBSEcode, "'", "''") & "'," & _
