@@ -224,14 +224,14 @@ Partial Public Class clsDataLayer
                 ' group export.
                 If strFormType = "Export Person Data" Then
                     ' The arguments are positional. The dates use dd-MMM-yyyy, whose month
-                    ' abbreviation follows the current culture. The user ID is inserted unquoted,
+                    ' abbreviation comes from the invariant culture. The user ID is inserted unquoted,
                     ' so it must be numeric text. The last argument is the source database name.
-                    strSql = "Usp_ExportPersonData " & intPersonId & ",'" & Replace(strNewDbName, "'", "''") & "','" & Format(dtPeriodStartDate, "dd-MMM-yyyy") & "','" & Format(dtPeriodEndDate, "dd-MMM-yyyy") & "','" & Replace(strFinancialYear, "'", "''") & "','" & Replace(strAsseementYear, "'", "''") & "',''," & strUserID & ",'" & Replace(conn.Database, "'", "''") & "'"
+                    strSql = "Usp_ExportPersonData " & intPersonId & ",'" & Replace(strNewDbName, "'", "''") & "','" & dtPeriodStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtPeriodEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strFinancialYear, "'", "''") & "','" & Replace(strAsseementYear, "'", "''") & "',''," & strUserID & ",'" & Replace(conn.Database, "'", "''") & "'"
                 Else
                     ' The group export differs from the person export only in the procedure name
                     ' and the 'C:\' seventh argument, where the person export passes an empty
                     ' string.
-                    strSql = "Usp_ExportGroupData " & intPersonId & ",'" & Replace(strNewDbName, "'", "''") & "','" & Format(dtPeriodStartDate, "dd-MMM-yyyy") & "','" & Format(dtPeriodEndDate, "dd-MMM-yyyy") & "','" & Replace(strFinancialYear, "'", "''") & "','" & Replace(strAsseementYear, "'", "''") & "','C:\'," & strUserID & ",'" & Replace(conn.Database, "'", "''") & "'"
+                    strSql = "Usp_ExportGroupData " & intPersonId & ",'" & Replace(strNewDbName, "'", "''") & "','" & dtPeriodStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtPeriodEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strFinancialYear, "'", "''") & "','" & Replace(strAsseementYear, "'", "''") & "','C:\'," & strUserID & ",'" & Replace(conn.Database, "'", "''") & "'"
                 End If
                 libDAAB.SqlHelper.ExecuteNonQuery(trans, CommandType.Text, strSql)
                 trans.Commit()
@@ -1060,10 +1060,10 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            ' The as-on date is sent as dd-MMM-yyyy, which depends on culture month names. The
+            ' The as-on date is sent as dd-MMM-yyyy, with invariant-culture month names. The
             ' start and end dates are sent as yyyyMMdd, eight digits with no separators. Account
             ' name and transaction number have quotes doubled.
-            strSql = "Execute USP_CurrentBalance '" & Replace(strACName, "'", "''") & "', '" & Format(dtAsOnDate, "dd-MMM-yyyy") & "', " & intLoggedCompanyID & ",'" & Replace(strTransNo, "'", "''") & "','" & Format(dtStartDate, "yyyyMMdd") & "','" & Format(dtEndDate, "yyyyMMdd") & "'"
+            strSql = "Execute USP_CurrentBalance '" & Replace(strACName, "'", "''") & "', '" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', " & intLoggedCompanyID & ",'" & Replace(strTransNo, "'", "''") & "','" & Format(dtStartDate, "yyyyMMdd") & "','" & Format(dtEndDate, "yyyyMMdd") & "'"
             dsCalc_Balance = libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             dtCalc_Balance = dsCalc_Balance.Tables(0)
         Catch ex As Exception
