@@ -16,7 +16,7 @@ Partial Public Class clsDataLayer
             End If
             ' Doubling single quotes keeps the text inside the T-SQL string literals. Dates
             ' use a month abbreviation so the server cannot swap day and month.
-            Dim sSql As String = "USP_GetAllTransactions " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & intDocID & ",'" & Replace(strACName, "'", "''") & "','" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+            Dim sSql As String = "USP_GetAllTransactions " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & intDocID & ",'" & Replace(strACName, "'", "''") & "','" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, sSql)
             dtTemp = ds.Tables(0)
         Catch ex As Exception
@@ -181,12 +181,12 @@ Partial Public Class clsDataLayer
             If strReportType = "T" Then
                 strSql = "Execute USP_GetReportSourceForCashBookSumm "
                 strSql = strSql + " " & intLoggedCompanyID & ",'" & Replace(strACName, "'", "''") & "',"
-                strSql = strSql + "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                strSql = strSql + "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 strSql = strSql + "'" & Replace(strCriteria, "'", "''") & "'"
             Else
                 strSql = "Execute USP_GetReportSourceForCashBook "
                 strSql = strSql + " " & intLoggedCompanyID & ",'" & Replace(strACName, "'", "''") & "',"
-                strSql = strSql + "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                strSql = strSql + "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 strSql = strSql + "'" & Replace(strCriteria, "'", "''") & "'"
                 ' IIf returns Object. Concatenating it yields 1 or 0 as the procedure's last
                 ' argument.
@@ -212,7 +212,7 @@ Partial Public Class clsDataLayer
             ' cash book summary.
             strSql = "Execute Usp_GetReportSourceforBankBookNetAmt "
             strSql = strSql + " " & intLoggedCompanyID & ",'" & Replace(strACName, "'", "''") & "',"
-            strSql = strSql + "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strSql = strSql + "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strSql = strSql + "'" & Replace(strCriteria, "'", "''") & "'"
 
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
@@ -236,7 +236,7 @@ Partial Public Class clsDataLayer
             ' Unlike the two methods below, this procedure takes no account name. intDocID
             ' goes last.
             strSql = "USP_GetReportSourceForJvCRDR " & intLoggedCompanyID & ","
-            strSql = strSql + "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strSql = strSql + "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strSql = strSql + "'" & Replace(strCriteria, "'", "''") & "'," & intDocID
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
@@ -258,7 +258,7 @@ Partial Public Class clsDataLayer
             ' The argument order is company, account, start date, end date, criteria, document
             ' ID. fnGetDataSourceForDRCRNoteGST relies on the same order.
             strSql = "Usp_getDataSourceForDRCRJV " & intLoggedCompanyID & ",'" & Replace(strACName, "'", "''") & "',"
-            strSql = strSql + "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strSql = strSql + "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strSql = strSql + "'" & Replace(strCriteria, "'", "''") & "'," & intDocID
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
@@ -278,7 +278,7 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             strSql = "Usp_getDataSourceForDRCRGST " & intLoggedCompanyID & ",'" & Replace(strACName, "'", "''") & "',"
-            strSql = strSql + "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strSql = strSql + "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strSql = strSql + "'" & Replace(strCriteria, "'", "''") & "'," & intDocID
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
