@@ -332,7 +332,7 @@ Partial Public Class clsDataLayer
                 If blnIsNewDB = False Then
                     ' Existing company: saves a new period against the logged company and passes
                     ' the old database name so balances can be carried from it.
-                    strSql = "exec Usp_SavePeriod " & intLoggedCompanyID & ",'" & Replace(strNewDbName, "'", "''") & "','" & Format(dtPeriodStartDate, "dd-MMM-yyyy") & "','" & Format(dtPeriodEndDate, "dd-MMM-yyyy") & "','" & Replace(strFinancialYear, "'", "''") & "','" & Replace(strAsseementYear, "'", "''") & "','C:\',@UserID,'" & Replace(server, "'", "''") & "'," & IIf(blnIsNewDB = True, 1, 0) & ",'" & Replace(strentity, "'", "''") & "','" & Replace(strTemp, "'", "''") & "'"
+                    strSql = "exec Usp_SavePeriod " & intLoggedCompanyID & ",'" & Replace(strNewDbName, "'", "''") & "','" & dtPeriodStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtPeriodEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strFinancialYear, "'", "''") & "','" & Replace(strAsseementYear, "'", "''") & "','C:\',@UserID,'" & Replace(server, "'", "''") & "'," & IIf(blnIsNewDB = True, 1, 0) & ",'" & Replace(strentity, "'", "''") & "','" & Replace(strTemp, "'", "''") & "'"
 
                 Else
                     ' New company: the company row is created first, and its returned id becomes
@@ -343,7 +343,7 @@ Partial Public Class clsDataLayer
                     strSql = strSql & ",0,0,'','','','','','','','','','','','','','',0,0,0,0,0,'','','','','','','','' "
                     strSql = strSql & "," & intLoggedCompanyID
                     intId = SqlHelper.ExecuteScalar(ts, CommandType.Text, strSql)
-                    strSql = "exec Usp_SavePeriod_New " & intId & ",'" & Replace(strNewDbName, "'", "''") & "','" & Format(dtPeriodStartDate, "dd-MMM-yyyy") & "','" & Format(dtPeriodEndDate, "dd-MMM-yyyy") & "','" & Replace(strFinancialYear, "'", "''") & "','" & Replace(strAsseementYear, "'", "''") & "','C:\',@UserID,'" & Replace(server, "'", "''") & "','" & Replace(strentity, "'", "''") & "'," & intLoggedCompanyID
+                    strSql = "exec Usp_SavePeriod_New " & intId & ",'" & Replace(strNewDbName, "'", "''") & "','" & dtPeriodStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtPeriodEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strFinancialYear, "'", "''") & "','" & Replace(strAsseementYear, "'", "''") & "','C:\',@UserID,'" & Replace(server, "'", "''") & "','" & Replace(strentity, "'", "''") & "'," & intLoggedCompanyID
                 End If
                 ds = SqlHelper.ExecuteDataset(ts, CommandType.Text, strSql, fnUserIdParam())
                 ' The first column of the first row is kept as the DataMaster id and passed to the
@@ -475,9 +475,9 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.Master, False)
                 conn.Open()
             End If
-            ' The period start is sent as dd-MMM-yyyy text. The month abbreviation follows the
-            ' current culture.
-            strSql = "exec UspISNewDB '" & Replace(strinitial, "'", "''") & "','" & Format(dtPeriodStartDate, "dd-MMM-yyyy") & "'"
+            ' The period start is sent as dd-MMM-yyyy text. The month abbreviation comes from the
+            ' invariant culture, so it is English whatever the current culture.
+            strSql = "exec UspISNewDB '" & Replace(strinitial, "'", "''") & "','" & dtPeriodStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             ' The scalar is converted to Boolean on return because Option Strict is off.
             Return SqlHelper.ExecuteScalar(conn, CommandType.Text, strSql)
 
@@ -534,8 +534,8 @@ Partial Public Class clsDataLayer
         Dim dtb As New DataTable
         Dim ds As New DataSet
         Dim strSql As String = "Usp_GetBrsDetails " & _
-                                "  '" & Replace(strACName, "'", "''") & "','" & dtStartDate.ToString("dd-MMM-yyyy") & _
-                              "','" & dtEndDate.ToString("dd-MMM-yyyy") & "','" & Replace(strType, "'", "''") & "'," & intLoggedCompanyID & " "
+                                "  '" & Replace(strACName, "'", "''") & "','" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & _
+                              "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strType, "'", "''") & "'," & intLoggedCompanyID & " "
 
         Try
             If conn.State = ConnectionState.Closed Then
@@ -571,7 +571,7 @@ Partial Public Class clsDataLayer
             If dtChqClDate = "" Then
                 strSql = strSql & "NULL"
             Else
-                strSql = strSql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy") & "'"
+                strSql = strSql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             End If
 
             strSql = strSql & ",'" & Replace(strChequeNo, "'", "''") & "', " & intLoggedCompanyID & ""
@@ -610,7 +610,7 @@ Partial Public Class clsDataLayer
             ' Embedded quotes are doubled so each value stays one string literal, e.g. a'b becomes
             ' 'a''b'.
             strSql = "Usp_CalulateBalanceAsOn '" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID & ""
-            strSql = strSql & ",'" & dtEndDate.ToString("dd-MMM-yyyy") & "','" & Replace(strMemo, "'", "''") & "'"
+            strSql = strSql & ",'" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strMemo, "'", "''") & "'"
 
             Return SqlHelper.ExecuteScalar(conn, CommandType.Text, strSql)
 
@@ -631,8 +631,8 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
 
-            strSql = "USP_GETBRSDETAILSForReport '" & Replace(strACName, "'", "''") & "','" & dtStartDate.ToString("dd-MMM-yyyy") & _
-                              "','" & dtEndDate.ToString("dd-MMM-yyyy") & "','" & Replace(strType, "'", "''") & "'," & intLoggedCompanyID & ""
+            strSql = "USP_GETBRSDETAILSForReport '" & Replace(strACName, "'", "''") & "','" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & _
+                              "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strType, "'", "''") & "'," & intLoggedCompanyID & ""
 
 
             dtb = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
