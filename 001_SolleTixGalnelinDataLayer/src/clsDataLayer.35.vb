@@ -171,7 +171,7 @@ Partial Public Class clsDataLayer
             If blnIsSchedule = False Then
 
 
-                strSQL = "Execute Usp_BalancesForMultipleYearT " & intLoggedCompanyID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "'," & IIf(blnLastYr = True, 1, 0) & "," & IIf(blnShowWorkingCap = True, 1, 0) & "," & dblGpPercent & ""
+                strSQL = "Execute Usp_BalancesForMultipleYearT " & intLoggedCompanyID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & IIf(blnLastYr = True, 1, 0) & "," & IIf(blnShowWorkingCap = True, 1, 0) & "," & fnSqlNumber(dblGpPercent) & ""
 
                 strSQL = strSQL & "," & IIf(blnMemo = True, 1, 0) & ""
 
@@ -200,7 +200,7 @@ Partial Public Class clsDataLayer
             If blnIsSchedule = False Then
 
 
-                strSQL = " Execute Usp_BalancesForMultipleYearPnLT " & intLoggedCompanyID & ",'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtAsOnDate, "dd-MMM-yyyy") _
+                strSQL = " Execute Usp_BalancesForMultipleYearPnLT " & intLoggedCompanyID & ",'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) _
                               & "'," & IIf(blnLastYr = True, 1, 0) & ""
 
                 strSQL = strSQL & "," & IIf(blnMemo = True, 1, 0) & ""
@@ -276,7 +276,7 @@ Partial Public Class clsDataLayer
             End If
             Dim strSQL As String
 
-            strSQL = " Execute Usp_GetReportSourceForMonthWiseBalAnalysisBls " & intLoggedCompanyID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+            strSQL = " Execute Usp_GetReportSourceForMonthWiseBalAnalysisBls " & intLoggedCompanyID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
             strSQL = strSQL & "," & IIf(blnMemo = True, 1, 0) & ""
 
 
@@ -299,7 +299,7 @@ Partial Public Class clsDataLayer
             End If
             Dim strSQL As String
 
-            strSQL = " Execute Usp_GetReportSourceForMonthWiseBalAnalysisPnL " & intLoggedCompanyID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+            strSQL = " Execute Usp_GetReportSourceForMonthWiseBalAnalysisPnL " & intLoggedCompanyID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
             strSQL = strSQL & "," & IIf(blnMemo = True, 1, 0) & ""
 
 
@@ -335,12 +335,12 @@ Partial Public Class clsDataLayer
                 Dim intDate As Integer = Format(dtDateRange.Rows(p).Item("Start Date"), "yyyyMM")
 
                 If intTime = 1 Then
-                    strSql = "Execute Usp_GetReportSourceForBalanceAnalysis " & intLoggedCompanyID & ", '" & Format(dtDateRange.Rows(p).Item("End Date"), "dd-MMM-yyyy") & "', '" & Replace(dtDateRange.Rows(p).Item("RangeName"), "'", "''") & "','F'," & IIf(blnNetBalance = True, 1, 0) & ",'" & Replace(strCriteria, "'", "''") & "'"
+                    strSql = "Execute Usp_GetReportSourceForBalanceAnalysis " & intLoggedCompanyID & ", '" & CDate(dtDateRange.Rows(p).Item("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(dtDateRange.Rows(p).Item("RangeName"), "'", "''") & "','F'," & IIf(blnNetBalance = True, 1, 0) & ",'" & Replace(strCriteria, "'", "''") & "'"
                     strSql = strSql & "," & IIf(blnMemo = True, 1, 0) & ""
 
                 Else
 
-                    strSql = "Execute Usp_GetReportSourceForBalanceAnalysis " & intLoggedCompanyID & ", '" & Format(dtDateRange.Rows(p).Item("End Date"), "dd-MMM-yyyy") & "', '" & Replace(dtDateRange.Rows(p).Item("RangeName"), "'", "''") & "','R'," & IIf(blnNetBalance = True, 1, 0) & ",'" & Replace(strCriteria, "'", "''") & "'"
+                    strSql = "Execute Usp_GetReportSourceForBalanceAnalysis " & intLoggedCompanyID & ", '" & CDate(dtDateRange.Rows(p).Item("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(dtDateRange.Rows(p).Item("RangeName"), "'", "''") & "','R'," & IIf(blnNetBalance = True, 1, 0) & ",'" & Replace(strCriteria, "'", "''") & "'"
                     strSql = strSql & "," & IIf(blnMemo = True, 1, 0) & ""
 
                 End If
@@ -423,7 +423,7 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
 
-            strSQL = "Usp_GetReportSourceForCapInv " & intLoggedId & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+            strSQL = "Usp_GetReportSourceForCapInv " & intLoggedId & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
 
             dsReportCapAll = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQL)
 
