@@ -210,10 +210,10 @@ Partial Public Class clsDataLayer
             ' Arguments are positional and must follow the procedure's parameter order. Text
             ' values have embedded quotes doubled so they stay inside their SQL literals.
             mStrSql = "Execute USP_GetReportSourceForIntCalcSumm " & intLoggedCompanyID & ","
-            mStrSql = mStrSql & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            mStrSql = mStrSql & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             mStrSql = mStrSql & "'" & Replace(strCriteria, "'", "''") & "',"
             mStrSql = mStrSql & "'" & Replace(strMemo, "'", "''") & "',"
-            mStrSql = mStrSql & dblInterest & ",'" & Replace(strGroupName, "'", "''") & "'," & intTDSPer & "," & intSurcharPer & "," & intCessPer & "," & intCalType
+            mStrSql = mStrSql & fnSqlNumber(dblInterest) & ",'" & Replace(strGroupName, "'", "''") & "'," & intTDSPer & "," & intSurcharPer & "," & intCessPer & "," & intCalType
             dsFirst = SqlHelper.ExecuteDataset(conn, CommandType.Text, mStrSql)
             Return dsFirst
         Catch Ex As Exception
@@ -235,10 +235,10 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             mstrSql = "Execute USP_GetReportSourceForIntCalcLedger " & intLoggedCompanyID & ","
-            mstrSql = mstrSql & "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            mstrSql = mstrSql & "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             mstrSql = mstrSql & "'" & Replace(strCriteria, "'", "''") & "',"
             mstrSql = mstrSql & "'" & Replace(strMemo, "'", "''") & "',"
-            mstrSql = mstrSql & dblInterest & ",'" & Replace(strGroupName, "'", "''") & "','" & Replace(strACName, "'", "''") & "'," & intCalType
+            mstrSql = mstrSql & fnSqlNumber(dblInterest) & ",'" & Replace(strGroupName, "'", "''") & "','" & Replace(strACName, "'", "''") & "'," & intCalType
             dsfirst = SqlHelper.ExecuteDataset(conn, CommandType.Text, mstrSql)
             Return dsfirst
         Catch ex As Exception
@@ -323,16 +323,16 @@ Partial Public Class clsDataLayer
                 Dim strTrnNo As String = strTransNo
                 ' The header date goes out as yyyyMMdd. The cheque dates further on use
                 ' dd-MMM-yyyy, and an empty string becomes SQL NULL.
-                mstrSql = "Execute Usp_CallSaveDayBookHdr '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & Format(dtpIntdate, "yyyyMMdd") & "', " & dblAmount & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
+                mstrSql = "Execute Usp_CallSaveDayBookHdr '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & Format(dtpIntdate, "yyyyMMdd") & "', " & fnSqlNumber(dblAmount) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
                 If dtChqDate = "" Then
                     mstrSql = mstrSql & "NULL,"
                 Else
-                    mstrSql = mstrSql & "'" & CType(dtChqDate, Date).ToString("dd-MMM-yyyy") & "',"
+                    mstrSql = mstrSql & "'" & CType(dtChqDate, Date).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
                 If dtChqClDate = "" Then
                     mstrSql = mstrSql & "NULL,"
                 Else
-                    mstrSql = mstrSql & "'" & CType(dtChqClDate, Date).ToString("dd-MMM-yyyy") & "',"
+                    mstrSql = mstrSql & "'" & CType(dtChqClDate, Date).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
                 mstrSql = mstrSql & "'" & Replace(strNarration, "'", "''") & "', '" & Replace(strPaidTo, "'", "''") & "', " & IIf(blnMemo = True, 1, 0) & ", '" & Replace(strAuditRemark, "'", "''") & "', '" & Replace(strACName, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", " & IIf(blnLock_Status = True, 1, 0) & ", " & IIf(blnIsSystemEntry = True, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "','" & Replace(strGrTransNo, "'", "''") & "'," & IIf(blnACPayeeOnly = False, 0, 1) & ",'" & Replace(strSupportDoc, "'", "''") & "' "
                 mstrSql = mstrSql & ",'" & Replace(strServiceParty, "'", "''") & "'"
@@ -367,7 +367,7 @@ Partial Public Class clsDataLayer
                             dblAmount = -dblAmount
                         End If
                         mstrSql = "Usp_SavePaymentDtl  '" & Replace(strTransNo, "'", "''") & "', '" & CrType & "', "
-                        mstrSql = mstrSql & dblAmount & ",'" & Replace(strPaidTo, "'", "''") & "','" & Replace(strACName, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                        mstrSql = mstrSql & fnSqlNumber(dblAmount) & ",'" & Replace(strPaidTo, "'", "''") & "','" & Replace(strACName, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                         mstrSql = mstrSql & ", 0,0,0,0,'','', "
                         mstrSql = mstrSql & "Null"
                         mstrSql = mstrSql & ",'',0,0,0,0,0,'' "
@@ -390,7 +390,7 @@ Partial Public Class clsDataLayer
                         ' A row with no tax deducted gets only the net-interest line.
                         If dblAmount <> 0 Then
                             mstrSql = "Usp_SavePaymentDtl  '" & Replace(strTransNo, "'", "''") & "', '" & CrType & "', "
-                            mstrSql = mstrSql & dblAmount & ",'" & Replace(strPaidTo, "'", "''") & "','" & Replace(strACName, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                            mstrSql = mstrSql & fnSqlNumber(dblAmount) & ",'" & Replace(strPaidTo, "'", "''") & "','" & Replace(strACName, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                             mstrSql = mstrSql & ", 0,0,0,0,'','', "
                             mstrSql = mstrSql & "Null"
                             mstrSql = mstrSql & ",'',0,0,0,0,0,'' "
@@ -413,7 +413,7 @@ Partial Public Class clsDataLayer
                         ' Same layout as the Cr branch, but typed Dr. The trailing positional
                         ' arguments must stay in the order the procedure expects.
                         mstrSql = "Usp_SavePaymentDtl  '" & Replace(strTransNo, "'", "''") & "', '" & DrType & "', "
-                        mstrSql = mstrSql & dblAmount & ",'" & Replace(strPaidTo, "'", "''") & "','" & Replace(strACName, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                        mstrSql = mstrSql & fnSqlNumber(dblAmount) & ",'" & Replace(strPaidTo, "'", "''") & "','" & Replace(strACName, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                         mstrSql = mstrSql & ", 0,0,0,0,'','', "
                         mstrSql = mstrSql & "Null"
                         mstrSql = mstrSql & ",'',0,0,0,0,0,'' "
@@ -431,7 +431,7 @@ Partial Public Class clsDataLayer
                         End If
                         If dblAmount <> 0 Then
                             mstrSql = "Usp_SavePaymentDtl  '" & Replace(strTransNo, "'", "''") & "', '" & DrType & "', "
-                            mstrSql = mstrSql & dblAmount & ",'" & Replace(strPaidTo, "'", "''") & "','" & Replace(strACName, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                            mstrSql = mstrSql & fnSqlNumber(dblAmount) & ",'" & Replace(strPaidTo, "'", "''") & "','" & Replace(strACName, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                             mstrSql = mstrSql & ", 0,0,0,0,'','', "
                             mstrSql = mstrSql & "Null"
                             mstrSql = mstrSql & ",'',0,0,0,0,0,'' "
@@ -662,7 +662,7 @@ Partial Public Class clsDataLayer
             ElseIf blnDeposit = True Then
                 strType = "D"
             End If
-            mstrSql = "EXECUTE USP_GetReportSourceForCashWithdrawalsDeposit '" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "', '" & Replace(strType, "'", "''") & "', '" & Replace(strCriteria, "'", "''") & "'"
+            mstrSql = "EXECUTE USP_GetReportSourceForCashWithdrawalsDeposit '" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strType, "'", "''") & "', '" & Replace(strCriteria, "'", "''") & "'"
             dsCash = SqlHelper.ExecuteDataset(conn, CommandType.Text, mstrSql)
             Return dsCash
         Catch ex As Exception
