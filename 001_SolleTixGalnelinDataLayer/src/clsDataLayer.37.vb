@@ -103,7 +103,7 @@ Partial Public Class clsDataLayer
             ' doubled.
             strSQL = "Execute " & _
                      "[USP_GetReportSourceForOverBelow] " & _
-                        " '" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "'"
+                        " '" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "'"
             dsOverBelow = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSQL)
             Return dsOverBelow
         Catch ex As Exception
@@ -229,7 +229,7 @@ Partial Public Class clsDataLayer
             'First Save Record in Header
             strSQL = "Execute Usp_CallSaveDayBookHdr " & _
             "" & _
-            " '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & dblAmount & ", " & _
+            " '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(dblAmount) & ", " & _
             "'" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', " & _
             "'" & Replace(strChequeNo, "'", "''") & "', "
             ' An empty cheque date is sent as SQL NULL. Other text is parsed by CDate under
@@ -238,12 +238,12 @@ Partial Public Class clsDataLayer
             If dtChqDate = "" Then
                 strSQL = strSQL & "NULL,"
             Else
-                strSQL = strSQL & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy") & "',"
+                strSQL = strSQL & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             End If
             If dtChqClDate = "" Then
                 strSQL = strSQL & "NULL,"
             Else
-                strSQL = strSQL & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy") & "',"
+                strSQL = strSQL & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             End If
             ' The header narration always comes from row 0 of dtEntryDetails, whatever
             ' StartIndex is, so the table needs at least one row. IIf turns each Boolean into
@@ -471,7 +471,7 @@ Partial Public Class clsDataLayer
                 If dtScriptBSE.Rows(i)("Select") = True Then
                     ' Face value and market lot are sent quoted. Unit type is always 1 because
                     ' bln_UnitType is never changed in this method.
-                    strSql = "Execute Usp_InsertScriptandBSECODE_Master '" & Replace(dtScriptBSE.Rows(i)("Name"), "'", "''") & "'," & decUnit & ",'" & Replace(strSecurityType, "'", "''") & "','" & Replace(dtScriptBSE.Rows(i)("Group"), "'", "''") & "','" & Replace(strSector, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & decFaceValue & "','" & intMarLot & "'," & IIf(blnConvertible = True, 1, 0) & "" & "," & strRedemDate & "," & strExpiryDate & "" & ",'" & Replace(stradd1, "'", "''") & "','" & Replace(stradd2, "'", "''") & "','" & Replace(stradd3, "'", "''") & "','" & Replace(stradd4, "'", "''") & "','" & Replace(dtScriptBSE.Rows(i)("Code"), "'", "''") & "'," & IIf(blnExempted = True, 1, 0) & ",'" & Replace(strISINNo, "'", "''") & "','" & Replace(strNSEcode, "'", "''") & "'," & IIf(blnlock = True, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "'," & IIf(bln_UnitType = True, 1, 0) & ""
+                    strSql = "Execute Usp_InsertScriptandBSECODE_Master '" & Replace(dtScriptBSE.Rows(i)("Name"), "'", "''") & "'," & fnSqlNumber(decUnit) & ",'" & Replace(strSecurityType, "'", "''") & "','" & Replace(dtScriptBSE.Rows(i)("Group"), "'", "''") & "','" & Replace(strSector, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & fnSqlNumber(decFaceValue) & "','" & intMarLot & "'," & IIf(blnConvertible = True, 1, 0) & "" & "," & strRedemDate & "," & strExpiryDate & "" & ",'" & Replace(stradd1, "'", "''") & "','" & Replace(stradd2, "'", "''") & "','" & Replace(stradd3, "'", "''") & "','" & Replace(stradd4, "'", "''") & "','" & Replace(dtScriptBSE.Rows(i)("Code"), "'", "''") & "'," & IIf(blnExempted = True, 1, 0) & ",'" & Replace(strISINNo, "'", "''") & "','" & Replace(strNSEcode, "'", "''") & "'," & IIf(blnlock = True, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "'," & IIf(bln_UnitType = True, 1, 0) & ""
                     SqlHelper.ExecuteNonQuery(Trans, CommandType.Text, strSql)
                 End If
             Next
