@@ -104,7 +104,7 @@ Partial Public Class clsDataLayer
             If conn.State = ConnectionState.Closed Then fnAttachConnection(DataBaseType.User, False) : conn.Open()
             ' Single quotes are doubled so each value stays inside its T-SQL string literal. Dates
             ' are written with the month as a name rather than a number.
-            strSQL = "Exec usp_GetReportSourceForCapGainSummary '" & Replace(strType, "'", "''") & "', '" & Format(dtStartDate, "dd-MMM-yyyy") & "', '" & Format(dtEndDate, "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "', '" & Replace(strCriteria1, "'", "''") & "'"
+            strSQL = "Exec usp_GetReportSourceForCapGainSummary '" & Replace(strType, "'", "''") & "', '" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "', '" & Replace(strCriteria1, "'", "''") & "'"
             dtTemp = ExecuteDataset(conn, CommandType.Text, strSQL).Tables(0)
             Return dtTemp
         Catch ex As Exception
@@ -121,7 +121,7 @@ Partial Public Class clsDataLayer
         Dim dtTemp As DataTable
         Try
             If conn.State = ConnectionState.Closed Then fnAttachConnection(DataBaseType.User, False) : conn.Open()
-            strSQL = "Exec usp_GetReportSourceForCapGainDetailed '" & Format(dtStartDate, "dd-MMM-yyyy") & "', '" & Format(dtEndDate, "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "','" & Replace(strCapCriteriaforDtl, "'", "''") & "'"
+            strSQL = "Exec usp_GetReportSourceForCapGainDetailed '" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "','" & Replace(strCapCriteriaforDtl, "'", "''") & "'"
             dtTemp = ExecuteDataset(conn, CommandType.Text, strSQL).Tables(0)
             Return dtTemp
         Catch ex As Exception
@@ -136,7 +136,7 @@ Partial Public Class clsDataLayer
         Dim dtTemp As DataTable
         Try
             If conn.State = ConnectionState.Closed Then fnAttachConnection(DataBaseType.User, False) : conn.Open()
-            strSQL = "Exec usp_GetReportSourceForCapGainSumCII  '" & Format(dtStartDate, "dd-MMM-yyyy") & "', '" & Format(dtEndDate, "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "'"
+            strSQL = "Exec usp_GetReportSourceForCapGainSumCII  '" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "'"
             dtTemp = ExecuteDataset(conn, CommandType.Text, strSQL).Tables(0)
             Return dtTemp
         Catch ex As Exception
@@ -151,7 +151,7 @@ Partial Public Class clsDataLayer
         Dim dtTemp As DataTable
         Try
             If conn.State = ConnectionState.Closed Then fnAttachConnection(DataBaseType.User, False) : conn.Open()
-            strSQL = "Exec usp_GetReportSourceForCapGainDtlCII '" & Format(dtStartDate, "dd-MMM-yyyy") & "', '" & Format(dtEndDate, "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "'"
+            strSQL = "Exec usp_GetReportSourceForCapGainDtlCII '" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "'"
             dtTemp = ExecuteDataset(conn, CommandType.Text, strSQL).Tables(0)
             Return dtTemp
         Catch ex As Exception
@@ -180,7 +180,7 @@ Partial Public Class clsDataLayer
         Try
             If conn.State = ConnectionState.Closed Then fnAttachConnection(DataBaseType.User, False) : conn.Open()
             strsql = "Execute [USP_GetReportSourceForJournalCRDR]  " & intLoggedCompanyID & ","
-            strsql += "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strsql += "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             ' The Boolean is sent as 1 or 0.
             strsql += IIf(blnMemo = True, 1, 0) & ","
             strsql += "'" & Replace(strCriteria, "'", "''") & "'," & intDocID
@@ -211,13 +211,13 @@ Partial Public Class clsDataLayer
             If Not blnTreegrid Then
 
                 strSQL = "USP_GetReportSourceForSummaryLedger " & intLoggedCompanyID & ","
-                strSQL += "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                strSQL += "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 strSQL += "'" & Replace(strCriteria, "'", "''") & "',"
                 strSQL += "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal = True, 1, 0) & "" 'ignore param
             Else
                 'Added on 13 Dec 2010
                 strSQL = "USP_GetReportSourceForSingleSummaryLedger " & intLoggedCompanyID & ","
-                strSQL += "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                strSQL += "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 strSQL += "'" & Replace(strCriteria, "'", "''") & "',"
                 strSQL += "'" & Replace(strMemo, "'", "''") & "'," & IIf(blnIgnoreOpBal = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "'" 'ignore param  'Added on 13 Dec 2010'
             End If
