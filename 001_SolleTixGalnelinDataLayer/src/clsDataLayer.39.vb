@@ -28,7 +28,7 @@ Partial Public Class clsDataLayer
 
                         strSQL = "USP_GetReportSourceForLEDGERFromTreeGridview " & intLoggedCompanyID & ","
 
-                        strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                        strSQL &= "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
 
                         strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
 
@@ -41,7 +41,7 @@ Partial Public Class clsDataLayer
 
                             strSQL = "USP_GetReportSourceForLEDGERFromTreeGridview_NETAMT_Club " & intLoggedCompanyID & ","
 
-                            strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                            strSQL &= "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
 
                             strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
 
@@ -54,7 +54,7 @@ Partial Public Class clsDataLayer
 
                             strSQL = "USP_GetReportSourceForLEDGERFromTreeGridview_NETAMT " & intLoggedCompanyID & ","
 
-                            strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                            strSQL &= "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
 
                             strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
 
@@ -73,7 +73,7 @@ Partial Public Class clsDataLayer
 
                         strSQL = "USP_GetReportSourceForLedger " & intLoggedCompanyID & ","
 
-                        strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                        strSQL &= "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
 
                         strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
 
@@ -86,7 +86,7 @@ Partial Public Class clsDataLayer
                         If blnentrywiseNetAmt Then
                             strSQL = "USP_GetReportSourceForSummaryLEDGER_NetAmt_Club " & intLoggedCompanyID & ","
 
-                            strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                            strSQL &= "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
 
                             strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
 
@@ -98,7 +98,7 @@ Partial Public Class clsDataLayer
 
                             strSQL = "USP_GetReportSourceForSummaryLEDGER_NetAmt " & intLoggedCompanyID & ","
 
-                            strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                            strSQL &= "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
 
                             strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
 
@@ -118,7 +118,7 @@ Partial Public Class clsDataLayer
 
                 strSQL = "USP_GetReportSourceForSINGLELEDGER " & intLoggedCompanyID & ","
 
-                strSQL &= "'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+                strSQL &= "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
 
                 strSQL &= "'" & Replace(strCriteria, "'", "''") & "',"
 
