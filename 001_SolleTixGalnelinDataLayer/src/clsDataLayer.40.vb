@@ -50,7 +50,7 @@ Partial Public Class clsDataLayer
                     intSmrdId = dtMarketRateDetails.Rows(intRows).Item("SMrdId")
                     With .Rows(intRows)
                         If .Item("Mrd_Rate") > 0 Then
-                            strsqlCmd = "Usp_UpdateMarketRateForScript  " & Format(dtpratedate, "yyyyMMdd") & ", '" & Replace(.Item("Mrd_ScriptName"), "'", "''") & "', " & .Item("Mrd_Rate") & ",'" & Replace(strBSECode, "'", "''") & "', " & .Item("SMrdId") & "  "
+                            strsqlCmd = "Usp_UpdateMarketRateForScript  " & Format(dtpratedate, "yyyyMMdd") & ", '" & Replace(.Item("Mrd_ScriptName"), "'", "''") & "', " & fnSqlNumber(.Item("Mrd_Rate")) & ",'" & Replace(strBSECode, "'", "''") & "', " & .Item("SMrdId") & "  "
                             SqlHelper.ExecuteNonQuery(trnMarketRate, CommandType.Text, strsqlCmd)
                         End If
                         strsqlCmd = "Usp_UpdateBSECodeFromMarketRate  '" & Replace(strBSECode, "'", "''") & "', " & .Item("SMrdId") & "  "
@@ -382,9 +382,9 @@ Partial Public Class clsDataLayer
             End If
             Dim strCommand As String
             If blnUS88 = True Then
-                strCommand = "Exec Usp_getPersonSumForTotalHold_newforUS88 '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "', " & intHoldingType & ""
+                strCommand = "Exec Usp_getPersonSumForTotalHold_newforUS88 '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "', " & intHoldingType & ""
             ElseIf blnOp = False Then
-                strCommand = "Exec Usp_getPersonSumForTotalHold_new '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "', " & intHoldingType & ""
+                strCommand = "Exec Usp_getPersonSumForTotalHold_new '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "', " & intHoldingType & ""
             Else
                 strCommand = "Exec Usp_getOpPersonSumForTotalHold '" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
             End If
@@ -413,9 +413,9 @@ Partial Public Class clsDataLayer
             End If
             Dim strCommand As String
             If blnUS88 = True Then
-                strCommand = "Exec Usp_getPersonSumForTotalHoldBySecurityTypeforUS88 '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "', " & intCompanyId & "," & intHoldingType & ""
+                strCommand = "Exec Usp_getPersonSumForTotalHoldBySecurityTypeforUS88 '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "', " & intCompanyId & "," & intHoldingType & ""
             ElseIf blnOp = False Then
-                strCommand = "Exec Usp_getPersonSumForTotalHoldBySecurityType '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "', " & intCompanyId & "," & intHoldingType & ""
+                strCommand = "Exec Usp_getPersonSumForTotalHoldBySecurityType '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "', " & intCompanyId & "," & intHoldingType & ""
             Else
                 strCommand = "Exec Usp_getOpPersonSumForTotalHoldBySecurityType '" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & "," & intHoldingType & ""
             End If
@@ -447,7 +447,7 @@ Partial Public Class clsDataLayer
             If intRepType = 1 Then
 
                 If blnOp = False Then
-                    strCommand = "Exec Usp_getPersonDtlForTotalHold '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "'"
+                    strCommand = "Exec Usp_getPersonDtlForTotalHold '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "'"
                 Else
                     strCommand = "Exec Usp_getOpPersonDtlForTotalHold '" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & ",'" & Replace(strSecurityType, "'", "''") & "'"
                 End If
@@ -462,7 +462,7 @@ Partial Public Class clsDataLayer
                     Else
                         strCriteria += " (Qty <>0 or amount <>0)"
                     End If
-                    strCommand = "Exec Usp_GetReportSourceForLotWiseHoldingWithPersonforUS88 " & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "','" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
+                    strCommand = "Exec Usp_GetReportSourceForLotWiseHoldingWithPersonforUS88 " & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "','" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
 
                 ElseIf blnOp = False Then
                     If strCriteria <> "" Then
@@ -470,7 +470,7 @@ Partial Public Class clsDataLayer
                     Else
                         strCriteria += " (Qty <>0 or amount <>0)"
                     End If
-                    strCommand = "Exec Usp_GetReportSourceForLotWiseHoldingWithPerson " & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "','" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
+                    strCommand = "Exec Usp_GetReportSourceForLotWiseHoldingWithPerson " & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "','" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
                 Else
                     strCommand = "Exec Usp_GetReportSourceForOPLotWiseHoldingWithPerson " & intCompanyId & ",'" & Replace(strSecurityType, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
                 End If
@@ -503,7 +503,7 @@ Partial Public Class clsDataLayer
             If intRepType = 1 Then
 
                 If blnOp = False Then
-                    strCommand = "Exec Usp_getPersonDtlForTotalHold '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "'"
+                    strCommand = "Exec Usp_getPersonDtlForTotalHold '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "'"
                 Else
                     strCommand = "Exec Usp_getOpPersonDtlForTotalHold '" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & ",'" & Replace(strSecurityType, "'", "''") & "'"
                 End If
@@ -517,7 +517,7 @@ Partial Public Class clsDataLayer
                     Else
                         strCriteria += " (Qty <>0 or amount <>0)"
                     End If
-                    strCommand = "Exec Usp_GetReportSourceForLotWiseHoldingWithPersonforUS88 " & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "','" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
+                    strCommand = "Exec Usp_GetReportSourceForLotWiseHoldingWithPersonforUS88 " & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "','" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
 
                 ElseIf blnOp = False Then
                     If strCriteria <> "" Then
@@ -525,7 +525,7 @@ Partial Public Class clsDataLayer
                     Else
                         strCriteria += " (Qty <>0 or amount <>0)"
                     End If
-                    strCommand = "Exec Usp_GetReportSourceForTrfFromOneToOther " & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "','" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
+                    strCommand = "Exec Usp_GetReportSourceForTrfFromOneToOther " & intCompanyId & ", '" & Replace(strSecurityType, "'", "''") & "','" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
                 Else
                     strCommand = "Exec Usp_GetReportSourceForOPLotWiseHoldingWithPerson " & intCompanyId & ",'" & Replace(strSecurityType, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
                 End If
