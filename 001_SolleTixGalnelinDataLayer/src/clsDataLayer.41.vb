@@ -30,10 +30,10 @@ Partial Public Class clsDataLayer
                 ' Arguments are positional, so their order must match the procedure's parameter
                 ' list. Doubling single quotes keeps a value inside its T-SQL literal: O'Brien is
                 ' sent as 'O''Brien'. Integers go in unquoted.
-                strQuery = "Exec  Usp_GetReportSourceForMarketValuationPersonwiseAsOn " & intCompanyId & ",'" & Replace(strSecurityType, "'", "''") & "','" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'"
+                strQuery = "Exec  Usp_GetReportSourceForMarketValuationPersonwiseAsOn " & intCompanyId & ",'" & Replace(strSecurityType, "'", "''") & "','" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
             Else
-                strQuery = "Exec Usp_GetReportSourceForMarketValuationPersonwiseOp " & intCompanyId & ",'" & Replace(strSecurityType, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "' "
+                strQuery = "Exec Usp_GetReportSourceForMarketValuationPersonwiseOp " & intCompanyId & ",'" & Replace(strSecurityType, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' "
 
             End If
 
@@ -61,11 +61,11 @@ Partial Public Class clsDataLayer
 
             Dim strQuery As String
             If blnOp = False Then
-                ' Format with "dd-MMM-yyyy" takes the month abbreviation from the current culture,
-                ' so the server has to accept that spelling.
-                strQuery = " Exec Usp_getPersonwiseSummaryForMarketValuationWithCoID '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "', " & intHoldingType & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'"
+                ' "dd-MMM-yyyy" takes the month abbreviation from the invariant culture, so the
+                ' server always gets the English spelling.
+                strQuery = " Exec Usp_getPersonwiseSummaryForMarketValuationWithCoID '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "', " & intHoldingType & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             Else
-                strQuery = "Exec Usp_getOpPersonSummaryForMarketValuation '" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'"
+                strQuery = "Exec Usp_getOpPersonSummaryForMarketValuation '" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             End If
             Return (SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery).Tables(0))
         Catch ex As Exception
@@ -85,9 +85,9 @@ Partial Public Class clsDataLayer
             End If
             Dim strQuery As String
             If blnOp = False Then
-                strQuery = "Exec Usp_getScriptSummaryforMarketValuation '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "', " & intHoldingType & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'"
+                strQuery = "Exec Usp_getScriptSummaryforMarketValuation '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "', " & intHoldingType & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             Else
-                strQuery = "Exec Usp_getOpScriptSummaryForMarketValuation '" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'"
+                strQuery = "Exec Usp_getOpScriptSummaryForMarketValuation '" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             End If
             Return (SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery).Tables(0))
         Catch ex As Exception
@@ -109,9 +109,9 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             If blnOp = False Then
-                strQuery = "Exec Usp_getPersonSummryForMarketValuationwithSecurityType '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & "," & intHoldingType & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'"
+                strQuery = "Exec Usp_getPersonSummryForMarketValuationwithSecurityType '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & "," & intHoldingType & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             Else
-                strQuery = "Exec Usp_getOpPersonSummaryForMarketValuationwithSecurityType '" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & "," & intHoldingType & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'"
+                strQuery = "Exec Usp_getOpPersonSummaryForMarketValuationwithSecurityType '" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & "," & intHoldingType & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             End If
             Return (SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery).Tables(0))
         Catch ex As Exception
@@ -131,9 +131,9 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             If blnOp = False Then
-                strQuery = "Exec Usp_getScriptSummaryForMarketValuationwithScriptwise '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'," & intHoldingType & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'"
+                strQuery = "Exec Usp_getScriptSummaryForMarketValuationwithScriptwise '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'," & intHoldingType & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             Else
-                strQuery = "Exec Usp_getOpScriptSummaryForMarketValuationwithScriptwise '" & Replace(strCriteria, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'," & intHoldingType & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'"
+                strQuery = "Exec Usp_getOpScriptSummaryForMarketValuationwithScriptwise '" & Replace(strCriteria, "'", "''") & "','" & Replace(strSecurityType, "'", "''") & "'," & intHoldingType & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             End If
             Return (SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery).Tables(0))
         Catch ex As Exception
@@ -164,9 +164,9 @@ Partial Public Class clsDataLayer
             End If
             If blnOp = False Then
                 ' The trailing & "" adds nothing. The flag is the last argument.
-                strQuery = "Exec Usp_getPersonDtlForMarketValuationInPersonwiseTabular '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'," & intZero & ""
+                strQuery = "Exec Usp_getPersonDtlForMarketValuationInPersonwiseTabular '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intZero & ""
             Else
-                strQuery = "Exec Usp_getPersonDtlForMarketValuationInPersonwiseTabularForOp '" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & ",'" & Format(dtpratedate, "dd-MMM-yyyy") & "'," & intZero & ""
+                strQuery = "Exec Usp_getPersonDtlForMarketValuationInPersonwiseTabularForOp '" & Replace(strCriteria, "'", "''") & "'," & intCompanyId & ",'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intZero & ""
             End If
             Return (SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery).Tables(0))
         Catch ex As Exception
@@ -452,7 +452,7 @@ Partial Public Class clsDataLayer
                 Me.fnAttachConnection(clsDataLayer.DataBaseType.User, False)
                 conn.Open()
             End If
-            Dim strQuery As String = "Usp_GetReportSourceForSrcAppWC   " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & Replace(strMonth, "'", "''") & "' ,'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "'"
+            Dim strQuery As String = "Usp_GetReportSourceForSrcAppWC   " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & Replace(strMonth, "'", "''") & "' ,'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             Return (SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery))
         Catch ex As Exception
             Return Nothing
@@ -473,7 +473,7 @@ Partial Public Class clsDataLayer
             End If
             ' Filter and Level come before the date range here, so the order must match the
             ' procedure.
-            Dim strQuery As String = "Usp_GetReportSourceForSrcAppWCGrpLvl   " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & Replace(strMonth, "'", "''") & "','" & Replace(strFilter, "'", "''") & "'," & intLevel & ",'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "'"
+            Dim strQuery As String = "Usp_GetReportSourceForSrcAppWCGrpLvl   " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'" & Replace(strMonth, "'", "''") & "','" & Replace(strFilter, "'", "''") & "'," & intLevel & ",'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'"
             Return (SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery))
         Catch ex As Exception
             Return Nothing
