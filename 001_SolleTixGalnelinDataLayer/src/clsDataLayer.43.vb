@@ -488,12 +488,12 @@ Partial Public Class clsDataLayer
 
          Dim strQry As String
          If blnUS88 = True Then
-            ' MMM is written in the client's current culture and parsed by the server under the
-            ' session language, so the two must agree. The logins are created with us_english.
+            ' MMM is written in the invariant culture and parsed by the server under the session
+            ' language, so the two agree. The logins are created with us_english.
             ' Doubling quotes keeps strCriteria a single string literal.
-            strQry = "Usp_getReportSourceForScriptLedgerNewforScLedforUS88  '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'   "
+            strQry = "Usp_getReportSourceForScriptLedgerNewforScLedforUS88  '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'   "
          Else
-            strQry = "Usp_getReportSourceForScriptLedgerNew  '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'   "
+            strQry = "Usp_getReportSourceForScriptLedgerNew  '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'   "
          End If
          Dim dt As DataSet = libDAAB.SqlHelper.ExecuteDataset(conn, CommandType.Text, strQry)
          Dim dtData As DataTable = dt.Tables(0)
