@@ -130,19 +130,19 @@ Partial Public Class clsDataLayer
                         intDocID = 7
                         blnIsSystemEntry = True
                         strSql = "Execute Usp_CallSaveDayBookHdr @TransNoJv, " & intDocID & ", " _
-                                 & "@EntryDate, " & intTdsDud & ", @BankName, @Place" _
+                                 & "@EntryDate, " & fnSqlNumber(intTdsDud) & ", @BankName, @Place" _
                                  & ", @ChequeNo, "
 
                         If dtChqDate = "" Then
                             strSql = strSql & "NULL" & ","
                         Else
-                            strSql = strSql & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy") & "',"
+                            strSql = strSql & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                         End If
 
                         If dtChqClDate = "" Then
                             strSql = strSql & "NULL" & ","
                         Else
-                            strSql = strSql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy") & "',"
+                            strSql = strSql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                         End If
                         If Not strGrTransNo = "" Then
                             strTransNo = strGrTransNo
