@@ -614,9 +614,9 @@ Partial Public Class clsDataLayer
                 Call fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            ' Format uses the current culture's month abbreviation. The SQL Server session
+            ' The month abbreviation comes from the invariant culture. The SQL Server session
             ' language must be able to parse it.
-            strSql = "Usp_GetShareBillGrid " & intLoggedCompanyID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strACName, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'"
+            strSql = "Usp_GetShareBillGrid " & intLoggedCompanyID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strACName, "'", "''") & "','" & Replace(strCriteria, "'", "''") & "'"
             dsReasultset = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
             dsReasultset = Nothing
@@ -659,7 +659,7 @@ Partial Public Class clsDataLayer
             End If
             ' This reads intLoggedInCompanyId, which is a separate field from the
             ' intLoggedCompanyID used by the other share-bill calls.
-            strSql = "Execute Usp_getLotForShareBill  '" & startdate.ToString("dd MMM yyyy") & "','" & Enddate.ToString("dd MMM yyyy") & "' ," & intLoggedInCompanyId & ",'" & Replace(escId, "'", "''") & "'"
+            strSql = "Execute Usp_getLotForShareBill  '" & startdate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Enddate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' ," & intLoggedInCompanyId & ",'" & Replace(escId, "'", "''") & "'"
 
             dsReasultset = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             dt1 = dsReasultset.Tables(0)
