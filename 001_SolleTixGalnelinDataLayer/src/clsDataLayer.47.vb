@@ -42,7 +42,7 @@ Partial Public Class clsDataLayer
             Dim strPreDeleteNo As String = ""
 
             'Get Lotno information
-            strSQL = "Execute Usp_getLotForShareBillEntry  '" & StartDate.ToString("dd MMM yyyy") & "','" & EndDate.ToString("dd MMM yyyy") & "' ," & intLoggedCompanyID & ",'" & Replace(strTransNo, "'", "''") & "'"
+            strSQL = "Execute Usp_getLotForShareBillEntry  '" & StartDate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & EndDate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' ," & intLoggedCompanyID & ",'" & Replace(strTransNo, "'", "''") & "'"
             Dim dsLotInfo As DataTable = SqlHelper.ExecuteDataset(sqlTrans, CommandType.Text, strSQL).Tables(0)
 
 
@@ -90,8 +90,8 @@ Partial Public Class clsDataLayer
             ' The loss is always sent as zero or negative, whatever its sign here: 250 and -250
             ' both go as -250. The date goes unquoted as an eight-digit yyyyMMdd number.
             strSQL = "Execute Usp_CallSaveTrading_Hdr '" & Replace(strTransNo, "'", "''") & "', " & Format(dtTransDate, "yyyyMMdd") & ", '" & Replace(strShh_SettNo, "'", "''") & "', " _
-                & "'" & Replace(strShh_BillNo, "'", "''") & "', '" & Replace(strBroker, "'", "''") & "', '" & Replace(strBrokerhHD, "'", "''") & "', " & dblTrade_TradingGain _
-                & ", " & abs(dblTrade_TradingLoss) * -1 & ", " & dblAmount & ", " & intLoggedCompanyID & ", " & intGrpCompanyId & ",'" & Replace(strUserID, "'", "''") & "','" & Replace(strSupportDoc, "'", "''") & "'"
+                & "'" & Replace(strShh_BillNo, "'", "''") & "', '" & Replace(strBroker, "'", "''") & "', '" & Replace(strBrokerhHD, "'", "''") & "', " & fnSqlNumber(dblTrade_TradingGain) _
+                & ", " & fnSqlNumber(abs(dblTrade_TradingLoss) * -1) & ", " & fnSqlNumber(dblAmount) & ", " & intLoggedCompanyID & ", " & intGrpCompanyId & ",'" & Replace(strUserID, "'", "''") & "','" & Replace(strSupportDoc, "'", "''") & "'"
 
 
             Dim dsHeader As DataSet = SqlHelper.ExecuteDataset(sqlTrans, CommandType.Text, strSQL)
@@ -204,8 +204,8 @@ Partial Public Class clsDataLayer
                 type = dtrow("Trd_Type")
 
                 strSQL = "Usp_CallSaveTrading_Dtl " & intDealDt & ",'" & Replace(strDTransNo, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "','" & Replace(strScript, "'", "''") & "','" & Replace(strDT, "'", "''") & "'," _
-                             & "'" & Replace(strPS, "'", "''") & "'," & dblQty & "," & dblNetRate & "," & dblNetAmount & "," _
-                             & dblBrokAmt & "," & dblRate & "," & dblTrdAmount & ",null," & intLoggedCompanyID & "," & Format(dtTransDate, "yyyyMMdd") & "," & IIf(strAuction, 1, 0)
+                             & "'" & Replace(strPS, "'", "''") & "'," & fnSqlNumber(dblQty) & "," & fnSqlNumber(dblNetRate) & "," & fnSqlNumber(dblNetAmount) & "," _
+                             & fnSqlNumber(dblBrokAmt) & "," & fnSqlNumber(dblRate) & "," & fnSqlNumber(dblTrdAmount) & ",null," & intLoggedCompanyID & "," & Format(dtTransDate, "yyyyMMdd") & "," & IIf(strAuction, 1, 0)
                 strSQL = strSQL & ",'" & Replace(type, "'", "''") & "'"
 
                 datasets = SqlHelper.ExecuteDataset(sqlTrans, CommandType.Text, strSQL)
@@ -230,7 +230,7 @@ Partial Public Class clsDataLayer
                     strSQL = "Execute Usp_SaveDayBookShHdr " & IIf(blnShh_IsOp, 1, 0) & ", '" & Replace(strDTransNo, "'", "''") & "',"
                     strSQL = strSQL & "'" & Replace(strScript, "'", "''") & "',"
                     strSQL = strSQL & " NuLL "
-                    strSQL += ", '" & Replace(strTranstype, "'", "''") & "'," & Format(dtTransDate, "yyyyMMdd") & "," & intDealDt & ", '', '" & Replace(strPS, "'", "''") & "', " & dblQty & ", '" & Replace(strRemarks, "'", "''") & "', " & dblRate & ", " & dblTrdAmount & ", 0,0, " & IIf(blnShh_Allotted, 1, 0) & ",null, null,"
+                    strSQL += ", '" & Replace(strTranstype, "'", "''") & "'," & Format(dtTransDate, "yyyyMMdd") & "," & intDealDt & ", '', '" & Replace(strPS, "'", "''") & "', " & fnSqlNumber(dblQty) & ", '" & Replace(strRemarks, "'", "''") & "', " & fnSqlNumber(dblRate) & ", " & fnSqlNumber(dblTrdAmount) & ", 0,0, " & IIf(blnShh_Allotted, 1, 0) & ",null, null,"
                     strSQL = strSQL & "Null"
                     strSQL = strSQL & ",'" & Replace(strSettelment_No, "'", "''") & "'"
                     strSQL = strSQL & ",'" & Replace(strBroker, "'", "''") & "'"
@@ -306,10 +306,10 @@ Partial Public Class clsDataLayer
                                         Exit Function
                                     End If
 
-                                    strSQL = "Execute Usp_InsertDaybook_CapGain '" & Replace(drGainLossTrans("Script"), "'", "''") & "', " & dblSaleQty & ", " _
+                                    strSQL = "Execute Usp_InsertDaybook_CapGain '" & Replace(drGainLossTrans("Script"), "'", "''") & "', " & fnSqlNumber(dblSaleQty) & ", " _
                                         & "'" & Format(drGainLossTrans("Deal Date"), "yyyyMMdd") & "', " _
-                                        & "'" & Format(dtTransDate, "yyyyMMdd") & "', " & drGainLossTrans("Rate") & ", " & dblRate & ", " & dblOrgSaleAmt & ", " _
-                                        & dblOrgSaleRate & ", " & GainLoss & ", '" & Replace(drGainLossTrans("TransNo"), "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", '" & Replace(strDTransNo, "'", "''") & "','" & strGainAccount & "'"
+                                        & "'" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(drGainLossTrans("Rate")) & ", " & fnSqlNumber(dblRate) & ", " & fnSqlNumber(dblOrgSaleAmt) & ", " _
+                                        & fnSqlNumber(dblOrgSaleRate) & ", " & fnSqlNumber(GainLoss) & ", '" & Replace(drGainLossTrans("TransNo"), "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", '" & Replace(strDTransNo, "'", "''") & "','" & strGainAccount & "'"
 
 
 
@@ -359,7 +359,7 @@ Partial Public Class clsDataLayer
                                         ' day-book number, which is read back from Number below.
                                         ' The amount is always positive; the sign of netGainLoss
                                         ' decides C or D in the payment line.
-                                        strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(emptyVal, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & Abs(netGainLoss) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
+                                        strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(emptyVal, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(Abs(netGainLoss)) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
                                         strSQL = strSQL & "NULL,"
                                         strSQL = strSQL & "NULL,"
                                         strSQL = strSQL & "'" & Replace(strHeadList, "'", "''") & "', '" & Replace(strPaidTo, "'", "''") & "', " & IIf(blnMemo, 1, 0) & ", '" & Replace(strAuditRemark, "'", "''") & "', '" & strAccount & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", 0, 1, '" & Replace(strUserID, "'", "''") & "','" & Replace(strDTransNo, "'", "''") & "',0,'" & Replace(strSupportDoc, "'", "''") & "' "
@@ -382,7 +382,7 @@ Partial Public Class clsDataLayer
                                         ' A net gain is posted as C, and a net loss or zero as D.
                                         ' For example, -300 goes as 300 on the D side.
                                         strSQL = "Usp_SavePaymentDtl  '" & Replace(strDaybookID, "'", "''") & "', '" & IIf(netGainLoss > 0, "C", "D") & "',"
-                                        strSQL = strSQL & Abs(netGainLoss) & ",'" & strGainAccount & "','" & strAccount & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId
+                                        strSQL = strSQL & fnSqlNumber(Abs(netGainLoss)) & ",'" & strGainAccount & "','" & strAccount & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId
 
                                         strSQL = strSQL & ", 0,0,0,0,'','', "
                                         strSQL = strSQL & "Null"
@@ -468,7 +468,7 @@ Partial Public Class clsDataLayer
                 If strDT <> "S" Then
                     ' The day-book entry takes the line's own number from the first loop. Its
                     ' result is not read, so errors surface only as exceptions.
-                    strSQL = "Execute [Usp_SaveShareBillDayBookHdr] '" & Replace(strDTransNo, "'", "''") & "', 7 , '" & Format(dtTransDate, "yyyyMMdd") & "', " & (dblTrdAmount) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
+                    strSQL = "Execute [Usp_SaveShareBillDayBookHdr] '" & Replace(strDTransNo, "'", "''") & "', 7 , '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(dblTrdAmount) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
                     strSQL = strSQL & "NULL,"
                     strSQL = strSQL & "NULL,"
                     strSQL = strSQL & "'" & Replace(strNarration, "'", "''") & "', '" & Replace(strPaidTo, "'", "''") & "', " & IIf(blnMemo, 1, 0) & ", '" & Replace(strAuditRemark, "'", "''") & "', '" & Replace(strAccount, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", " & IIf(blnLock_Status, 1, 0) & ", 1, '" & Replace(strUserID, "'", "''") & "','" & Replace(strDTransNo, "'", "''") & "'"
@@ -479,7 +479,7 @@ Partial Public Class clsDataLayer
                     ' strDrCr puts purchases on D and sales on C, between the line's account and
                     ' the broker head.
                     strSQL = "Usp_SavePaymentDtl  '" & Replace(strDTransNo, "'", "''") & "','" & strDrCr & "',"
-                    strSQL = strSQL & (dblTrdAmount) & ",'" & Replace(strAccount, "'", "''") & "','" & Replace(strBrokerhHD, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                    strSQL = strSQL & fnSqlNumber(dblTrdAmount) & ",'" & Replace(strAccount, "'", "''") & "','" & Replace(strBrokerhHD, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                     strSQL = strSQL & ", 0,0,0,0,'','', "
                     strSQL = strSQL & "Null"
                     strSQL = strSQL & ",'',0,0,0,0,0,'' "
@@ -528,7 +528,7 @@ Partial Public Class clsDataLayer
                 ' The empty first argument gets a new day-book number, returned in Number and then
                 ' used as the key for the payment line. The total is sent through Math.Abs, so its
                 ' sign is dropped.
-                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & Math.Abs(dbl_TradingSales) & ", '', '', '', "
+                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(Math.Abs(dbl_TradingSales)) & ", '', '', '', "
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "'" & Replace(strNarration, "'", "''") & "', " _
@@ -553,7 +553,7 @@ Partial Public Class clsDataLayer
                 strSQL = "Usp_SavePaymentDtl  '" & Replace(strShareBknarration, "'", "''") & "', 'D',"
                 ' Sales and purchases both post a D line. The direction comes from the order of
                 ' the two accounts: broker head first here, strTradingGL first for purchases.
-                strSQL = strSQL & Math.Abs(dbl_TradingSales) & ",'" & Replace(strBrokerhHD, "'", "''") & "','" & Replace(strTradingGL, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                strSQL = strSQL & fnSqlNumber(Math.Abs(dbl_TradingSales)) & ",'" & Replace(strBrokerhHD, "'", "''") & "','" & Replace(strTradingGL, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
 
                 strSQL = strSQL & ", 0,0,0,0,'','', "
                 strSQL = strSQL & "Null"
@@ -585,7 +585,7 @@ Partial Public Class clsDataLayer
                 ' sales entry's number saved just above.
                 strShareBknarration = ""
                 'Save Purchase amount
-                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & Math.Abs(dbl_TradingPurchase) & ", '', '', '', "
+                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(Math.Abs(dbl_TradingPurchase)) & ", '', '', '', "
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "'" & Replace(strNarration, "'", "''") & "', '" & Replace(strBrokerhHD, "'", "''") & "', 0, '', '" & Replace(strTradingGL, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", 0,1, '" & Replace(strUserID, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "',0,'' "
@@ -607,7 +607,7 @@ Partial Public Class clsDataLayer
 
                 'Save Profit or Loss Amount
                 strSQL = "Usp_SavePaymentDtl  '" & Replace(strShareBknarration, "'", "''") & "', 'D',"
-                strSQL = strSQL & Math.Abs(dbl_TradingPurchase) & ",'" & Replace(strTradingGL, "'", "''") & "','" & Replace(strBrokerhHD, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                strSQL = strSQL & fnSqlNumber(Math.Abs(dbl_TradingPurchase)) & ",'" & Replace(strTradingGL, "'", "''") & "','" & Replace(strBrokerhHD, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
 
                 strSQL = strSQL & ", 0,0,0,0,'','', "
                 strSQL = strSQL & "Null"
@@ -638,7 +638,7 @@ Partial Public Class clsDataLayer
                 strNarration = "SALE OF " + strNarration + " " + strBankNamenew
 
 
-                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & Math.Abs(dbl_FOSales) & ", '', '', '', "
+                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(Math.Abs(dbl_FOSales)) & ", '', '', '', "
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "'" & Replace(strNarration, "'", "''") & "', " _
@@ -662,7 +662,7 @@ Partial Public Class clsDataLayer
 
                 'Save Sold Amount
                 strSQL = "Usp_SavePaymentDtl  '" & Replace(strShareBknarration, "'", "''") & "', 'D',"
-                strSQL = strSQL & Math.Abs(dbl_FOSales) & ",'" & Replace(strBrokerhHD, "'", "''") & "','" & Replace(str_FoSpecAccount, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                strSQL = strSQL & fnSqlNumber(Math.Abs(dbl_FOSales)) & ",'" & Replace(strBrokerhHD, "'", "''") & "','" & Replace(str_FoSpecAccount, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
 
                 strSQL = strSQL & ", 0,0,0,0,'','', "
                 strSQL = strSQL & "Null"
@@ -690,7 +690,7 @@ Partial Public Class clsDataLayer
 
                 strShareBknarration = ""
                 'Save Purchase amount
-                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & Math.Abs(dbl_FOPurchase) & ", '', '', '', "
+                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(Math.Abs(dbl_FOPurchase)) & ", '', '', '', "
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "'" & Replace(strNarration, "'", "''") & "', '" & Replace(strBrokerhHD, "'", "''") & "', 0, '', '" & Replace(str_FoSpecAccount, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", 0,1, '" & Replace(strUserID, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "',0,'' "
@@ -712,7 +712,7 @@ Partial Public Class clsDataLayer
 
                 'Save Profit or Loss Amount
                 strSQL = "Usp_SavePaymentDtl  '" & Replace(strShareBknarration, "'", "''") & "', 'D',"
-                strSQL = strSQL & Math.Abs(dbl_FOPurchase) & ",'" & Replace(str_FoSpecAccount, "'", "''") & "','" & Replace(strBrokerhHD, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                strSQL = strSQL & fnSqlNumber(Math.Abs(dbl_FOPurchase)) & ",'" & Replace(str_FoSpecAccount, "'", "''") & "','" & Replace(strBrokerhHD, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                 strSQL = strSQL & ", 0,0,0,0,'','', "
                 strSQL = strSQL & "Null"
 
@@ -740,7 +740,7 @@ Partial Public Class clsDataLayer
                 strNarration = "SALE OF " + strNarration + " " + strBankNamenew
 
 
-                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & Math.Abs(dbl_CommoditySales) & ", '', '', '', "
+                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(Math.Abs(dbl_CommoditySales)) & ", '', '', '', "
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "'" & Replace(strNarration, "'", "''") & "', " _
@@ -764,7 +764,7 @@ Partial Public Class clsDataLayer
 
                 'Save Sold Amount
                 strSQL = "Usp_SavePaymentDtl  '" & Replace(strShareBknarration, "'", "''") & "', 'D',"
-                strSQL = strSQL & Math.Abs(dbl_CommoditySales) & ",'" & Replace(strBrokerhHD, "'", "''") & "','" & Replace(str_CommoditySpecAccount, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                strSQL = strSQL & fnSqlNumber(Math.Abs(dbl_CommoditySales)) & ",'" & Replace(strBrokerhHD, "'", "''") & "','" & Replace(str_CommoditySpecAccount, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
 
                 strSQL = strSQL & ", 0,0,0,0,'','', "
                 strSQL = strSQL & "Null"
@@ -791,7 +791,7 @@ Partial Public Class clsDataLayer
                 strNarration = "PUR OF " + strNarration + " " + strBankNamenew
                 strShareBknarration = ""
                 'Save Purchase amount
-                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & Math.Abs(dbl_CommodityPurchase) & ", '', '', '', "
+                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(Math.Abs(dbl_CommodityPurchase)) & ", '', '', '', "
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "'" & Replace(strNarration, "'", "''") & "', '" & Replace(strBrokerhHD, "'", "''") & "', 0, '', '" & Replace(str_CommoditySpecAccount, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", 0,1, '" & Replace(strUserID, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "',0,'' "
@@ -814,7 +814,7 @@ Partial Public Class clsDataLayer
 
                 'Save Profit or Loss Amount
                 strSQL = "Usp_SavePaymentDtl  '" & Replace(strShareBknarration, "'", "''") & "', 'D',"
-                strSQL = strSQL & Math.Abs(dbl_CommodityPurchase) & ",'" & Replace(str_CommoditySpecAccount, "'", "''") & "','" & Replace(strBrokerhHD, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                strSQL = strSQL & fnSqlNumber(Math.Abs(dbl_CommodityPurchase)) & ",'" & Replace(str_CommoditySpecAccount, "'", "''") & "','" & Replace(strBrokerhHD, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                 strSQL = strSQL & ", 0,0,0,0,'','', "
                 strSQL = strSQL & "Null"
                 strSQL = strSQL & ",'',0,0,0,0,0,'' "
@@ -841,7 +841,7 @@ Partial Public Class clsDataLayer
                 strNarration = "SALE OF " + strNarration + " " + strBankNamenew
 
 
-                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & Math.Abs(dbl_CurrencySales) & ", '', '', '', "
+                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(Math.Abs(dbl_CurrencySales)) & ", '', '', '', "
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "'" & Replace(strNarration, "'", "''") & "', " _
@@ -865,7 +865,7 @@ Partial Public Class clsDataLayer
 
                 'Save Sold Amount
                 strSQL = "Usp_SavePaymentDtl  '" & Replace(strShareBknarration, "'", "''") & "', 'D',"
-                strSQL = strSQL & Math.Abs(dbl_CurrencySales) & ",'" & Replace(strBrokerhHD, "'", "''") & "','" & Replace(str_currencySpecAccount, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                strSQL = strSQL & fnSqlNumber(Math.Abs(dbl_CurrencySales)) & ",'" & Replace(strBrokerhHD, "'", "''") & "','" & Replace(str_currencySpecAccount, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
 
                 strSQL = strSQL & ", 0,0,0,0,'','', "
                 strSQL = strSQL & "Null"
@@ -893,7 +893,7 @@ Partial Public Class clsDataLayer
 
                 strShareBknarration = ""
                 'Save Purchase amount
-                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & Math.Abs(dbl_CurrencyPurchase) & ", '', '', '', "
+                strSQL = "Execute Usp_CallSaveDayBookHdr '" & Replace(strShareBknarration, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(Math.Abs(dbl_CurrencyPurchase)) & ", '', '', '', "
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "NULL,"
                 strSQL = strSQL & "'" & Replace(strNarration, "'", "''") & "', '" & Replace(strBrokerhHD, "'", "''") & "', 0, '', '" & Replace(str_currencySpecAccount, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", 0,1, '" & Replace(strUserID, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "',0,'' "
@@ -916,7 +916,7 @@ Partial Public Class clsDataLayer
 
                 'Save Profit or Loss Amount
                 strSQL = "Usp_SavePaymentDtl  '" & Replace(strShareBknarration, "'", "''") & "', 'D',"
-                strSQL = strSQL & Math.Abs(dbl_CurrencyPurchase) & ",'" & Replace(str_currencySpecAccount, "'", "''") & "','" & Replace(strBrokerhHD, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                strSQL = strSQL & fnSqlNumber(Math.Abs(dbl_CurrencyPurchase)) & ",'" & Replace(str_currencySpecAccount, "'", "''") & "','" & Replace(strBrokerhHD, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                 strSQL = strSQL & ", 0,0,0,0,'','', "
                 strSQL = strSQL & "Null"
                 strSQL = strSQL & ",'',0,0,0,0,0,'' "
@@ -943,7 +943,7 @@ Partial Public Class clsDataLayer
                     ' Each tax row is sent with an empty number. strShareBkNo keeps the Number of
                     ' the last row, and that one number keys the tax day-book entry and every tax
                     ' payment line below.
-                    strSQL = "Execute Usp_CallSaveTradingTax_Dtl '', " & intLoggedCompanyID & ", " & intGrpCompanyID & ", " & dtTaxTRD("TT_SrNo") & ", '" & Replace(dtTaxTRD("TT_TaxHead"), "'", "''") & "', " & dtTaxTRD("TT_TaxAmt") & ", '" & Replace(strTransNo, "'", "''") & "', " & Format(dtTransDate, "yyyyMMdd") & ""
+                    strSQL = "Execute Usp_CallSaveTradingTax_Dtl '', " & intLoggedCompanyID & ", " & intGrpCompanyID & ", " & dtTaxTRD("TT_SrNo") & ", '" & Replace(dtTaxTRD("TT_TaxHead"), "'", "''") & "', " & fnSqlNumber(dtTaxTRD("TT_TaxAmt")) & ", '" & Replace(strTransNo, "'", "''") & "', " & Format(dtTransDate, "yyyyMMdd") & ""
 
                     Dim dsTradingtTax As DataSet = SqlHelper.ExecuteDataset(sqlTrans, CommandType.Text, strSQL)
                     StrMsg = dsTradingtTax.Tables(0).Rows(0)("ErrMsg").ToString()
@@ -965,7 +965,7 @@ Partial Public Class clsDataLayer
                 If dtTax.Rows.Count > 0 Then
                     strNarration = "Broker Bill Taxes " & strBankNamenew
 
-                    strSQL = "Execute [Usp_SaveShareBillDayBookHdr] '" & Replace(strShareBkNo, "'", "''") & "', 7 , '" & Format(dtTransDate, "yyyyMMdd") & "', " & (intTotalTaxAmt) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
+                    strSQL = "Execute [Usp_SaveShareBillDayBookHdr] '" & Replace(strShareBkNo, "'", "''") & "', 7 , '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(intTotalTaxAmt) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
                     strSQL = strSQL & "NULL,"
                     strSQL = strSQL & "NULL,"
                     strSQL = strSQL & "'" & Replace(strNarration, "'", "''") & "', '" & Replace(strPaidTo, "'", "''") & "', " & IIf(blnMemo, 1, 0) & ", '" & Replace(strAuditRemark, "'", "''") & "', '" & Replace(strBrokerhHD, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", " & IIf(blnLock_Status, 1, 0) & ", 1, '" & Replace(strUserID, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "'"
@@ -978,7 +978,7 @@ Partial Public Class clsDataLayer
                         ' Writes one D line per tax head against the broker head, all under the
                         ' same day-book number.
                         strSQL = "Usp_SavePaymentDtl  '" & Replace(strShareBkNo, "'", "''") & "', 'D',"
-                        strSQL = strSQL & (dtTaxTRD("TT_TaxAmt")) & ",'" & Replace(dtTaxTRD("TT_TaxHead"), "'", "''") & "','" & Replace(strBrokerhHD, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                        strSQL = strSQL & fnSqlNumber(dtTaxTRD("TT_TaxAmt")) & ",'" & Replace(dtTaxTRD("TT_TaxHead"), "'", "''") & "','" & Replace(strBrokerhHD, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                         strSQL = strSQL & ", 0,0,0,0,'','', "
                         strSQL = strSQL & "Null"
                         strSQL = strSQL & ",'',0,0,0,0,0,'' "
