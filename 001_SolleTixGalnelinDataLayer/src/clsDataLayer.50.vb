@@ -34,7 +34,7 @@ Partial Public Class clsDataLayer
                 strSql = "Execute Usp_SaveBrokerHolding  '" & Replace(strScriptMapping, "'", "''") & "'"
                 strSql = strSql & ",'" & Replace(strBroker, "'", "''") & "'"
                 strSql = strSql & ",'" & Replace(strscriptName, "'", "''") & "'"
-                strSql = strSql & "," & Shh_Qty & "," & Shh_Rate & "," & intCompanyId
+                strSql = strSql & "," & fnSqlNumber(Shh_Qty) & "," & fnSqlNumber(Shh_Rate) & "," & intCompanyId
                 SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
             Next
             strSql = "Execute Usp_SaveBrokerHoldingMapping"
@@ -101,7 +101,7 @@ Partial Public Class clsDataLayer
             blnQuoted = 1
             blnShowInTicker = 0
 
-            strSql = "Execute Usp_InsertScript_MasterForMapping      '" & Replace(strscript, "'", "''") & "'," & decUnit & ",'" & Replace(strSecurityType, "'", "''") & "','" & Replace(strGroup, "'", "''") & "','" & Replace(strSector, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & decFaceValue & "','" & intMarLot & "'," & IIf(blnConvertible, 1, 0) & ",NULL,NULL,'" & Replace(stradd1, "'", "''") & "','" & Replace(stradd2, "'", "''") & "','" & Replace(stradd3, "'", "''") & "','" & Replace(stradd4, "'", "''") & "','" & Replace(strBSEcode, "'", "''") & "'," & IIf(blnExempted, 1, 0) & ",'" & Replace(strISINNo, "'", "''") & "','" & Replace(strNSEcode, "'", "''") & "'," & IIf(blnlock, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "'," & IIf(blnQuoted, 1, 0) & "," & IIf(blnShowInTicker, 1, 0)
+            strSql = "Execute Usp_InsertScript_MasterForMapping      '" & Replace(strscript, "'", "''") & "'," & fnSqlNumber(decUnit) & ",'" & Replace(strSecurityType, "'", "''") & "','" & Replace(strGroup, "'", "''") & "','" & Replace(strSector, "'", "''") & "','" & Replace(strScriptType, "'", "''") & "','" & fnSqlNumber(decFaceValue) & "','" & intMarLot & "'," & IIf(blnConvertible, 1, 0) & ",NULL,NULL,'" & Replace(stradd1, "'", "''") & "','" & Replace(stradd2, "'", "''") & "','" & Replace(stradd3, "'", "''") & "','" & Replace(stradd4, "'", "''") & "','" & Replace(strBSEcode, "'", "''") & "'," & IIf(blnExempted, 1, 0) & ",'" & Replace(strISINNo, "'", "''") & "','" & Replace(strNSEcode, "'", "''") & "'," & IIf(blnlock, 1, 0) & ",'" & Replace(strUserID, "'", "''") & "'," & IIf(blnQuoted, 1, 0) & "," & IIf(blnShowInTicker, 1, 0)
             SqlHelper.ExecuteNonQuery(trans, CommandType.Text, strSql)
             trans.Commit()
             fnAddUpdateScript = True
@@ -236,8 +236,8 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             ' Dates are sent as "dd MMM yyyy" text so the month is a name, not a number that could
-            ' be read as a day. The month abbreviation follows the current culture.
-            strSql = "Execute Usp_getLotForShareBillEntry  '" & startdate.ToString("dd MMM yyyy") & "','" & Enddate.ToString("dd MMM yyyy") & "' ," & intLoggedInCompanyId & ",'" & Replace(strTransNo, "'", "''") & "'"
+            ' be read as a day. The month abbreviation comes from the invariant culture.
+            strSql = "Execute Usp_getLotForShareBillEntry  '" & startdate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Enddate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' ," & intLoggedInCompanyId & ",'" & Replace(strTransNo, "'", "''") & "'"
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
 
             exdt = ds.Tables(0)
@@ -341,7 +341,7 @@ Partial Public Class clsDataLayer
         Dim ds As DataSet
 
         Try
-            strsql = "Execute Usp_getLotForShareBillEntryForRecal  '" & StartDate.ToString("dd MMM yyyy") & "','" & EndDate.ToString("dd MMM yyyy") & "' ," & intLoggedCompanyID & ",''"
+            strsql = "Execute Usp_getLotForShareBillEntryForRecal  '" & StartDate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & EndDate.ToString("dd MMM yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' ," & intLoggedCompanyID & ",''"
             ds = SqlHelper.ExecuteDataset(sqlTrans, CommandType.Text, strsql)
             exdt = ds.Tables(0)
 
