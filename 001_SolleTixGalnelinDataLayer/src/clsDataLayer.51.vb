@@ -57,7 +57,7 @@ Partial Public Class clsDataLayer
                         End If
                         ' Dates go as yyyyMMdd, which SQL Server reads the same under any language
                         ' or date-format setting.
-                        strSql = "Execute Usp_InsertDaybook_CapGain '" & Replace(dr.Item("Script"), "'", "''") & "', " & dblSalesQty & ", '" & Format(dr.Item("Deal Date"), "yyyyMMdd") & "', '" & Format(dtTransDate, "yyyyMMdd") & "', " & dr.Item("Rate") & ", " & dblRate & ", " & dblSaleAmt & ", " & dblSaleRate & ", " & dblGain & ", '" & Replace(dr.Item("TransNo").ToString, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", '" & Replace(strScriptName, "'", "''") & "','" & strServiceParty & "'"
+                        strSql = "Execute Usp_InsertDaybook_CapGain '" & Replace(dr.Item("Script"), "'", "''") & "', " & fnSqlNumber(dblSalesQty) & ", '" & Format(dr.Item("Deal Date"), "yyyyMMdd") & "', '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(dr.Item("Rate")) & ", " & fnSqlNumber(dblRate) & ", " & fnSqlNumber(dblSaleAmt) & ", " & fnSqlNumber(dblSaleRate) & ", " & fnSqlNumber(dblGain) & ", '" & Replace(dr.Item("TransNo").ToString, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", '" & Replace(strScriptName, "'", "''") & "','" & strServiceParty & "'"
                         libDAAB.SqlHelper.ExecuteNonQuery(transSave, CommandType.Text, strSql)
 
                         Dim strPrvScript As String = ""
@@ -91,7 +91,7 @@ Partial Public Class clsDataLayer
                             ' An empty number is passed here, and the number the procedure returns
                             ' is read back afterwards. The amount is sent unsigned, and the
                             ' direction goes in the payment detail's C/D flag.
-                            strSql = "Execute Usp_CallSaveDayBookHdr '" & Replace(strTransNo, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & Math.Abs(dblGainLoss) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
+                            strSql = "Execute Usp_CallSaveDayBookHdr '" & Replace(strTransNo, "'", "''") & "', 7, '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(Math.Abs(dblGainLoss)) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strChequeNo, "'", "''") & "', "
                             strSql = strSql & "NULL,"
                             strSql = strSql & "NULL,"
                             strSql = strSql & "'" & Replace(strPrvScript, "'", "''") & "', '" & Replace(strPaidTo, "'", "''") & "', " & IIf(blnMemo, 1, 0) & ", '" & Replace(strAuditRemark, "'", "''") & "', '" & Replace(strInvest, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", 0, 1, '" & Replace(strUserID, "'", "''") & "','" & Replace(strScriptName, "'", "''") & "',0,'" & Replace(strSupportDoc, "'", "''") & "' "
@@ -110,7 +110,7 @@ Partial Public Class clsDataLayer
                             End If
                             ' A positive total is posted as C, and a loss or zero as D.
                             strSql = "Usp_SavePaymentDtl  '" & Replace(strTransNo, "'", "''") & "', '" & IIf(dblGainLoss > 0, "C", "D") & "',"
-                            strSql = strSql & Math.Abs(dblGainLoss) & ",'" & strServiceParty & "','" & Replace(strInvest, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId
+                            strSql = strSql & fnSqlNumber(Math.Abs(dblGainLoss)) & ",'" & strServiceParty & "','" & Replace(strInvest, "'", "''") & "','',''," & intLoggedCompanyID & "," & intGrpCompanyId
                             strSql = strSql & ", 0,0,0,0,'','', "
                             strSql = strSql & "Null"
                             strSql = strSql + ",'',0,0,0,0,0,'' "
@@ -208,7 +208,7 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
 
-            mySql = "Exec Usp_getScriptSumForTotalHold  '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "',0 "
+            mySql = "Exec Usp_getScriptSumForTotalHold  '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "',0 "
             Dim ds As DataSet = SqlHelper.ExecuteDataset(conn, CommandType.Text, mySql)
             Return ds.Tables(0)
         Catch ex As Exception
@@ -233,7 +233,7 @@ Partial Public Class clsDataLayer
             Dim ds As DataSet
             strMemo = "E"
             strQry = "Usp_MakeCoTrialBalanceForTrialBal " & intLoggedCompanyID & ","
-            strQry = strQry & "'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "',0,'" & strMemo & "','" & Replace(strCriteria, "'", "''") & "'"
+            strQry = strQry & "'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',0,'" & strMemo & "','" & Replace(strCriteria, "'", "''") & "'"
 
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strQry)
             Return ds.Tables(2)
