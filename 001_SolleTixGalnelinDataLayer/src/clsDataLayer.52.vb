@@ -1015,10 +1015,10 @@ Partial Public Class clsDataLayer
                 fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            ' Dates are sent as quoted dd-MMM-yyyy text whose month abbreviation follows the
-            ' current culture, so the server must be able to parse that month name. The start and
+            ' Dates are sent as quoted dd-MMM-yyyy text whose month abbreviation comes from the
+            ' invariant culture, so the server can always parse that month name. The start and
             ' end dates use dtpSdate and dtpEDate, not the BillSDate and BillEDate properties.
-            strSql = "Usp_GetSaleExpPurGrid " & intLoggedCompanyID & "," & intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+            strSql = "Usp_GetSaleExpPurGrid " & intLoggedCompanyID & "," & intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
             Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
             Return Nothing
