@@ -33,7 +33,7 @@ Partial Public Class clsDataLayer
                 ' procedure's parameter order.
                 strSql = "Execute Usp_CallSaveDayBookHdr_LorlafenFA  '" & Replace(strTransNo, "'", "''") & "', " & _
                         intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & _
-                        dblHdrAmt & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "'," & _
+                        fnSqlNumber(dblHdrAmt) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "'," & _
                         " '" & Replace(strBillNo, "'", "''") & "', "
 
                 ' The cheque dates are held as strings; an empty string sends NULL, and any other
@@ -41,19 +41,19 @@ Partial Public Class clsDataLayer
                 If dtChqDate = "" Then
                     strSql = strSql & "NULL,"
                 Else
-                    strSql = strSql & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy") & "',"
+                    strSql = strSql & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
 
                 If dtChqClDate = "" Then
                     strSql = strSql & "NULL,"
                 Else
-                    strSql = strSql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy") & "',"
+                    strSql = strSql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
 
                 strSql = strSql & _
                     "'" & Replace(strNarration, "'", "''") & "', '" & Replace(strPaidTo, "'", "''") & "', " & _
                     IIf(blnMemo, 1, 0) & ", '" & Replace(strAuditRemark, "'", "''") & "', '" & Replace(strACName, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", " & _
-                    IIf(blnLock_Status, 1, 0) & ", " & IIf(blnIsSystemEntry, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "','" & Replace(strGrTransNo, "'", "''") & "'," & IIf(blnACPayeeOnly = False, 0, 1) & ",'" & Replace(strSupportDoc, "'", "''") & "'," & dblRate & " , '" & Replace(strChqNo, "'", "''") & "'"
+                    IIf(blnLock_Status, 1, 0) & ", " & IIf(blnIsSystemEntry, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "','" & Replace(strGrTransNo, "'", "''") & "'," & IIf(blnACPayeeOnly = False, 0, 1) & ",'" & Replace(strSupportDoc, "'", "''") & "'," & fnSqlNumber(dblRate) & " , '" & Replace(strChqNo, "'", "''") & "'"
 
                 ' Only this procedure takes the rate, cheque number and supply place; the other
                 ' header procedure ends with the service party instead.
@@ -63,19 +63,19 @@ Partial Public Class clsDataLayer
 
                 strSql = "Execute Usp_CallSaveDayBookHdr '" & Replace(strTransNo, "'", "''") & "', " & _
                     intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & _
-                    dblHdrAmt & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "'," & _
+                    fnSqlNumber(dblHdrAmt) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "'," & _
                     " '" & Replace(strBillNo, "'", "''") & "', "
 
                 If dtChqDate = "" Then
                     strSql = strSql & "NULL,"
                 Else
-                    strSql = strSql & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy") & "',"
+                    strSql = strSql & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
 
                 If dtChqClDate = "" Then
                     strSql = strSql & "NULL,"
                 Else
-                    strSql = strSql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy") & "',"
+                    strSql = strSql & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
 
                 strSql = strSql & _
@@ -178,42 +178,42 @@ Partial Public Class clsDataLayer
                 Else
                     strSql = strSql & "'" & Replace(strDiscountName, "'", "''") & "', "
                 End If
-                strSql = strSql & dblDiscountAmt & ","
+                strSql = strSql & fnSqlNumber(dblDiscountAmt) & ","
 
                 If strPreTaxHead = "" Or dblPreTaxAmt = 0 Then
                     strSql = strSql & "Null,"
                 Else
                     strSql = strSql & "'" & Replace(strPreTaxHead, "'", "''") & "', "
                 End If
-                strSql = strSql & dblPreTaxAmt & ","
+                strSql = strSql & fnSqlNumber(dblPreTaxAmt) & ","
 
                 If strTaxHead = "" Then
                     strSql = strSql & "Null,"
                 Else
                     strSql = strSql & "'" & Replace(strTaxHead, "'", "''") & "',"
                 End If
-                strSql = strSql & "'" & Replace(strAgainstFormNo, "'", "''") & "'," & dblTaxAmt & ", "
+                strSql = strSql & "'" & Replace(strAgainstFormNo, "'", "''") & "'," & fnSqlNumber(dblTaxAmt) & ", "
                 If strProTaxHead = "" Or dblProTaxAmt = 0 Then
                     strSql = strSql & "Null,"
                 Else
                     strSql = strSql & "'" & Replace(strProTaxHead, "'", "''") & "',"
                 End If
-                strSql = strSql & dblProTaxAmt & "," & dblKasarAmt & ",'" & Replace(strChallanNo, "'", "''") & "'," & strNull & ",'" & Replace(strOrder, "'", "''") & "'," & strNull & "," & dblDiscPer & ","
+                strSql = strSql & fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'" & Replace(strChallanNo, "'", "''") & "'," & strNull & ",'" & Replace(strOrder, "'", "''") & "'," & strNull & "," & fnSqlNumber(dblDiscPer) & ","
                 If strExciseHead = "" Or dblExciseAmt = 0 Then
                     strSql = strSql & "Null,"
                 Else
                     strSql = strSql & "'" & Replace(strExciseHead, "'", "''") & "',"
                 End If
-                strSql = strSql & dblExcisePer & "," & dblExciseAmt & "," & intLoggedCompanyID & ",'" & Replace(strBillNo, "'", "''") & "', " & dblNetAmt & " , '" & Replace(strCostCenter, "'", "''") & "','" & Replace(strVehNo, "'", "''") & "'," & dblIssueTime & ",'" & Replace(strChapterHead, "'", "''") & "'," & dblCessAmt & "," & dblHECessAmt & "," & dblTaxableAmt
+                strSql = strSql & fnSqlNumber(dblExcisePer) & "," & fnSqlNumber(dblExciseAmt) & "," & intLoggedCompanyID & ",'" & Replace(strBillNo, "'", "''") & "', " & fnSqlNumber(dblNetAmt) & " , '" & Replace(strCostCenter, "'", "''") & "','" & Replace(strVehNo, "'", "''") & "'," & fnSqlNumber(dblIssueTime) & ",'" & Replace(strChapterHead, "'", "''") & "'," & fnSqlNumber(dblCessAmt) & "," & fnSqlNumber(dblHECessAmt) & "," & fnSqlNumber(dblTaxableAmt)
 
-                strSql = strSql & ",'" & Replace(strEx_GpNo, "'", "''") & "'," & dblEx_Basic & "," & dblEx_BedPerc & "," & dblEx_Bed & "," & dblEx_CessPerc & "," & dblEx_Cess & "," & dblEx_HseCessPerc & "," & dblEX_HseCess & "," & dblEx_OthDuty & ",'" & Replace(strEx_Particulars, "'", "''") & "','" & Replace(Ex_CHSHNo, "'", "''") & "','" & Replace(strPartyExcise, "'", "''") & "'," & dblPretaxPer & ",'" & Format(dtCreditedDate, "yyyyMMdd") & "'"
+                strSql = strSql & ",'" & Replace(strEx_GpNo, "'", "''") & "'," & fnSqlNumber(dblEx_Basic) & "," & fnSqlNumber(dblEx_BedPerc) & "," & fnSqlNumber(dblEx_Bed) & "," & fnSqlNumber(dblEx_CessPerc) & "," & fnSqlNumber(dblEx_Cess) & "," & fnSqlNumber(dblEx_HseCessPerc) & "," & fnSqlNumber(dblEX_HseCess) & "," & fnSqlNumber(dblEx_OthDuty) & ",'" & Replace(strEx_Particulars, "'", "''") & "','" & Replace(Ex_CHSHNo, "'", "''") & "','" & Replace(strPartyExcise, "'", "''") & "'," & fnSqlNumber(dblPretaxPer) & ",'" & Format(dtCreditedDate, "yyyyMMdd") & "'"
 
                 ' Unlike the other heads, a missing pre-excise head sends an empty string and 0
                 ' rather than NULL.
                 If strPreExciseHead = "" Or dblPreExciseAmt = 0 Then
                     strSql = strSql & ",'',0"
                 Else
-                    strSql = strSql & ",'" & Replace(strPreExciseHead, "'", "''") & "'," & dblPreExciseAmt & ""
+                    strSql = strSql & ",'" & Replace(strPreExciseHead, "'", "''") & "'," & fnSqlNumber(dblPreExciseAmt) & ""
                 End If
 
                 If strTaxHead2 = "" Then
@@ -221,7 +221,7 @@ Partial Public Class clsDataLayer
                 Else
                     strSql = strSql & ",'" & Replace(strTaxHead2, "'", "''") & "',"
                 End If
-                strSql = strSql & dblTaxAmt2 & "," & dblTax1Per & "," & dblTax2Per
+                strSql = strSql & fnSqlNumber(dblTaxAmt2) & "," & fnSqlNumber(dblTax1Per) & "," & fnSqlNumber(dblTax2Per)
 
                 strSql = strSql & "," & strNull & "," & blnRevChg
 
@@ -245,21 +245,21 @@ Partial Public Class clsDataLayer
 
                 SqlHelper.ExecuteNonQuery(trInvoice, CommandType.Text, strSql)
             ElseIf pbstrCompany = "PROF" Or pbstrCompany = "JOB" Then
-                strSql = "Usp_SaveInvoice_LorlafenFA '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ",'" & Replace(strSalesHead, "'", "''") & "','" & Replace(strBillNo, "'", "''") & "'," & dblNetAmt & ","
+                strSql = "Usp_SaveInvoice_LorlafenFA '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ",'" & Replace(strSalesHead, "'", "''") & "','" & Replace(strBillNo, "'", "''") & "'," & fnSqlNumber(dblNetAmt) & ","
 
                 If strPreTaxHead = "" Or dblPreTaxAmt = 0 Then
                     strSql = strSql & "Null,"
                 Else
                     strSql = strSql & "'" & Replace(strPreTaxHead, "'", "''") & "', "
                 End If
-                strSql = strSql & dblPreTaxAmt & ","
+                strSql = strSql & fnSqlNumber(dblPreTaxAmt) & ","
 
                 If strTaxHead = "" Then
                     strSql = strSql & "Null,"
                 Else
                     strSql = strSql & "'" & Replace(strTaxHead, "'", "''") & "',"
                 End If
-                strSql = strSql & dblTaxAmt & ", "
+                strSql = strSql & fnSqlNumber(dblTaxAmt) & ", "
 
                 If strProTaxHead = "" Or dblProTaxAmt = 0 Then
                     strSql = strSql & "Null,"
@@ -270,12 +270,12 @@ Partial Public Class clsDataLayer
                 ' Documents 11 and 12 never send a billing period. Other documents send the start
                 ' and end dates only for a regular bill.
                 If intDocID = 11 Or intDocID = 12 Then
-                    strSql = strSql & "" & dblProTaxAmt & "," & dblKasarAmt & ",'" & Replace(strCostCenter, "'", "''") & "'," & dblTaxableAmt & ",NULL,NULL,"
+                    strSql = strSql & "" & fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'" & Replace(strCostCenter, "'", "''") & "'," & fnSqlNumber(dblTaxableAmt) & ",NULL,NULL,"
                 Else
                     If blnRegularBill Then
-                        strSql = strSql & "" & dblProTaxAmt & "," & dblKasarAmt & ",'" & Replace(strCostCenter, "'", "''") & "'," & dblTaxableAmt & ",'" & Format(dtpBillSDate, "yyyyMMdd") & "','" & Format(dtpBillEDate, "yyyyMMdd") & "',"
+                        strSql = strSql & "" & fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'" & Replace(strCostCenter, "'", "''") & "'," & fnSqlNumber(dblTaxableAmt) & ",'" & Format(dtpBillSDate, "yyyyMMdd") & "','" & Format(dtpBillEDate, "yyyyMMdd") & "',"
                     Else
-                        strSql = strSql & "" & dblProTaxAmt & "," & dblKasarAmt & ",'" & Replace(strCostCenter, "'", "''") & "'," & dblTaxableAmt & ",null,null,"
+                        strSql = strSql & "" & fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'" & Replace(strCostCenter, "'", "''") & "'," & fnSqlNumber(dblTaxableAmt) & ",null,null,"
                     End If
                 End If
 
@@ -284,12 +284,12 @@ Partial Public Class clsDataLayer
                 Else
                     strSql = strSql & "'" & Replace(strExciseHead, "'", "''") & "',"
                 End If
-                strSql = strSql & dblExcisePer & "," & dblExciseAmt & "," & dblCessAmt & "," & dblHECessAmt & "," & dblKKCessAmt
+                strSql = strSql & fnSqlNumber(dblExcisePer) & "," & fnSqlNumber(dblExciseAmt) & "," & fnSqlNumber(dblCessAmt) & "," & fnSqlNumber(dblHECessAmt) & "," & fnSqlNumber(dblKKCessAmt)
 
                 If strPreExciseHead = "" Or dblPreExciseAmt = 0 Then
                     strSql = strSql & ",'',0"
                 Else
-                    strSql = strSql & ",'" & Replace(strPreExciseHead, "'", "''") & "'," & dblPreExciseAmt & ""
+                    strSql = strSql & ",'" & Replace(strPreExciseHead, "'", "''") & "'," & fnSqlNumber(dblPreExciseAmt) & ""
                 End If
 
                 If strTaxHead2 = "" Then
@@ -297,11 +297,11 @@ Partial Public Class clsDataLayer
                 Else
                     strSql = strSql & ",'" & Replace(strTaxHead2, "'", "''") & "',"
                 End If
-                strSql = strSql & dblTaxAmt2 & "," & dblTax1Per & "," & dblTax2Per
+                strSql = strSql & fnSqlNumber(dblTaxAmt2) & "," & fnSqlNumber(dblTax1Per) & "," & fnSqlNumber(dblTax2Per)
 
                 strSql = strSql & ",'" & Replace(strJobNo, "'", "''") & "'"
 
-                strSql = strSql & "," & dblFeesDue & "," & dblPrevFeesDue & "," & dblFeesRecd & ",'" & Replace(strInvoiceStatus, "'", "''") & "'"
+                strSql = strSql & "," & fnSqlNumber(dblFeesDue) & "," & fnSqlNumber(dblPrevFeesDue) & "," & fnSqlNumber(dblFeesRecd) & ",'" & Replace(strInvoiceStatus, "'", "''") & "'"
 
                 strSql = strSql & "," & blnRevChg
 
@@ -323,21 +323,21 @@ Partial Public Class clsDataLayer
                 SqlHelper.ExecuteNonQuery(trInvoice, CommandType.Text, strSql)
 
             Else
-                strSql = "Usp_SaveInvoice '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ",'" & Replace(strSalesHead, "'", "''") & "','" & Replace(strBillNo, "'", "''") & "'," & dblNetAmt & ","
+                strSql = "Usp_SaveInvoice '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ",'" & Replace(strSalesHead, "'", "''") & "','" & Replace(strBillNo, "'", "''") & "'," & fnSqlNumber(dblNetAmt) & ","
 
                 If strPreTaxHead = "" Or dblPreTaxAmt = 0 Then
                     strSql = strSql & "Null,"
                 Else
                     strSql = strSql & "'" & Replace(strPreTaxHead, "'", "''") & "', "
                 End If
-                strSql = strSql & dblPreTaxAmt & ","
+                strSql = strSql & fnSqlNumber(dblPreTaxAmt) & ","
 
                 If strTaxHead = "" Then
                     strSql = strSql & "Null,"
                 Else
                     strSql = strSql & "'" & Replace(strTaxHead, "'", "''") & "',"
                 End If
-                strSql = strSql & dblTaxAmt & ", "
+                strSql = strSql & fnSqlNumber(dblTaxAmt) & ", "
 
                 If strProTaxHead = "" Or dblProTaxAmt = 0 Then
                     strSql = strSql & "Null,"
@@ -345,8 +345,8 @@ Partial Public Class clsDataLayer
                     strSql = strSql & "'" & Replace(strProTaxHead, "'", "''") & "',"
                 End If
 
-                strSql = strSql & dblProTaxAmt & "," & _
-                    dblKasarAmt & ",'" & Replace(strCostCenter, "'", "''") & "'," & dblTaxableAmt
+                strSql = strSql & fnSqlNumber(dblProTaxAmt) & "," & _
+                    fnSqlNumber(dblKasarAmt) & ",'" & Replace(strCostCenter, "'", "''") & "'," & fnSqlNumber(dblTaxableAmt)
 
                 strSql = strSql & ",'',0" 'strChallanNo
                 strSql = strSql & "," & blnRevChg
@@ -356,7 +356,7 @@ Partial Public Class clsDataLayer
                 Else
                     strSql = strSql & ",'" & Replace(strTaxHead2, "'", "''") & "',"
                 End If
-                strSql = strSql & dblTaxAmt2 & "," & dblTax1Per & "," & dblTax2Per
+                strSql = strSql & fnSqlNumber(dblTaxAmt2) & "," & fnSqlNumber(dblTax1Per) & "," & fnSqlNumber(dblTax2Per)
                 strSql = strSql & ",'" & Replace(strGSTCategory, "'", "''") & "'" & ",'" & Replace(strEligibility, "'", "''") & "'"
 
                 strSql = strSql & ",'" & Replace(strRefInvNo, "'", "''") & "'"
@@ -473,7 +473,7 @@ Partial Public Class clsDataLayer
 
                 SqlHelper.ExecuteNonQuery(trInvoice, CommandType.Text, strSql)
 
-                strSql = "Execute USP_UpdateOSforNetandServTax " & intDocID & ", '" & Replace(strTransNo, "'", "''") & "', '" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID & "," & dblRNetAmt & "," & dblRServTax & "," & dblRCess & "," & dblRKKCess
+                strSql = "Execute USP_UpdateOSforNetandServTax " & intDocID & ", '" & Replace(strTransNo, "'", "''") & "', '" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID & "," & fnSqlNumber(dblRNetAmt) & "," & fnSqlNumber(dblRServTax) & "," & fnSqlNumber(dblRCess) & "," & fnSqlNumber(dblRKKCess)
 
                 SqlHelper.ExecuteNonQuery(trInvoice, CommandType.Text, strSql)
             End If
@@ -489,8 +489,8 @@ Partial Public Class clsDataLayer
                 ' afterwards.
                 strNarration = "Paid AGST CASH PURCHASE Bill NO." & strBillNo
 
-                strSql = "Execute USP_CallSavePaymentHdr '" & Replace(strCashTransNo, "'", "''") & "', 1, '" & Format(dtTransDate, "dd-MMM-yyyy") & "', " & _
-                        dblHdrAmt & ",'', "
+                strSql = "Execute USP_CallSavePaymentHdr '" & Replace(strCashTransNo, "'", "''") & "', 1, '" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', " & _
+                        fnSqlNumber(dblHdrAmt) & ",'', "
 
                 strSql = strSql & "NULL,"
                 strSql = strSql & "NULL,"
@@ -524,7 +524,7 @@ Partial Public Class clsDataLayer
                 ' the other head.
                 strSql = "USP_SavePaymentDtlFORMAH   '" & Replace(strCashTransNo, "'", "''") & "', " & "'D'" & ", "
 
-                strSql = strSql & dblHdrAmt & ",'" & Replace(strACName, "'", "''") & "','" & Replace(strCashAc, "'", "''") & "','',"
+                strSql = strSql & fnSqlNumber(dblHdrAmt) & ",'" & Replace(strACName, "'", "''") & "','" & Replace(strCashAc, "'", "''") & "','',"
                 strSql = strSql & "'" & Replace(strCostCenter, "'", "''") & "'"
 
                 strSql = strSql & ",0,0,0,0,'','',null,null,1"
@@ -554,7 +554,7 @@ Partial Public Class clsDataLayer
 
                 ' Links the cash voucher to the invoice for the full header amount, so the invoice
                 ' is fully settled by the cash payment.
-                strSql = "Usp_AgSave  '" & Replace(strCashTransNo, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "','" & Replace(strACName, "'", "''") & "'," & dblHdrAmt & "," & intLoggedCompanyID
+                strSql = "Usp_AgSave  '" & Replace(strCashTransNo, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "','" & Replace(strACName, "'", "''") & "'," & fnSqlNumber(dblHdrAmt) & "," & intLoggedCompanyID
 
                 SqlHelper.ExecuteNonQuery(trInvoice, CommandType.Text, strSql)
 
