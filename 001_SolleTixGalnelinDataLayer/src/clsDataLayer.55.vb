@@ -23,29 +23,29 @@ Partial Public Class clsDataLayer
             mTrans = conn.BeginTransaction("Invoice Transaction")
             Dim strOrgSaveTransNo As String = strTransNo
             If pbstrCompany = "PROF" Or pbstrCompany = "JOB" Then
-                strSQLQuery = "Execute Usp_CallSaveDayBookHdr_LorlafenFA  '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & dblHdrAmt & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strBillNo, "'", "''") & "', "
+                strSQLQuery = "Execute Usp_CallSaveDayBookHdr_LorlafenFA  '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(dblHdrAmt) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strBillNo, "'", "''") & "', "
                 If dtChqDate = "" Then
                     strSQLQuery = strSQLQuery & "NULL,"
                 Else
-                    strSQLQuery = strSQLQuery & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy") & "',"
+                    strSQLQuery = strSQLQuery & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
                 If dtChqClDate = "" Then
                     strSQLQuery = strSQLQuery & "NULL,"
                 Else
-                    strSQLQuery = strSQLQuery & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy") & "',"
+                    strSQLQuery = strSQLQuery & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
-                strSQLQuery = strSQLQuery & "'" & Replace(strNarration, "'", "''") & "', '" & Replace(strPaidTo, "'", "''") & "', " & IIf(blnMemo, 1, 0) & ", '" & Replace(strAuditRemark, "'", "''") & "', '" & Replace(strACName, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", " & IIf(blnLock_Status = True, 1, 0) & ", " & IIf(blnIsSystemEntry, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "','" & Replace(strGrTransNo, "'", "''") & "'," & IIf(blnACPayeeOnly = False, 0, 1) & ",'" & Replace(strSupportDoc, "'", "''") & "'," & dblRate & " , '" & Replace(strChqNo, "'", "''") & "'"
+                strSQLQuery = strSQLQuery & "'" & Replace(strNarration, "'", "''") & "', '" & Replace(strPaidTo, "'", "''") & "', " & IIf(blnMemo, 1, 0) & ", '" & Replace(strAuditRemark, "'", "''") & "', '" & Replace(strACName, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", " & IIf(blnLock_Status = True, 1, 0) & ", " & IIf(blnIsSystemEntry, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "','" & Replace(strGrTransNo, "'", "''") & "'," & IIf(blnACPayeeOnly = False, 0, 1) & ",'" & Replace(strSupportDoc, "'", "''") & "'," & fnSqlNumber(dblRate) & " , '" & Replace(strChqNo, "'", "''") & "'"
             Else
-                strSQLQuery = "Execute Usp_CallSaveDayBookHdr '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & dblHdrAmt & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strBillNo, "'", "''") & "', "
+                strSQLQuery = "Execute Usp_CallSaveDayBookHdr '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(dblHdrAmt) & ", '" & Replace(strbankname, "'", "''") & "', '" & Replace(strPlace, "'", "''") & "', '" & Replace(strBillNo, "'", "''") & "', "
                 If dtChqDate = "" Then
                     strSQLQuery = strSQLQuery & "NULL,"
                 Else
-                    strSQLQuery = strSQLQuery & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy") & "',"
+                    strSQLQuery = strSQLQuery & "'" & CDate(dtChqDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
                 If dtChqClDate = "" Then
                     strSQLQuery = strSQLQuery & "NULL,"
                 Else
-                    strSQLQuery = strSQLQuery & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy") & "',"
+                    strSQLQuery = strSQLQuery & "'" & CDate(dtChqClDate).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
                 End If
                 strSQLQuery = strSQLQuery & "'" & Replace(strNarration, "'", "''") & "', '" & Replace(strPaidTo, "'", "''") & "', " & IIf(blnMemo, 1, 0) & ", '" & Replace(strAuditRemark, "'", "''") & "', '" & Replace(strACName, "'", "''") & "', " & intLoggedCompanyID & ", " & intGrpCompanyId & ", " & IIf(blnLock_Status = True, 1, 0) & ", " & IIf(blnIsSystemEntry, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "','" & Replace(strGrTransNo, "'", "''") & "'," & IIf(blnACPayeeOnly = False, 0, 1) & ",'" & Replace(strSupportDoc, "'", "''") & "' "
                 strSQLQuery = strSQLQuery & ",'" & Replace(strServiceParty, "'", "''") & "'"
@@ -79,9 +79,9 @@ Partial Public Class clsDataLayer
                     strSQLQuery = "Usp_SavePaymentDtl  '" & Replace(strTransNo, "'", "''") & "', '" & Replace(Microsoft.VisualBasic.Left(dr("DrCr"), 1), "'", "''") & "', "
 
                     If Not blnNarrationPresent Then
-                        strSQLQuery = strSQLQuery & dr("Amount") & ",'" & Replace(dr("ACHead"), "'", "''") & "','" & Replace(dr("Party Head"), "'", "''") & "','','" & Replace(strCostCenter, "'", "''") & "'," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                        strSQLQuery = strSQLQuery & fnSqlNumber(dr("Amount")) & ",'" & Replace(dr("ACHead"), "'", "''") & "','" & Replace(dr("Party Head"), "'", "''") & "','','" & Replace(strCostCenter, "'", "''") & "'," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                     Else
-                        strSQLQuery = strSQLQuery & dr("Amount") & ",'" & Replace(dr("ACHead"), "'", "''") & "','" & Replace(dr("Party Head"), "'", "''") & "','" & Replace(dr("Narration"), "'", "''") & "','" & Replace(strCostCenter, "'", "''") & "'," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                        strSQLQuery = strSQLQuery & fnSqlNumber(dr("Amount")) & ",'" & Replace(dr("ACHead"), "'", "''") & "','" & Replace(dr("Party Head"), "'", "''") & "','" & Replace(dr("Narration"), "'", "''") & "','" & Replace(strCostCenter, "'", "''") & "'," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                     End If
                     strSQLQuery = strSQLQuery & ", 0,0,0,0,'','', "
                     strSQLQuery = strSQLQuery & "Null"
@@ -110,47 +110,47 @@ Partial Public Class clsDataLayer
                 Else
                     strSQLQuery = strSQLQuery & "'" & Replace(strDiscountName, "'", "''") & "', "
                 End If
-                strSQLQuery = strSQLQuery & dblDiscountAmt & ","
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblDiscountAmt) & ","
                 If strPreTaxHead = "" Or dblPreTaxAmt = 0 Then
                     strSQLQuery = strSQLQuery & "Null,"
                 Else
                     strSQLQuery = strSQLQuery & "'" & Replace(strPreTaxHead, "'", "''") & "', "
                 End If
 
-                strSQLQuery = strSQLQuery & dblPreTaxAmt & ","
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblPreTaxAmt) & ","
 
                 If strTaxHead = "" Then
                     strSQLQuery = strSQLQuery & "Null,"
                 Else
                     strSQLQuery = strSQLQuery & "'" & Replace(strTaxHead, "'", "''") & "',"
                 End If
-                strSQLQuery = strSQLQuery & "'" & Replace(strAgainstFormNo, "'", "''") & "'," & dblTaxAmt & ", "
+                strSQLQuery = strSQLQuery & "'" & Replace(strAgainstFormNo, "'", "''") & "'," & fnSqlNumber(dblTaxAmt) & ", "
 
                 If strProTaxHead = "" Or dblProTaxAmt = 0 Then
                     strSQLQuery = strSQLQuery & "Null,"
                 Else
                     strSQLQuery = strSQLQuery & "'" & Replace(strProTaxHead, "'", "''") & "',"
                 End If
-                strSQLQuery = strSQLQuery & dblProTaxAmt & "," & dblKasarAmt & ",'" & Replace(strChallanNo, "'", "''") & "'," & strQuery & ",'" & Replace(strOrder, "'", "''") & "'," & strQuery & "," & dblDiscPer & ","
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'" & Replace(strChallanNo, "'", "''") & "'," & strQuery & ",'" & Replace(strOrder, "'", "''") & "'," & strQuery & "," & fnSqlNumber(dblDiscPer) & ","
                 If strExciseHead = "" Or dblExciseAmt = 0 Then
                     strSQLQuery = strSQLQuery & "Null,"
                 Else
                     strSQLQuery = strSQLQuery & "'" & Replace(strExciseHead, "'", "''") & "',"
                 End If
-                strSQLQuery = strSQLQuery & dblExcisePer & "," & dblExciseAmt & "," & intLoggedCompanyID & ",'" & Replace(strBillNo, "'", "''") & "', " & dblNetAmt & " , '" & Replace(strCostCenter, "'", "''") & "','" & Replace(strVehNo, "'", "''") & "'," & dblIssueTime & ",'" & Replace(strChapterHead, "'", "''") & "'," & dblCessAmt & "," & dblHECessAmt & "," & dblTaxableAmt
-                strSQLQuery = strSQLQuery & ",'" & Replace(strEx_GpNo, "'", "''") & "'," & dblEx_Basic & "," & dblEx_BedPerc & "," & dblEx_Bed & "," & dblEx_CessPerc & "," & dblEx_Cess & "," & dblEx_HseCessPerc & "," & dblEX_HseCess & "," & dblEx_OthDuty & ",'" & Replace(strEx_Particulars, "'", "''") & "','" & Replace(Ex_CHSHNo, "'", "''") & "','" & Replace(strPartyExcise, "'", "''") & "'," & dblPretaxPer & ",'" & Format(dtCreditedDate, "yyyyMMdd") & "'"
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblExcisePer) & "," & fnSqlNumber(dblExciseAmt) & "," & intLoggedCompanyID & ",'" & Replace(strBillNo, "'", "''") & "', " & fnSqlNumber(dblNetAmt) & " , '" & Replace(strCostCenter, "'", "''") & "','" & Replace(strVehNo, "'", "''") & "'," & fnSqlNumber(dblIssueTime) & ",'" & Replace(strChapterHead, "'", "''") & "'," & fnSqlNumber(dblCessAmt) & "," & fnSqlNumber(dblHECessAmt) & "," & fnSqlNumber(dblTaxableAmt)
+                strSQLQuery = strSQLQuery & ",'" & Replace(strEx_GpNo, "'", "''") & "'," & fnSqlNumber(dblEx_Basic) & "," & fnSqlNumber(dblEx_BedPerc) & "," & fnSqlNumber(dblEx_Bed) & "," & fnSqlNumber(dblEx_CessPerc) & "," & fnSqlNumber(dblEx_Cess) & "," & fnSqlNumber(dblEx_HseCessPerc) & "," & fnSqlNumber(dblEX_HseCess) & "," & fnSqlNumber(dblEx_OthDuty) & ",'" & Replace(strEx_Particulars, "'", "''") & "','" & Replace(Ex_CHSHNo, "'", "''") & "','" & Replace(strPartyExcise, "'", "''") & "'," & fnSqlNumber(dblPretaxPer) & ",'" & Format(dtCreditedDate, "yyyyMMdd") & "'"
 
                 If strPreExciseHead = "" Or dblPreExciseAmt = 0 Then
                     strSQLQuery = strSQLQuery & ",'',0"
                 Else
-                    strSQLQuery = strSQLQuery & ",'" & Replace(strPreExciseHead, "'", "''") & "'," & dblPreExciseAmt & ""
+                    strSQLQuery = strSQLQuery & ",'" & Replace(strPreExciseHead, "'", "''") & "'," & fnSqlNumber(dblPreExciseAmt) & ""
                 End If
                 If strTaxHead2 = "" Then
                     strSQLQuery = strSQLQuery & ",Null,"
                 Else
                     strSQLQuery = strSQLQuery & ",'" & Replace(strTaxHead2, "'", "''") & "',"
                 End If
-                strSQLQuery = strSQLQuery & dblTaxAmt2 & "," & dblTax1Per & "," & dblTax2Per
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblTaxAmt2) & "," & fnSqlNumber(dblTax1Per) & "," & fnSqlNumber(dblTax2Per)
                 strSQLQuery = strSQLQuery & ",Null," & blnBillUnderReverseCal
                 strSQLQuery = strSQLQuery & ",'" & Replace(strGSTCategory, "'", "''") & "','" & Replace(strEligibility, "'", "''") & "'"
                 strSQLQuery = strSQLQuery & ",'" & Replace(strRefInvNo, "'", "''") & "'"
@@ -166,19 +166,19 @@ Partial Public Class clsDataLayer
                 strSQLQuery = strSQLQuery & ",'" & Replace(strHSNCode, "'", "''") & "'"
                 SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
             ElseIf pbstrCompany = "PROF" Or pbstrCompany = "JOB" Then
-                strSQLQuery = "Usp_SaveInvoice_LorlafenFA '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ",'" & Replace(strSalesHead, "'", "''") & "','" & Replace(strBillNo, "'", "''") & "'," & dblNetAmt & ","
+                strSQLQuery = "Usp_SaveInvoice_LorlafenFA '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ",'" & Replace(strSalesHead, "'", "''") & "','" & Replace(strBillNo, "'", "''") & "'," & fnSqlNumber(dblNetAmt) & ","
                 If strPreTaxHead = "" Or dblPreTaxAmt = 0 Then
                     strSQLQuery = strSQLQuery & "Null,"
                 Else
                     strSQLQuery = strSQLQuery & "'" & Replace(strPreTaxHead, "'", "''") & "', "
                 End If
-                strSQLQuery = strSQLQuery & dblPreTaxAmt & ","
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblPreTaxAmt) & ","
                 If strTaxHead = "" Then
                     strSQLQuery = strSQLQuery & "Null,"
                 Else
                     strSQLQuery = strSQLQuery & "'" & Replace(strTaxHead, "'", "''") & "',"
                 End If
-                strSQLQuery = strSQLQuery & dblTaxAmt & ", "
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblTaxAmt) & ", "
 
                 If strProTaxHead = "" Or dblProTaxAmt = 0 Then
                     strSQLQuery = strSQLQuery & "Null,"
@@ -186,12 +186,12 @@ Partial Public Class clsDataLayer
                     strSQLQuery = strSQLQuery & "'" & Replace(strProTaxHead, "'", "''") & "',"
                 End If
                 If intDocID = 11 Or intDocID = 12 Then
-                    strSQLQuery = strSQLQuery & dblProTaxAmt & "," & dblKasarAmt & ",'" & Replace(strCostCenter, "'", "''") & "'," & dblTaxableAmt & ",NULL,NULL,"
+                    strSQLQuery = strSQLQuery & fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'" & Replace(strCostCenter, "'", "''") & "'," & fnSqlNumber(dblTaxableAmt) & ",NULL,NULL,"
                 Else
                     If blnRegularBill = True Then
-                        strSQLQuery = strSQLQuery & dblProTaxAmt & "," & dblKasarAmt & ",'" & Replace(strCostCenter, "'", "''") & "'," & dblTaxableAmt & ",'" & Format(dtpBillSDate, "yyyyMMdd") & "','" & Format(dtpBillEDate, "yyyyMMdd") & "',"
+                        strSQLQuery = strSQLQuery & fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'" & Replace(strCostCenter, "'", "''") & "'," & fnSqlNumber(dblTaxableAmt) & ",'" & Format(dtpBillSDate, "yyyyMMdd") & "','" & Format(dtpBillEDate, "yyyyMMdd") & "',"
                     Else
-                        strSQLQuery = strSQLQuery & dblProTaxAmt & "," & dblKasarAmt & ",'" & Replace(strCostCenter, "'", "''") & "'," & dblTaxableAmt & ",null,null,"
+                        strSQLQuery = strSQLQuery & fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'" & Replace(strCostCenter, "'", "''") & "'," & fnSqlNumber(dblTaxableAmt) & ",null,null,"
                     End If
                 End If
                 If strExciseHead = "" Or dblExciseAmt = 0 Then
@@ -199,20 +199,20 @@ Partial Public Class clsDataLayer
                 Else
                     strSQLQuery = strSQLQuery & "'" & Replace(strExciseHead, "'", "''") & "',"
                 End If
-                strSQLQuery = strSQLQuery & dblExcisePer & "," & dblExciseAmt & "," & dblCessAmt & "," & dblHECessAmt & "," & dblKKCessAmt
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblExcisePer) & "," & fnSqlNumber(dblExciseAmt) & "," & fnSqlNumber(dblCessAmt) & "," & fnSqlNumber(dblHECessAmt) & "," & fnSqlNumber(dblKKCessAmt)
                 If strPreExciseHead = "" Or dblPreExciseAmt = 0 Then
                     strSQLQuery = strSQLQuery & ",'',0"
                 Else
-                    strSQLQuery = strSQLQuery & ",'" & Replace(strPreExciseHead, "'", "''") & "'," & dblPreExciseAmt & ""
+                    strSQLQuery = strSQLQuery & ",'" & Replace(strPreExciseHead, "'", "''") & "'," & fnSqlNumber(dblPreExciseAmt) & ""
                 End If
                 If strTaxHead2 = "" Then
                     strSQLQuery = strSQLQuery & ",Null,"
                 Else
                     strSQLQuery = strSQLQuery & ",'" & Replace(strTaxHead2, "'", "''") & "',"
                 End If
-                strSQLQuery = strSQLQuery & dblTaxAmt2 & "," & dblTax1Per & "," & dblTax2Per
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblTaxAmt2) & "," & fnSqlNumber(dblTax1Per) & "," & fnSqlNumber(dblTax2Per)
                 strSQLQuery = strSQLQuery & ",'" & Replace(strJobNo, "'", "''") & "'"
-                strSQLQuery = strSQLQuery & "," & dblFeesDue & "," & dblPrevFeesDue & "," & dblFeesRecd & ",'" & Replace(strInvoiceStatus, "'", "''") & "'"
+                strSQLQuery = strSQLQuery & "," & fnSqlNumber(dblFeesDue) & "," & fnSqlNumber(dblPrevFeesDue) & "," & fnSqlNumber(dblFeesRecd) & ",'" & Replace(strInvoiceStatus, "'", "''") & "'"
 
                 strSQLQuery = strSQLQuery & "," & blnBillUnderReverseCal
                 strSQLQuery = strSQLQuery & ",'" & Replace(strGSTCategory, "'", "''") & "','" & Replace(strEligibility, "'", "''") & "'"
@@ -228,26 +228,26 @@ Partial Public Class clsDataLayer
                 strSQLQuery = strSQLQuery & ",'" & Replace(strHSNCode, "'", "''") & "'"
                 SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
             Else
-                strSQLQuery = "Usp_SaveInvoice '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ",'" & Replace(strSalesHead, "'", "''") & "','" & Replace(strBillNo, "'", "''") & "'," & dblNetAmt & ","
+                strSQLQuery = "Usp_SaveInvoice '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ",'" & Replace(strSalesHead, "'", "''") & "','" & Replace(strBillNo, "'", "''") & "'," & fnSqlNumber(dblNetAmt) & ","
                 If strPreTaxHead = "" Or dblPreTaxAmt = 0 Then
                     strSQLQuery = strSQLQuery & "Null,"
                 Else
                     strSQLQuery = strSQLQuery & "'" & Replace(strPreTaxHead, "'", "''") & "', "
                 End If
-                strSQLQuery = strSQLQuery & dblPreTaxAmt & ","
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblPreTaxAmt) & ","
                 If strTaxHead = "" Then
                     strSQLQuery = strSQLQuery & "Null,"
                 Else
                     strSQLQuery = strSQLQuery & "'" & Replace(strTaxHead, "'", "''") & "',"
                 End If
-                strSQLQuery = strSQLQuery & dblTaxAmt & ", "
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblTaxAmt) & ", "
 
                 If strProTaxHead = "" Or dblProTaxAmt = 0 Then
                     strSQLQuery = strSQLQuery & "Null,"
                 Else
                     strSQLQuery = strSQLQuery & "'" & Replace(strProTaxHead, "'", "''") & "',"
                 End If
-                strSQLQuery = strSQLQuery & dblProTaxAmt & "," & dblKasarAmt & ",'" & Replace(strCostCenter, "'", "''") & "'," & dblTaxableAmt
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'" & Replace(strCostCenter, "'", "''") & "'," & fnSqlNumber(dblTaxableAmt)
                 strSQLQuery = strSQLQuery & ",'',0"
                 strSQLQuery = strSQLQuery & "," & blnBillUnderReverseCal
                 If strTaxHead2 = "" Then
@@ -255,7 +255,7 @@ Partial Public Class clsDataLayer
                 Else
                     strSQLQuery = strSQLQuery & ",'" & Replace(strTaxHead2, "'", "''") & "',"
                 End If
-                strSQLQuery = strSQLQuery & dblTaxAmt2 & "," & dblTax1Per & "," & dblTax2Per
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblTaxAmt2) & "," & fnSqlNumber(dblTax1Per) & "," & fnSqlNumber(dblTax2Per)
                 strSQLQuery = strSQLQuery & ",'" & Replace(strGSTCategory, "'", "''") & "','" & Replace(strEligibility, "'", "''") & "'"
                 strSQLQuery = strSQLQuery & ",'" & Replace(strRefInvNo, "'", "''") & "'"
                 If dtRefInvDate = "#12:00:00 AM#" Then
@@ -300,20 +300,20 @@ Partial Public Class clsDataLayer
                                 Else
                                     strSQLQuery = strSQLQuery & Format(dr("ChallanDt"), "yyyyMMdd") & ","
                                 End If
-                                strSQLQuery = strSQLQuery & "'" & Replace(dr("Item"), "'", "''") & "', " & IIf(IsDBNull(dr("Units")), 0, dr("Units")) & ", " & dr("Basic") & "," & intLoggedCompanyID & "," & dr("Basicfromdb") & "," & IIf(dr("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','" & strType & "','" & Replace(strUserID, "'", "''") & "','" & Replace(strPacking, "'", "''") & "'"
+                                strSQLQuery = strSQLQuery & "'" & Replace(dr("Item"), "'", "''") & "', " & fnSqlNumber(IIf(IsDBNull(dr("Units")), 0, dr("Units"))) & ", " & fnSqlNumber(dr("Basic")) & "," & intLoggedCompanyID & "," & fnSqlNumber(dr("Basicfromdb")) & "," & IIf(dr("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','" & strType & "','" & Replace(strUserID, "'", "''") & "','" & Replace(strPacking, "'", "''") & "'"
                                 strSQLQuery = strSQLQuery & ",'" & Replace(dr("HSNCode"), "'", "''") & "'"
-                                strSQLQuery = strSQLQuery & "," & dr("GSTPer1") & "," & dr("GSTPer2")
-                                strSQLQuery = strSQLQuery & "," & dr("TaxAmt1") & "," & dr("TaxAmt2")
+                                strSQLQuery = strSQLQuery & "," & fnSqlNumber(dr("GSTPer1")) & "," & fnSqlNumber(dr("GSTPer2"))
+                                strSQLQuery = strSQLQuery & "," & fnSqlNumber(dr("TaxAmt1")) & "," & fnSqlNumber(dr("TaxAmt2"))
                                 SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
                             Else
                                 If strCompany = "P" Then
                                     strSQLQuery = "Execute Usp_SaveDayBook_ItemDtl '" & Replace(strTransNo, "'", "''") & "', " & dr("SrNo") & ", '', "
                                     strSQLQuery = strSQLQuery & "Null,"
-                                    strSQLQuery = strSQLQuery & "'" & Replace(dr("Name"), "'", "''") & "', " & IIf(IsDBNull(dr("Doc Qty")), 0, dr("Doc Qty")) & ", " & dr("Basic") & "," & intLoggedCompanyID & "," & dr("Basicfromdb") & "," & IIf(dr("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','" & strType & "','" & Replace(strUserID, "'", "''") & "','" & Replace(strPacking, "'", "''") & "'"
+                                    strSQLQuery = strSQLQuery & "'" & Replace(dr("Name"), "'", "''") & "', " & fnSqlNumber(IIf(IsDBNull(dr("Doc Qty")), 0, dr("Doc Qty"))) & ", " & fnSqlNumber(dr("Basic")) & "," & intLoggedCompanyID & "," & fnSqlNumber(dr("Basicfromdb")) & "," & IIf(dr("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','" & strType & "','" & Replace(strUserID, "'", "''") & "','" & Replace(strPacking, "'", "''") & "'"
                                     SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
                                 ElseIf strCompany = "J" Then
                                     strSQLQuery = "Execute Usp_SaveDayBook_ItemDtlForNIM '" & Replace(strTransNo, "'", "''") & "', " & dr("SrNo") & ", '', null,"
-                                    strSQLQuery = strSQLQuery & "'" & Replace(dr("Item"), "'", "''") & "', " & IIf(IsDBNull(dr("Units")), 0, dr("Units")) & ", " & dr("Basic") & "," & intLoggedCompanyID & ",0,0,'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "','" & Replace(dr("Brand"), "'", "''") & "','" & Replace(dr("Product"), "'", "''") & "','" & Replace(dr("Size"), "'", "''") & "'," & dr("DiscPer") & "," & dr("DiscAmt") & ""
+                                    strSQLQuery = strSQLQuery & "'" & Replace(dr("Item"), "'", "''") & "', " & fnSqlNumber(IIf(IsDBNull(dr("Units")), 0, dr("Units"))) & ", " & fnSqlNumber(dr("Basic")) & "," & intLoggedCompanyID & ",0,0,'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "','" & Replace(dr("Brand"), "'", "''") & "','" & Replace(dr("Product"), "'", "''") & "','" & Replace(dr("Size"), "'", "''") & "'," & fnSqlNumber(dr("DiscPer")) & "," & fnSqlNumber(dr("DiscAmt")) & ""
 
                                     SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
                                 End If
@@ -328,7 +328,7 @@ Partial Public Class clsDataLayer
                         If DtWorkStages.Rows.Count > 0 Then
                             For Each dr As DataRow In DtWorkStages.Rows()
                                 strSQLQuery = "Execute Usp_SaveDayBookWorkStages '" & Replace(strTransNo, "'", "''") & "','" & Replace(strJobNo, "'", "''") & "'," & intLoggedCompanyID
-                                strSQLQuery = strSQLQuery & "," & dr("Sr No") & "," & dr("Per") & ",'" & Replace(dr("Stage of Work"), "'", "''") & "'," & dr("Per Of") & ""
+                                strSQLQuery = strSQLQuery & "," & dr("Sr No") & "," & fnSqlNumber(dr("Per")) & ",'" & Replace(dr("Stage of Work"), "'", "''") & "'," & fnSqlNumber(dr("Per Of")) & ""
                                 SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
                             Next
                         End If
@@ -341,7 +341,7 @@ Partial Public Class clsDataLayer
                     If DtWorkdone.Rows.Count > 0 Then
                         For Each dr As DataRow In DtWorkdone.Rows()
                             strSQLQuery = "Execute Usp_SaveDayBookFeesDue '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ",'" & Replace(strJobNo, "'", "''") & "',"
-                            strSQLQuery = strSQLQuery & dr("Sr No") & "," & dr("Per") & ",'" & Replace(dr("Stage of Work"), "'", "''") & "'," & dr("Per Of") & "," & dr("Amount") & ""
+                            strSQLQuery = strSQLQuery & dr("Sr No") & "," & fnSqlNumber(dr("Per")) & ",'" & Replace(dr("Stage of Work"), "'", "''") & "'," & fnSqlNumber(dr("Per Of")) & "," & fnSqlNumber(dr("Amount")) & ""
                             SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
                         Next
                     End If
@@ -353,7 +353,7 @@ Partial Public Class clsDataLayer
                     If DtFeesDue.Rows.Count > 0 Then
                         For Each dr As DataRow In DtFeesDue.Rows()
                             strSQLQuery = "Execute Usp_SaveDaybook_PrevFeesDue '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID
-                            strSQLQuery = strSQLQuery & ",'" & Replace(strJobNo, "'", "''") & "','" & Replace(dr("Invoice No"), "'", "''") & "'," & Format(dr("Invoice Date"), "yyyyMMdd") & "," & dr("Amount") & ""
+                            strSQLQuery = strSQLQuery & ",'" & Replace(strJobNo, "'", "''") & "','" & Replace(dr("Invoice No"), "'", "''") & "'," & Format(dr("Invoice Date"), "yyyyMMdd") & "," & fnSqlNumber(dr("Amount")) & ""
                             strSQLQuery = strSQLQuery & ",'" & Replace(dr("Remark"), "'", "''") & "'"
                             SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
                         Next
@@ -376,7 +376,7 @@ Partial Public Class clsDataLayer
                 strSQLQuery = "Execute usp_insertOS " & intDocID & ", '" & Replace(strTransNo, "'", "''") & "', '" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID
                 SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
 
-                strSQLQuery = "Execute USP_UpdateOSforNetandServTax " & intDocID & ", '" & Replace(strTransNo, "'", "''") & "', '" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID & "," & dblRNetAmt & "," & dblRServTax & "," & dblRCess & "," & dblRKKCess
+                strSQLQuery = "Execute USP_UpdateOSforNetandServTax " & intDocID & ", '" & Replace(strTransNo, "'", "''") & "', '" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID & "," & fnSqlNumber(dblRNetAmt) & "," & fnSqlNumber(dblRServTax) & "," & fnSqlNumber(dblRCess) & "," & fnSqlNumber(dblRKKCess)
                 SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
             End If
 
@@ -385,7 +385,7 @@ Partial Public Class clsDataLayer
 
             If blnCashRecd = True Then
                 strNarration = "Paid AGST CASH PURCHASE Bill NO." & strBillNo
-                strSQLQuery = "Execute USP_CallSavePaymentHdr '" & Replace(strCashTransNo, "'", "''") & "', 1, '" & Format(dtTransDate, "dd-MMM-yyyy") & "', " & dblHdrAmt & ",'', "
+                strSQLQuery = "Execute USP_CallSavePaymentHdr '" & Replace(strCashTransNo, "'", "''") & "', 1, '" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', " & fnSqlNumber(dblHdrAmt) & ",'', "
                 strSQLQuery = strSQLQuery & "NULL,"
                 strSQLQuery = strSQLQuery & "NULL,"
                 strSQLQuery = strSQLQuery & "'" & Replace(strNarration, "'", "''") & "', '', 0, '', 0, '" & Replace(strUserID, "'", "''") & "', " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", '" & Replace(strCashAc, "'", "''") & "'"
@@ -408,7 +408,7 @@ Partial Public Class clsDataLayer
                 strSQLQuery = "USP_DeletePaymentEntryDtl  '" & Replace(strCashTransNo, "'", "''") & "'," & intLoggedCompanyID
                 SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
                 strSQLQuery = "USP_SavePaymentDtlFORMAH   '" & Replace(strCashTransNo, "'", "''") & "', 'D', "
-                strSQLQuery = strSQLQuery & dblHdrAmt & ",'" & Replace(strACName, "'", "''") & "','" & Replace(strCashAc, "'", "''") & "','',"
+                strSQLQuery = strSQLQuery & fnSqlNumber(dblHdrAmt) & ",'" & Replace(strACName, "'", "''") & "','" & Replace(strCashAc, "'", "''") & "','',"
                 strSQLQuery = strSQLQuery & "'" & Replace(strCostCenter, "'", "''") & "'"
                 strSQLQuery = strSQLQuery & ",0,0,0,0,'','',null,null,1"
                 strSQLQuery = strSQLQuery & ",0,0,0,'',"
@@ -427,7 +427,7 @@ Partial Public Class clsDataLayer
                 strSQLQuery = "USP_AgDeleteDtlForMAH '" & Replace(strCashTransNo, "'", "''") & "','" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID
                 SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
 
-                strSQLQuery = "Usp_AgSave  '" & Replace(strCashTransNo, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "','" & Replace(strACName, "'", "''") & "'," & dblHdrAmt & "," & intLoggedCompanyID
+                strSQLQuery = "Usp_AgSave  '" & Replace(strCashTransNo, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "','" & Replace(strACName, "'", "''") & "'," & fnSqlNumber(dblHdrAmt) & "," & intLoggedCompanyID
                 SqlHelper.ExecuteNonQuery(mTrans, CommandType.Text, strSQLQuery)
 
                 strSQLQuery = "Usp_AgUpdatebalanceofSingleAC '" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID
