@@ -85,12 +85,12 @@ Partial Public Class clsDataLayer
             If strReportType = "Summary" Then
                 If strFormType = "SALES REGISTER GST" Or strFormType = "CREDIT NOTE REGISTER GST" Or strFormType = "DEBIT NOTE REGISTER GST" Then
                     strSql = "Execute USP_GETREPORTSOURCEFORSALPUREXPSummary " & _
-                                   intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                   "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                   intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                   "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 Else
                     strSql = "Execute USP_GETREPORTSOURCEFORSALESSummary " & _
-                                  intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                  "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                  intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                  "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 End If
 
 
@@ -99,12 +99,12 @@ Partial Public Class clsDataLayer
             ElseIf strReportType = "Tax Summary" Then
                 If strFormType = "SALES REGISTER GST" Or strFormType = "CREDIT NOTE REGISTER GST" Or strFormType = "DEBIT NOTE REGISTER GST" Then
                     strSql = "Execute USP_GETREPORTSOURCEFORSALPUREXP_TaxSummary " & _
-                                   intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                   "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                   intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                   "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 Else
                     strSql = "Execute USP_GETREPORTSOURCEFORSALESTaxSummary " & _
-                                   intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                   "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                   intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                   "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 End If
 
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
@@ -112,8 +112,8 @@ Partial Public Class clsDataLayer
             ElseIf strReportType = "HSN Summary" Then
                 If strFormType = "SALES REGISTER GST" Or strFormType = "CREDIT NOTE REGISTER GST" Or strFormType = "DEBIT NOTE REGISTER GST" Then
                     strSql = "Execute USP_GETREPORTSOURCEFORSALPUREXP_HSNSummary " & _
-                                   intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                   "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                   intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                   "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                 End If
 
@@ -123,15 +123,15 @@ Partial Public Class clsDataLayer
 
 
                 strSql = "Execute USP_GETREPORTSOURCEFORSALESAcsummary " & _
-                                  intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                  "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                  intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                  "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
 
             ElseIf strReportType = "Detail" Then
                 strSql = "Execute USP_GETREPORTSOURCEFORSALESDetail '" & _
-                                 Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                 "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                 dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                 "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 strSql = strSql & "," & intDocID & ""
 
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
@@ -168,23 +168,23 @@ Partial Public Class clsDataLayer
 
             If strReportType = "Summary" Then
                 strSql = "Execute USP_GETREPORTSOURCEFORSALESSummary_ex " & _
-                                 intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                 "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                 intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                 "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             ElseIf strReportType = "Tax Summary" Then
                 strSql = "Execute USP_GETREPORTSOURCEFORSALESTaxSummary " & _
-                                 intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                 "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                 intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                 "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             ElseIf strReportType = "A/c Summary" Then
                 strSql = "Execute USP_GETREPORTSOURCEFORSALESAcsummary " & _
-                                 intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                 "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                 intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                 "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             ElseIf strReportType = "Detail" Then
                 strSql = "Execute USP_GETREPORTSOURCEFORSALESDetail '" & _
-                               Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                               "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                               dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                               "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 strSql = strSql & "," & intDocID & ""
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             ElseIf strReportType = "Item Summary" Then
@@ -195,8 +195,8 @@ Partial Public Class clsDataLayer
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             Else
                 strSql = "Execute USP_GETREPORTSOURCEFORSALESExciseSummary  " & _
-                                 intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                 "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                 intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                 "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             End If
 
@@ -225,31 +225,31 @@ Partial Public Class clsDataLayer
             If strReportType = "Summary" Then
                 If strFormType = "SALES REGISTER GST" Or strFormType = "CREDIT NOTE REGISTER GST" Or strFormType = "DEBIT NOTE REGISTER GST" Then
                     strSql = "Execute USP_GETREPORTSOURCEFORBillRegGST_Summary " & _
-                                     intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                     "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                     intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                     "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 Else
                     strSql = "Execute USP_GETREPORTSOURCEFORSALESSummary_ServiceTax " & _
-                                 intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                 "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                 intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                 "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 End If
 
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
 
             ElseIf strReportType = "A/c Summary" Then
                 strSql = "Execute USP_GETREPORTSOURCEFORSALESAcsummary " & _
-                                  intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                  "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                  intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                  "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             Else
                 If strFormType = "SALES REGISTER GST" Or strFormType = "CREDIT NOTE REGISTER GST" Or strFormType = "DEBIT NOTE REGISTER GST" Then
                     strSql = "Execute USP_GETREPORTSOURCEFORBillRegGST_TaxSummary " & _
-                                      intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                      "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                      intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                      "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 Else
                     strSql = "Execute USP_GETREPORTSOURCEFORSALESServiceTaxSummary  " & _
-                                     intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                     "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                     intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                     "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 End If
 
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
@@ -281,12 +281,12 @@ Partial Public Class clsDataLayer
             If strReportType = "Summary" Then
                 If strFormType = "PURCHASE REGISTER GST" Then
                     strSql = "Execute USP_GETREPORTSOURCEFORSALPUREXPSummary " & _
-                                     intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                     "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                     intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                     "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 Else
                     strSql = "Execute USP_GetReportSourceForPurchaseSummary  " & _
-                                   intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                   "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                   intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                   "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 End If
 
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
@@ -295,12 +295,12 @@ Partial Public Class clsDataLayer
 
                 If strFormType = "PURCHASE REGISTER GST" Then
                     strSql = "Execute USP_GETREPORTSOURCEFORSALPUREXP_TaxSummary " & _
-                                   intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                   "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                   intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                   "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 Else
                     strSql = "Execute USP_GETREPORTSOURCEFORpURCHASETaxSummary  " & _
-                                   intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                   "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                   intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                   "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 End If
 
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
@@ -308,14 +308,14 @@ Partial Public Class clsDataLayer
 
 
                 strSql = "Execute USP_GetReportSourceForSalesAcSummary   " & _
-                                  intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                  "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                  intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                  "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             ElseIf strReportType = "Detail" Then
                 strSql = "Execute USP_GETREPORTSOURCEFORPurchaseDetail '" & _
-                             Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                             "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                             dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                             "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                 strSql = strSql & "," & intDocID & ""
 
@@ -330,8 +330,8 @@ Partial Public Class clsDataLayer
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             ElseIf strReportType = "HSN Summary" Then
                 strSql = "Execute USP_GETREPORTSOURCEFORSALPUREXP_HSNSummary " & _
-                                   intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "'," & _
-                                   "'" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                                   intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & _
+                                   "'" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                 dsResults = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             Else
