@@ -20,17 +20,17 @@ Partial Public Class clsDataLayer
             strSql = ""
             If strReportType = "Summary" Then
                 ' Doubling single quotes keeps the criteria inside one T-SQL string literal, so
-                ' Men's becomes Men''s. The dd-MMM-yyyy format uses the current culture's month
+                ' Men's becomes Men''s. The dd-MMM-yyyy format uses the invariant culture's month
                 ' abbreviation.
-                strSql = "Execute USP_GetReportSourceForPurchaseSummary_Ex  " & intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                strSql = "Execute USP_GetReportSourceForPurchaseSummary_Ex  " & intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
             ElseIf strReportType = "Tax Summary" Then
-                strSql = "Execute USP_GETREPORTSOURCEFORpURCHASETaxSummary  " & intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                strSql = "Execute USP_GETREPORTSOURCEFORpURCHASETaxSummary  " & intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
             ElseIf strReportType = "A/c Summary" Then
-                strSql = "Execute USP_GetReportSourceForSalesAcSummary   " & intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                strSql = "Execute USP_GetReportSourceForSalesAcSummary   " & intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
             ElseIf strReportType = "Detail" Then
                 ' Detail and Item Summary take the dates first and intDocID last. The other
                 ' procedures take intDocID first, so keep each argument order with its procedure.
-                strSql = "Execute USP_GETREPORTSOURCEFORPurchaseDetail '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                strSql = "Execute USP_GETREPORTSOURCEFORPurchaseDetail '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
                 strSql = strSql & "," & intDocID & ""
             ElseIf strReportType = "Item Summary" Then
                 ' This call has no Execute keyword. SQL Server accepts a bare procedure name only
@@ -41,7 +41,7 @@ Partial Public Class clsDataLayer
             ElseIf strReportType = "Excise Detail" Then
                 strSql = "Execute USP_GETREPORTSOURCEFORPurchaseExciseDtl '" & Format(dtpSdate, "yyyyMMdd") & "','" & Format(dtpEDate, "yyyyMMdd") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
             Else
-                strSql = "Execute USP_GETREPORTSOURCEFORPurchaseExciseSummary    " & intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                strSql = "Execute USP_GETREPORTSOURCEFORPurchaseExciseSummary    " & intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
             End If
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
@@ -71,11 +71,11 @@ Partial Public Class clsDataLayer
             End If
             strSql = ""
             If strReportType = "Summary" Then
-                strSql = "Execute USP_GetReportSourceForExpenseSummary       " & intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                strSql = "Execute USP_GetReportSourceForExpenseSummary       " & intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
             ElseIf strReportType = "Tax Summary" Then
-                strSql = "Execute USP_GETREPORTSOURCEFOREXPENSETaxSummary    " & intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                strSql = "Execute USP_GETREPORTSOURCEFOREXPENSETaxSummary    " & intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
             ElseIf strReportType = "A/c Summary" Then
-                strSql = "Execute USP_GetReportSourceForSalesAcSummary   " & intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
+                strSql = "Execute USP_GetReportSourceForSalesAcSummary   " & intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intLoggedCompanyID & ",'" & Replace(strCriteria, "'", "''") & "'"
             End If
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
@@ -591,7 +591,7 @@ Partial Public Class clsDataLayer
 
             ' The company comes first here and the dates use dd-MMM-yyyy, unlike the yyyyMMdd
             ' daily-requirement call.
-            strSql = "Usp_GetSaleExpPurGrid " & intLoggedCompanyID & "," & intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+            strSql = "Usp_GetSaleExpPurGrid " & intLoggedCompanyID & "," & intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
             ds = Nothing
