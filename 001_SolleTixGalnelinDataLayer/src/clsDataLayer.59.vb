@@ -64,7 +64,7 @@ Partial Public Class clsDataLayer
             strGrpCode = strTransNo
 
             strDqry = "Execute Usp_SaveDayBookHdrforSales '" & Replace(strTransNo, "'", "''") & "', " &
-                           intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & dblHdrAmt & ", '" & Replace(strBillNo, "'", "''") & "', '" & dtBillDate & "', " & IIf(blnMemo, 1, 0) & ", '" & Replace(strNarration, "'", "''") & "', " & IIf(blnLock_Status = True, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "', " & intLoggedCompanyID & ", '" & Replace(strACName, "'", "''") & "', '" & Replace(strSalesHead, "'", "''") & "'"
+                           intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(dblHdrAmt) & ", '" & Replace(strBillNo, "'", "''") & "', '" & dtBillDate & "', " & IIf(blnMemo, 1, 0) & ", '" & Replace(strNarration, "'", "''") & "', " & IIf(blnLock_Status = True, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "', " & intLoggedCompanyID & ", '" & Replace(strACName, "'", "''") & "', '" & Replace(strSalesHead, "'", "''") & "'"
 
             If strCostCenter = "" Then
                 strDqry = strDqry & ",Null"
@@ -93,7 +93,7 @@ Partial Public Class clsDataLayer
 
             For i = 0 To dtTaxDltDt.Rows.Count - 1
                 dr = dtTaxDltDt.Rows(i)
-                strDqry = "Execute USP_SaveDaybook '" & Replace(strTransNo, "'", "''") & "', '" & Replace(dr("ACHead"), "'", "''") & "', '" & Replace(dr("DrCr"), "'", "''") & "', " & dr("Amount") & ", '" & Replace(dr("Party Head"), "'", "''") & "', '" & Replace(strNarration, "'", "''") & "'"
+                strDqry = "Execute USP_SaveDaybook '" & Replace(strTransNo, "'", "''") & "', '" & Replace(dr("ACHead"), "'", "''") & "', '" & Replace(dr("DrCr"), "'", "''") & "', " & fnSqlNumber(dr("Amount")) & ", '" & Replace(dr("Party Head"), "'", "''") & "', '" & Replace(strNarration, "'", "''") & "'"
 
                 If strCostCenter = "" Then
                     strDqry = strDqry & ",Null"
@@ -124,7 +124,7 @@ Partial Public Class clsDataLayer
                 strDqry += "'" & Replace(strDiscountName, "'", "''") & "', "
             End If
 
-            strDqry += dblDiscountAmt & ","
+            strDqry += fnSqlNumber(dblDiscountAmt) & ","
 
             If strPreTaxHead = "" Or dblPreTaxAmt = 0 Then
                 strDqry += "Null,"
@@ -132,7 +132,7 @@ Partial Public Class clsDataLayer
                 strDqry += "'" & Replace(strPreTaxHead, "'", "''") & "', "
             End If
 
-            strDqry += dblPreTaxAmt & ","
+            strDqry += fnSqlNumber(dblPreTaxAmt) & ","
 
             If strTaxHead = "" Then
                 strDqry += "Null,"
@@ -140,14 +140,14 @@ Partial Public Class clsDataLayer
                 strDqry += "'" & Replace(strTaxHead, "'", "''") & "',"
             End If
 
-            strDqry += "'" & Replace(strAgainstFormNo, "'", "''") & "'," & dblTaxAmt & ", "
+            strDqry += "'" & Replace(strAgainstFormNo, "'", "''") & "'," & fnSqlNumber(dblTaxAmt) & ", "
 
             If strProTaxHead = "" Or dblProTaxAmt = 0 Then
                 strDqry += "Null,"
             Else
                 strDqry += "'" & Replace(strProTaxHead, "'", "''") & "',"
             End If
-            strDqry += dblProTaxAmt & "," & dblKasarAmt & ",'',0" & ",'" & Replace(strOrderNo, "'", "''") & "'," & dtOrderDate.ToString("yyyyMMdd") & "," & dblDiscPer & ","
+            strDqry += fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'',0" & ",'" & Replace(strOrderNo, "'", "''") & "'," & dtOrderDate.ToString("yyyyMMdd") & "," & fnSqlNumber(dblDiscPer) & ","
 
             If strExciseHead = "" Or dblExciseAmt = 0 Then
                 strDqry += "Null,"
@@ -155,7 +155,7 @@ Partial Public Class clsDataLayer
                 strDqry += "'" & Replace(strExciseHead, "'", "''") & "',"
             End If
 
-            strDqry += dblExcisePer & "," & dblExciseAmt & "," & intLoggedCompanyID & ",'" & Replace(strBillNo, "'", "''") & "', " & dblNetAmt & " , '" & Replace(strCostCenter, "'", "''") & "'," & dblTaxableAmt
+            strDqry += fnSqlNumber(dblExcisePer) & "," & fnSqlNumber(dblExciseAmt) & "," & intLoggedCompanyID & ",'" & Replace(strBillNo, "'", "''") & "', " & fnSqlNumber(dblNetAmt) & " , '" & Replace(strCostCenter, "'", "''") & "'," & fnSqlNumber(dblTaxableAmt)
 
 
             SqlHelper.ExecuteNonQuery(SqlTrans, CommandType.Text, strDqry)
@@ -177,16 +177,16 @@ Partial Public Class clsDataLayer
                             Else
                                 strDqry += Format(dr("ChallanDt"), "yyyyMMdd") & ","
                             End If
-                            strDqry += "'" & Replace(dr("Item"), "'", "''") & "', " & IIf(IsDBNull(dr("Units")), 0, dr("Units")) & ", " & dr("Basic") & "," & intLoggedCompanyID & "," & dr("Basicfromdb") & "," & IIf(dr("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "',''"
+                            strDqry += "'" & Replace(dr("Item"), "'", "''") & "', " & fnSqlNumber(IIf(IsDBNull(dr("Units")), 0, dr("Units"))) & ", " & fnSqlNumber(dr("Basic")) & "," & intLoggedCompanyID & "," & fnSqlNumber(dr("Basicfromdb")) & "," & IIf(dr("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "',''"
                             SqlHelper.ExecuteNonQuery(SqlTrans, CommandType.Text, strDqry)
                         ElseIf strCompany = "P" Then
                             strDqry = "Execute Usp_SaveDayBook_ItemDtl '" & Replace(strTransNo, "'", "''") & "', " & dr("SrNo") & ", '', "
                             strDqry += "Null,"
-                            strDqry += "'" & Replace(dr("Name"), "'", "''") & "', " & IIf(IsDBNull(dr("Doc Qty")), 0, dr("Doc Qty")) & ", " & dr("Basic") & "," & intLoggedCompanyID & "," & dr("Basicfromdb") & "," & IIf(dr("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "',''"
+                            strDqry += "'" & Replace(dr("Name"), "'", "''") & "', " & fnSqlNumber(IIf(IsDBNull(dr("Doc Qty")), 0, dr("Doc Qty"))) & ", " & fnSqlNumber(dr("Basic")) & "," & intLoggedCompanyID & "," & fnSqlNumber(dr("Basicfromdb")) & "," & IIf(dr("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "',''"
                             SqlHelper.ExecuteNonQuery(SqlTrans, CommandType.Text, strDqry)
                         ElseIf strCompany = "J" Then
                             strDqry = "Execute Usp_SaveDayBook_ItemDtlForNIM '" & Replace(strTransNo, "'", "''") & "', " & dr("SrNo") & ", '', null,"
-                            strDqry += "'" & Replace(dr("Item"), "'", "''") & "', " & IIf(IsDBNull(dr("Units")), 0, dr("Units")) & ", " & dr("Basic") & "," & intLoggedCompanyID & ",0,0,'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "','" & Replace(dr("Brand"), "'", "''") & "','" & Replace(dr("Product"), "'", "''") & "','" & Replace(dr("Size"), "'", "''") & "'," & dr("DiscPer") & "," & dr("DiscAmt")
+                            strDqry += "'" & Replace(dr("Item"), "'", "''") & "', " & fnSqlNumber(IIf(IsDBNull(dr("Units")), 0, dr("Units"))) & ", " & fnSqlNumber(dr("Basic")) & "," & intLoggedCompanyID & ",0,0,'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "','" & Replace(dr("Brand"), "'", "''") & "','" & Replace(dr("Product"), "'", "''") & "','" & Replace(dr("Size"), "'", "''") & "'," & fnSqlNumber(dr("DiscPer")) & "," & fnSqlNumber(dr("DiscAmt"))
                             SqlHelper.ExecuteNonQuery(SqlTrans, CommandType.Text, strDqry)
                         End If
                         dr = Nothing
@@ -219,7 +219,7 @@ Partial Public Class clsDataLayer
 
             If blnCashRecd Then
                 strNarration = "RECD.AGST.Bill NO." & strBillNo
-                strDqry = "Execute USP_CallSavePaymentHdr '" & Replace(strCashTransNo, "'", "''") & "', 2, '" & Format(dtTransDate, "dd-MMM-yyyy") & "', " & dblHdrAmt & ",'', "
+                strDqry = "Execute USP_CallSavePaymentHdr '" & Replace(strCashTransNo, "'", "''") & "', 2, '" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', " & fnSqlNumber(dblHdrAmt) & ",'', "
                 strDqry = strDqry & "NULL,"
                 strDqry = strDqry & "NULL,"
                 strDqry = strDqry & "'" & Replace(strNarration, "'", "''") & "', '', 0, '', 0, '" & Replace(strUserID, "'", "''") & "', " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", '" & Replace(strCashAc, "'", "''") & "'"
@@ -242,7 +242,7 @@ Partial Public Class clsDataLayer
                 SqlHelper.ExecuteNonQuery(SqlTrans, CommandType.Text, strDqry)
 
                 strDqry = "USP_SavePaymentDtlforMBP  '" & Replace(strCashTransNo, "'", "''") & "', 'C', "
-                strDqry = strDqry & dblHdrAmt & ",'" & Replace(strACName, "'", "''") & "','" & Replace(strCashAc, "'", "''") & "','','" & Replace(strCostCenter, "'", "''") & "'"
+                strDqry = strDqry & fnSqlNumber(dblHdrAmt) & ",'" & Replace(strACName, "'", "''") & "','" & Replace(strCashAc, "'", "''") & "','','" & Replace(strCostCenter, "'", "''") & "'"
                 strDqry = strDqry & ",0,0,0,0,'','',null,null,2"
                 strDqry = strDqry & ",0,0,0,'',"
                 strDqry = strDqry & "Null"
