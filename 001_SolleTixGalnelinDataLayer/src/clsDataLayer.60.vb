@@ -26,7 +26,7 @@ Partial Public Class clsDataLayer
             ' SQL literal. Dates go out as dd-MMM-yyyy, with the month as a name, so the
             ' server reads them the same way whatever its day/month order. The lock flag is
             ' sent as 1 or 0.
-            strCmd = "Execute Usp_CallSaveChallanHdr '" & Replace(strTransNo, "'", "''") & "','" & Format(dtTransDate, "dd-MMM-yyyy") & "', '" & Replace(strACName, "'", "''") & "', '" & Replace(strChallanNo, "'", "''") & "', '" & Format(strChallanDt, "dd-MMM-yyyy") & "','',0, '" & Replace(strRemarks, "'", "''") & "', " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", " & IIf(blnLock_Status = True, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "'," & intDocID
+            strCmd = "Execute Usp_CallSaveChallanHdr '" & Replace(strTransNo, "'", "''") & "','" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strACName, "'", "''") & "', '" & Replace(strChallanNo, "'", "''") & "', '" & strChallanDt.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','',0, '" & Replace(strRemarks, "'", "''") & "', " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", " & IIf(blnLock_Status = True, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "'," & intDocID
             Dim Ds1 As DataSet = Nothing
             Ds1 = SqlHelper.ExecuteDataset(sqlTransaction, CommandType.Text, strCmd)
             ' The header procedure reports failure through an ErrMsg column, not an exception,
@@ -53,9 +53,9 @@ Partial Public Class clsDataLayer
                 If intDocID = 13 Then ''mbp            Code is executed if MBP
                     ' SrNo, Pcs and WtPerPcs fall back to 0 when null. Item, Units, FgName and
                     ' Shift are sent without a null check.
-                    strCmd = "Usp_SaveChallanDtlMBP '" & Replace(strTransNo, "'", "''") & "','" & Replace(dRow.Item("Item"), "'", "''") & "'," & dRow.Item("Units") & ",''," & IIf(IsDBNull(dRow.Item("SrNo")), 0, dRow.Item("SrNo")) & "," & intLoggedCompanyID & "," & IIf(IsDBNull(dRow.Item("Pcs")), 0, dRow.Item("Pcs")) & "," & IIf(IsDBNull(dRow.Item("WtPerPcs")), 0, dRow.Item("WtPerPcs")) & ",'" & Replace(dRow.Item("FgName"), "'", "''") & "'," & dRow.Item("Shift") & ""
+                    strCmd = "Usp_SaveChallanDtlMBP '" & Replace(strTransNo, "'", "''") & "','" & Replace(dRow.Item("Item"), "'", "''") & "'," & fnSqlNumber(dRow.Item("Units")) & ",''," & IIf(IsDBNull(dRow.Item("SrNo")), 0, dRow.Item("SrNo")) & "," & intLoggedCompanyID & "," & IIf(IsDBNull(dRow.Item("Pcs")), 0, dRow.Item("Pcs")) & "," & fnSqlNumber(IIf(IsDBNull(dRow.Item("WtPerPcs")), 0, dRow.Item("WtPerPcs"))) & ",'" & Replace(dRow.Item("FgName"), "'", "''") & "'," & dRow.Item("Shift") & ""
                 Else
-                    strCmd = "Usp_SaveChallanDtl '" & Replace(strTransNo, "'", "''") & "','" & Replace(dRow.Item("Item"), "'", "''") & "'," & dRow.Item("Units") & ",''," & IIf(IsDBNull(dRow.Item("SrNo")), 0, dRow.Item("SrNo")) & "," & intLoggedCompanyID & "," & IIf(IsDBNull(dRow.Item("Pcs")), 0, dRow.Item("Pcs")) & "," & IIf(IsDBNull(dRow.Item("WtPerPcs")), 0, dRow.Item("WtPerPcs"))
+                    strCmd = "Usp_SaveChallanDtl '" & Replace(strTransNo, "'", "''") & "','" & Replace(dRow.Item("Item"), "'", "''") & "'," & fnSqlNumber(dRow.Item("Units")) & ",''," & IIf(IsDBNull(dRow.Item("SrNo")), 0, dRow.Item("SrNo")) & "," & intLoggedCompanyID & "," & IIf(IsDBNull(dRow.Item("Pcs")), 0, dRow.Item("Pcs")) & "," & fnSqlNumber(IIf(IsDBNull(dRow.Item("WtPerPcs")), 0, dRow.Item("WtPerPcs")))
                 End If
                 ' All lines run inside the same transaction as the header. A failure on any
                 ' line goes to Catch, which rolls back the header and every earlier line.
@@ -97,7 +97,7 @@ Partial Public Class clsDataLayer
 
             sqlTransaction = conn.BeginTransaction("Challan Transaction")
 
-            strCmd = "Execute Usp_CallSaveChallanHdr '" & Replace(strTransNo, "'", "''") & "','" & Format(dtTransDate, "dd-MMM-yyyy") & "', '" & Replace(strACName, "'", "''") & "', '" & Replace(strChallanNo, "'", "''") & "', '" & Format(strChallanDt, "dd-MMM-yyyy") & "','',0, '" & Replace(strRemarks, "'", "''") & "', " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", " & IIf(blnLock_Status = True, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "'," & intDocID
+            strCmd = "Execute Usp_CallSaveChallanHdr '" & Replace(strTransNo, "'", "''") & "','" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strACName, "'", "''") & "', '" & Replace(strChallanNo, "'", "''") & "', '" & strChallanDt.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','',0, '" & Replace(strRemarks, "'", "''") & "', " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", " & IIf(blnLock_Status = True, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "'," & intDocID
 
 
             Dim Ds1 As DataSet = Nothing
@@ -114,7 +114,7 @@ Partial Public Class clsDataLayer
                 dRow = DtItemDetails.Rows(i)
                 ' The same null defaults apply as in fnSaveChallan: SrNo, Pcs and WtPerPcs
                 ' become 0.
-                strCmd = "Usp_SaveChallanDtl '" & Replace(strTransNo, "'", "''") & "','" & Replace(dRow.Item("Item"), "'", "''") & "'," & dRow.Item("Units") & ",''," & IIf(IsDBNull(dRow.Item("SrNo")), 0, dRow.Item("SrNo")) & "," & intLoggedCompanyID & "," & IIf(IsDBNull(dRow.Item("Pcs")), 0, dRow.Item("Pcs")) & "," & IIf(IsDBNull(dRow.Item("WtPerPcs")), 0, dRow.Item("WtPerPcs"))
+                strCmd = "Usp_SaveChallanDtl '" & Replace(strTransNo, "'", "''") & "','" & Replace(dRow.Item("Item"), "'", "''") & "'," & fnSqlNumber(dRow.Item("Units")) & ",''," & IIf(IsDBNull(dRow.Item("SrNo")), 0, dRow.Item("SrNo")) & "," & intLoggedCompanyID & "," & IIf(IsDBNull(dRow.Item("Pcs")), 0, dRow.Item("Pcs")) & "," & fnSqlNumber(IIf(IsDBNull(dRow.Item("WtPerPcs")), 0, dRow.Item("WtPerPcs")))
                 SqlHelper.ExecuteNonQuery(sqlTransaction, CommandType.Text, strCmd)
             Next
             If Me.StrMsg <> "" Then fnSaveFGProduced_MaterialIssue = False : sqlTransaction.Rollback() : Exit Function
@@ -161,7 +161,7 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
 
-            strSql = "Usp_GetPendingGRNDetails " & intLoggedCompanyID & ",'" & Replace(strACName, "'", "''") & "','" & dtTransDate.ToString("dd-MMM-yyyy") & "','" & Replace(strTransNo, "'", "''") & "','" & Replace(strBillNo, "'", "''") & "'"
+            strSql = "Usp_GetPendingGRNDetails " & intLoggedCompanyID & ",'" & Replace(strACName, "'", "''") & "','" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strTransNo, "'", "''") & "','" & Replace(strBillNo, "'", "''") & "'"
 
 
             dt = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql).Tables(0)
@@ -319,7 +319,7 @@ Partial Public Class clsDataLayer
 
             ' Arguments in order: company, start date, as-on date, GP percent, then the memo
             ' flag. The memo flag is 1 when memo effects are to be ignored.
-            strCmd = " Execute Usp_BalancesForMultipleCompanyInteractiveEditPnlBothGP " & intLoggedCompanyID & ",'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtAsOnDate, "dd-MMM-yyyy") & "'," & dblGpPercent & ""
+            strCmd = " Execute Usp_BalancesForMultipleCompanyInteractiveEditPnlBothGP " & intLoggedCompanyID & ",'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & fnSqlNumber(dblGpPercent) & ""
             strCmd = strCmd & "," & IIf(blnMemo = True, 1, 0) & ""
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strCmd)
 
@@ -345,7 +345,7 @@ Partial Public Class clsDataLayer
 
             ' Same argument order as the interactive PnL call, but for the multiple-year
             ' procedure.
-            strCmd = " Execute Usp_BalancesForMultipleYearPnLTGP " & intLoggedCompanyID & ",'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtAsOnDate, "dd-MMM-yyyy") & "'," & dblGpPercent & ""
+            strCmd = " Execute Usp_BalancesForMultipleYearPnLTGP " & intLoggedCompanyID & ",'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & fnSqlNumber(dblGpPercent) & ""
 
             strCmd = strCmd & "," & IIf(blnMemo = True, 1, 0) & ""
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strCmd)
