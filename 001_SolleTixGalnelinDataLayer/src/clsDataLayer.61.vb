@@ -19,21 +19,21 @@ Partial Public Class clsDataLayer
             If strType = "B" Then
                 If IsReminder = False Then
                     If IsMultComForOSStmt Then
-                        strQuery = "Execute USP_getOSStateBilltoBill_MultiCo '" & Format(dtAsOnDate, "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "'," & IIf(blnIsOverAllDue, 1, 0) & ",'" & Replace(strReportType, "'", "''") & "','" & Replace(strAsPer, "'", "''") & "'," & IIf(blnIsPostDateOS, 1, 0) & ", '" & Format(dtEndDate, "yyyyMMdd") & "'"
+                        strQuery = "Execute USP_getOSStateBilltoBill_MultiCo '" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "'," & IIf(blnIsOverAllDue, 1, 0) & ",'" & Replace(strReportType, "'", "''") & "','" & Replace(strAsPer, "'", "''") & "'," & IIf(blnIsPostDateOS, 1, 0) & ", '" & Format(dtEndDate, "yyyyMMdd") & "'"
                     Else
                         If intdays > 0 Then
-                            strQuery = "Execute USP_getOSStateBilltoBill_With180Detail " & intLoggedCompanyID & ", '" & Format(dtAsOnDate, "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "','" & Format(dtEndDate, "yyyyMMdd") & "'," & intdays & ",'" & Replace(strReportType, "'", "''") & "'"
+                            strQuery = "Execute USP_getOSStateBilltoBill_With180Detail " & intLoggedCompanyID & ", '" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "','" & Format(dtEndDate, "yyyyMMdd") & "'," & intdays & ",'" & Replace(strReportType, "'", "''") & "'"
                         Else
-                            strQuery = "Execute USP_getOSStateBilltoBill " & intLoggedCompanyID & ", '" & Format(dtAsOnDate, "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "'," & IIf(blnIsOverAllDue, 1, 0) & ",'" & Replace(strReportType, "'", "''") & "','" & Replace(strAsPer, "'", "''") & "'," & IIf(blnIsPostDateOS, 1, 0) & ", '" & Format(dtEndDate, "yyyyMMdd") & "'"
+                            strQuery = "Execute USP_getOSStateBilltoBill " & intLoggedCompanyID & ", '" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "'," & IIf(blnIsOverAllDue, 1, 0) & ",'" & Replace(strReportType, "'", "''") & "','" & Replace(strAsPer, "'", "''") & "'," & IIf(blnIsPostDateOS, 1, 0) & ", '" & Format(dtEndDate, "yyyyMMdd") & "'"
                         End If
                     End If
                 Else
-                    strQuery = "Execute USP_getOSStateBilltoBill_MultiCo '" & Format(dtAsOnDate, "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "'," & IIf(blnIsOverAllDue, 1, 0) & ",'" & Replace(strReportType, "'", "''") & "','" & Replace(strAsPer, "'", "''") & "'," & IIf(blnIsPostDateOS, 1, 0) & ", '" & Format(dtEndDate, "yyyyMMdd") & "'"
+                    strQuery = "Execute USP_getOSStateBilltoBill_MultiCo '" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "'," & IIf(blnIsOverAllDue, 1, 0) & ",'" & Replace(strReportType, "'", "''") & "','" & Replace(strAsPer, "'", "''") & "'," & IIf(blnIsPostDateOS, 1, 0) & ", '" & Format(dtEndDate, "yyyyMMdd") & "'"
 
                 End If
 
             ElseIf strType = "F" Then
-                strQuery = "Execute USP_GetOSStatement " & intLoggedCompanyID & ", '" & Format(dtAsOnDate, "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "'," & IIf(blnIsOverAllDue, 1, 0) & ",'" & Replace(strReportType, "'", "''") & "','" & Replace(strAsPer, "'", "''") & "'," & IIf(blnIsPostDateOS, 1, 0) & ", '" & Format(dtEndDate, "yyyyMMdd") & "'"
+                strQuery = "Execute USP_GetOSStatement " & intLoggedCompanyID & ", '" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "'," & IIf(blnIsOverAllDue, 1, 0) & ",'" & Replace(strReportType, "'", "''") & "','" & Replace(strAsPer, "'", "''") & "'," & IIf(blnIsPostDateOS, 1, 0) & ", '" & Format(dtEndDate, "yyyyMMdd") & "'"
             End If
 
             ds = SqlHelper.ExecuteDataset(Me.conn, CommandType.Text, strQuery)
@@ -142,7 +142,7 @@ Partial Public Class clsDataLayer
                 Call fnAttachConnection(clsDataLayer.DataBaseType.User, False)
                 Me.conn.Open()
             End If
-            Me.strSql = "Execute USP_getOSStateBilltoBillSalesManParty " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strSalesMan, "'", "''") & "','" & Replace(strACName, "'", "''") & "'"
+            Me.strSql = "Execute USP_getOSStateBilltoBillSalesManParty " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strSalesMan, "'", "''") & "','" & Replace(strACName, "'", "''") & "'"
             fngetOSStateBilltoBillSalesManParty = SqlHelper.ExecuteDataset(Me.conn, CommandType.Text, Me.strSql)
         Catch ex As Exception
             fngetOSStateBilltoBillSalesManParty = Nothing
@@ -185,7 +185,7 @@ Partial Public Class clsDataLayer
                 Call fnAttachConnection(clsDataLayer.DataBaseType.User, False)
                 Me.conn.Open()
             End If
-            Me.strSql = "Execute USP_getOSStateBilltoBillSalesMan " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+            Me.strSql = "Execute USP_getOSStateBilltoBillSalesMan " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
             fngetOSStateBilltoBillSalesMan = SqlHelper.ExecuteDataset(Me.conn, CommandType.Text, Me.strSql)
         Catch ex As Exception
             fngetOSStateBilltoBillSalesMan = Nothing
@@ -200,7 +200,7 @@ Partial Public Class clsDataLayer
                 Call fnAttachConnection(clsDataLayer.DataBaseType.User, False)
                 Me.conn.Open()
             End If
-            Me.strSql = "Execute USP_getOSStateBilltoBillCity " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strState, "'", "''") & "'"
+            Me.strSql = "Execute USP_getOSStateBilltoBillCity " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strState, "'", "''") & "'"
             fngetOSStateBilltoBillCity = SqlHelper.ExecuteDataset(Me.conn, CommandType.Text, Me.strSql)
         Catch ex As Exception
             fngetOSStateBilltoBillCity = Nothing
@@ -214,7 +214,7 @@ Partial Public Class clsDataLayer
                 Call fnAttachConnection(clsDataLayer.DataBaseType.User, False)
                 Me.conn.Open()
             End If
-            Me.strSql = "Execute USP_getOSStateBilltoBillArea " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strState, "'", "''") & "','" & Replace(strCity, "'", "''") & "'"
+            Me.strSql = "Execute USP_getOSStateBilltoBillArea " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strState, "'", "''") & "','" & Replace(strCity, "'", "''") & "'"
             fngetOSStateBilltoBillArea = SqlHelper.ExecuteDataset(Me.conn, CommandType.Text, Me.strSql)
         Catch ex As Exception
             fngetOSStateBilltoBillArea = Nothing
@@ -228,7 +228,7 @@ Partial Public Class clsDataLayer
                 Call fnAttachConnection(clsDataLayer.DataBaseType.User, False)
                 Me.conn.Open()
             End If
-            Me.strSql = "Execute USP_getOSStateBilltoBillParty " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strState, "'", "''") & "','" & Replace(strCity, "'", "''") & "','" & Replace(strArea, "'", "''") & "','" & Replace(strACName, "'", "''") & "'"
+            Me.strSql = "Execute USP_getOSStateBilltoBillParty " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strState, "'", "''") & "','" & Replace(strCity, "'", "''") & "','" & Replace(strArea, "'", "''") & "','" & Replace(strACName, "'", "''") & "'"
             fngetOSStateBilltoBillParty = SqlHelper.ExecuteDataset(Me.conn, CommandType.Text, Me.strSql)
         Catch ex As Exception
             fngetOSStateBilltoBillParty = Nothing
@@ -242,7 +242,7 @@ Partial Public Class clsDataLayer
                 Call fnAttachConnection(clsDataLayer.DataBaseType.User, False)
                 Me.conn.Open()
             End If
-            Me.strSql = "Execute USP_getOSStateBilltoBillAreaParty " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strState, "'", "''") & "','" & Replace(strCity, "'", "''") & "','" & Replace(strArea, "'", "''") & "'"
+            Me.strSql = "Execute USP_getOSStateBilltoBillAreaParty " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strState, "'", "''") & "','" & Replace(strCity, "'", "''") & "','" & Replace(strArea, "'", "''") & "'"
             fngetOSStateBilltoBillAreaParty = SqlHelper.ExecuteDataset(Me.conn, CommandType.Text, Me.strSql)
         Catch ex As Exception
             fngetOSStateBilltoBillAreaParty = Nothing
@@ -271,7 +271,7 @@ Partial Public Class clsDataLayer
                 Call fnAttachConnection(clsDataLayer.DataBaseType.User, False)
                 Me.conn.Open()
             End If
-            Me.strSql = "Execute USP_getOSStateBilltoBillState " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+            Me.strSql = "Execute USP_getOSStateBilltoBillState " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
             fngetOSStateBilltoBillState = SqlHelper.ExecuteDataset(Me.conn, CommandType.Text, Me.strSql)
         Catch ex As Exception
             fngetOSStateBilltoBillState = Nothing
@@ -285,7 +285,7 @@ Partial Public Class clsDataLayer
                 Call fnAttachConnection(clsDataLayer.DataBaseType.User, False)
                 Me.conn.Open()
             End If
-            Me.strSql = "Execute USP_getOSStateBilltoBillSalesWiseMan " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & Format(dtAsOnDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strSalesMan, "'", "''") & "'"
+            Me.strSql = "Execute USP_getOSStateBilltoBillSalesWiseMan " & Me.intLoggedCompanyID & "," & Me.intLoggedPeriodID & ",'" & dtAsOnDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "','" & Replace(strSalesMan, "'", "''") & "'"
             fngetOSStateBilltoBillSalesManwiseParty = SqlHelper.ExecuteDataset(Me.conn, CommandType.Text, Me.strSql)
         Catch ex As Exception
             fngetOSStateBilltoBillSalesManwiseParty = Nothing
