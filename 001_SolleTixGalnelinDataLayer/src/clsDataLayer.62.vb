@@ -63,7 +63,7 @@ Partial Public Class clsDataLayer
                         strSQLQuery = "Execute Usp_UpdatePendingSTForm @TransNo, @FormNo, @FormDate"
                         ' The date is sent as text with the month as a name, so day and month
                         ' cannot be swapped when the server reads it.
-                        objFormDate = Format(drRow("FormDate"), "dd-MMM-yyyy")
+                        objFormDate = CDate(drRow("FormDate")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture)
                     End If
                     
                     ' CStr on a null DBH_TransNo throws, which rolls back the whole batch; every
