@@ -67,19 +67,19 @@ Partial Public Class clsDataLayer
                         ' Single quotes in RangeName and strCriteria are doubled so they stay
                         ' inside the SQL literal, so a'b is sent as 'a''b'. Dates go as
                         ' dd-MMM-yyyy text, and the three flags go as 1 or 0.
-                        strSql = "Execute USP_GetReportSourceForPartywiseSales " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & Format(dtDateRange.Rows(i)("Start Date"), "dd-MMM-yyyy") & "','" & Format(dtDateRange.Rows(i)("End Date"), "dd-MMM-yyyy") & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
+                        strSql = "Execute USP_GetReportSourceForPartywiseSales " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & CDate(dtDateRange.Rows(i)("Start Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & CDate(dtDateRange.Rows(i)("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                     ElseIf strReportType = "Sales Man wise Sales" Then
 
-                        strSql = "Execute USP_GetReportSourceForSalesManWiseSales " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & Format(dtDateRange.Rows(i)("Start Date"), "dd-MMM-yyyy") & "','" & Format(dtDateRange.Rows(i)("End Date"), "dd-MMM-yyyy") & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
+                        strSql = "Execute USP_GetReportSourceForSalesManWiseSales " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & CDate(dtDateRange.Rows(i)("Start Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & CDate(dtDateRange.Rows(i)("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                     ElseIf strReportType = "Item wise Sales" Then
 
-                        strSql = "Execute USP_GetReportSourceForItemGroupItemWiseSales " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & Format(dtDateRange.Rows(i)("Start Date"), "dd-MMM-yyyy") & "','" & Format(dtDateRange.Rows(i)("End Date"), "dd-MMM-yyyy") & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
+                        strSql = "Execute USP_GetReportSourceForItemGroupItemWiseSales " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & CDate(dtDateRange.Rows(i)("Start Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & CDate(dtDateRange.Rows(i)("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                     ElseIf strReportType = "Item Sub Group wise Sales" Then
 
-                        strSql = ("Execute USP_GetReportSourceForItemSubGroupItemWiseSales " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & Format(dtDateRange.Rows(i)("Start Date"), "dd-MMM-yyyy") & "','" & Format(dtDateRange.Rows(i)("End Date"), "dd-MMM-yyyy") & "'" & ",'" & Replace(strCriteria, "'", "''") & "'")
+                        strSql = ("Execute USP_GetReportSourceForItemSubGroupItemWiseSales " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & CDate(dtDateRange.Rows(i)("Start Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & CDate(dtDateRange.Rows(i)("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'" & ",'" & Replace(strCriteria, "'", "''") & "'")
 
 
                     End If
@@ -88,19 +88,19 @@ Partial Public Class clsDataLayer
 
                     If strReportType = "Party wise Purchase" Then
 
-                        strSql = "Execute USP_GetReportSourceForPartyWisePurchaseAnalysis " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & Format(dtDateRange.Rows(i)("Start Date"), "dd-MMM-yyyy") & "','" & Format(dtDateRange.Rows(i)("End Date"), "dd-MMM-yyyy") & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
+                        strSql = "Execute USP_GetReportSourceForPartyWisePurchaseAnalysis " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & CDate(dtDateRange.Rows(i)("Start Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & CDate(dtDateRange.Rows(i)("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                     ElseIf strReportType = "Sales Man wise Purchase" Then
 
-                        strSql = "Execute USP_GetReportSourceForSalesManWiseSales " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & Format(dtDateRange.Rows(i)("Start Date"), "dd-MMM-yyyy") & "','" & Format(dtDateRange.Rows(i)("End Date"), "dd-MMM-yyyy") & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
+                        strSql = "Execute USP_GetReportSourceForSalesManWiseSales " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & CDate(dtDateRange.Rows(i)("Start Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & CDate(dtDateRange.Rows(i)("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                     ElseIf strReportType = "Item wise Purchase" Then
 
-                        strSql = "Execute USP_GetReportSourceForItemGroupItemWiseSales " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & Format(dtDateRange.Rows(i)("Start Date"), "dd-MMM-yyyy") & "','" & Format(dtDateRange.Rows(i)("End Date"), "dd-MMM-yyyy") & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
+                        strSql = "Execute USP_GetReportSourceForItemGroupItemWiseSales " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & CDate(dtDateRange.Rows(i)("Start Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & CDate(dtDateRange.Rows(i)("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                     ElseIf strReportType = "Item Sub Group wise Purchase" Then
 
-                        strSql = "Execute USP_GetReportSourceForItemSubGroupItemWisePurchaseAnalysis " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & Format(dtDateRange.Rows(i)("Start Date"), "dd-MMM-yyyy") & "','" & Format(dtDateRange.Rows(i)("End Date"), "dd-MMM-yyyy") & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
+                        strSql = "Execute USP_GetReportSourceForItemSubGroupItemWisePurchaseAnalysis " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnDeduct, 1, 0) & "," & IIf(blnShowPer, 1, 0) & "," & IIf(blnInclExp, 1, 0) & ",'" & Replace(dtDateRange.Rows(i)("RangeName"), "'", "''") & "','" & CDate(dtDateRange.Rows(i)("Start Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & CDate(dtDateRange.Rows(i)("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'" & ",'" & Replace(strCriteria, "'", "''") & "'"
 
                     End If
 
