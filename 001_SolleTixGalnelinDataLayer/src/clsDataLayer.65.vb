@@ -37,16 +37,16 @@ Partial Public Class clsDataLayer
                 ' different procedure with its own argument order.
                 If strFormType = "Payment Receipt Analysis" Then
                     ' Dates go as text such as 05-Mar-2024, and the month abbreviation follows the
-                    ' current culture.
-                    strSql = "Execute USP_GetReportSourceForDRCRAnalysis " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", '" & Replace(strReportType, "'", "''") & "', " & IIf(blnShowPer = True, 1, 0) & ", '" & Replace(dtDateRange.Rows(i).Item("RangeName"), "'", "''") & "', '" & Format(dtDateRange.Rows(i).Item("Start Date"), "dd-MMM-yyyy") & "', '" & Format(dtDateRange.Rows(i).Item("End Date"), "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "'"
+                    ' invariant culture.
+                    strSql = "Execute USP_GetReportSourceForDRCRAnalysis " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", '" & Replace(strReportType, "'", "''") & "', " & IIf(blnShowPer = True, 1, 0) & ", '" & Replace(dtDateRange.Rows(i).Item("RangeName"), "'", "''") & "', '" & CDate(dtDateRange.Rows(i).Item("Start Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & CDate(dtDateRange.Rows(i).Item("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "'"
                 ElseIf strFormType = "Expense Register Analysis" Then
-                    strSql = "Execute USP_GetReportSourceForExpenseAnalysis " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", " & IIf(blnShowPer = True, 1, 0) & ", '" & Replace(dtDateRange.Rows(i).Item("RangeName"), "'", "''") & "', '" & Format(dtDateRange.Rows(i).Item("Start Date"), "dd-MMM-yyyy") & "', '" & Format(dtDateRange.Rows(i).Item("End Date"), "dd-MMM-yyyy") & "', '" & Replace(strCriteria, "'", "''") & "', " & IIf(blnISAcPartyWise = True, 1, 0) & ""
+                    strSql = "Execute USP_GetReportSourceForExpenseAnalysis " & intLoggedCompanyID & ", " & intLoggedPeriodID & ", " & IIf(blnShowPer = True, 1, 0) & ", '" & Replace(dtDateRange.Rows(i).Item("RangeName"), "'", "''") & "', '" & CDate(dtDateRange.Rows(i).Item("Start Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & CDate(dtDateRange.Rows(i).Item("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Replace(strCriteria, "'", "''") & "', " & IIf(blnISAcPartyWise = True, 1, 0) & ""
                 ElseIf strFormType = "Item Wise Sample Dispatch" Then
                     ' This form sends only the month part, since Mid from position 5 of 202403
                     ' gives "03". The row's RangeName and dates are not sent.
                     strSql = "Execute USP_GetReportSourceForItemWiseSampleSales " & intLoggedCompanyID & "," & intLoggedPeriodID & ",'M'," & Mid(intYearMonth, 5) & ",'" & Replace(strCriteria, "'", "''") & "'"
                 ElseIf strFormType = "Income/Expense Analysis" Then
-                    strSql = "Execute Usp_GetReportSourceForIncomeExpenceAnalysis " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnShowPer = True, 1, 0) & ",'" & Replace(dtDateRange.Rows(i).Item("RangeName"), "'", "''") & "','" & Format(dtDateRange.Rows(i).Item("Start Date"), "dd-MMM-yyyy") & "','" & Format(dtDateRange.Rows(i).Item("End Date"), "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+                    strSql = "Execute Usp_GetReportSourceForIncomeExpenceAnalysis " & intLoggedCompanyID & "," & intLoggedPeriodID & "," & IIf(blnShowPer = True, 1, 0) & ",'" & Replace(dtDateRange.Rows(i).Item("RangeName"), "'", "''") & "','" & CDate(dtDateRange.Rows(i).Item("Start Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & CDate(dtDateRange.Rows(i).Item("End Date")).ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
                 End If
 
                 dsReport = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
@@ -141,7 +141,7 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             Dim strSql As String = ""
-            strSql = "Execute USP_GetReportSourceForItemGroupWiseSalesAnalysis " & intLoggedCompanyID & ",'" & Format(dtStartDate, "dd-MMM-yyyy") & "','" & Format(dtEndDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+            strSql = "Execute USP_GetReportSourceForItemGroupWiseSalesAnalysis " & intLoggedCompanyID & ",'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
             Return ds
         Catch ex As Exception
@@ -163,7 +163,7 @@ Partial Public Class clsDataLayer
             End If
 
             strSql = "Execute USP_GetReportSourceForSalesPurchOverBelow " & intLoggedCompanyID & "," & intDocID & ","
-            strSql += "'" & Format(dtStartDate, "dd-MMM-yyyy") & "', '" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strSql += "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strSql += "'" & Replace(strCriteria, "'", "''") & "'"
 
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
@@ -190,7 +190,7 @@ Partial Public Class clsDataLayer
             End If
 
             strSql = "Execute USP_GetReportSourceForSalesPurchOverBelow_GST " & intLoggedCompanyID & "," & intDocID & ","
-            strSql += "'" & Format(dtStartDate, "dd-MMM-yyyy") & "', '" & Format(dtEndDate, "dd-MMM-yyyy") & "',"
+            strSql += "'" & dtStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & dtEndDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',"
             strSql += "'" & Replace(strCriteria, "'", "''") & "'"
 
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
