@@ -384,9 +384,9 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
 
-            ' Dates are embedded quoted in dd-MMM-yyyy form. Format takes the month abbreviation
-            ' from the current culture, so the server has to accept that month name.
-            strQuery = "Exec Usp_getPersonDtlForTotalHold__ReturnOnInv '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "',@Criteria"
+            ' Dates are embedded quoted in dd-MMM-yyyy form. The month abbreviation comes
+            ' from the invariant culture, so the server always accepts that month name.
+            strQuery = "Exec Usp_getPersonDtlForTotalHold__ReturnOnInv '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',@Criteria"
             dt = SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery, New SqlParameter("@Criteria", If(strCriteria, ""))).Tables(0)
 
 
@@ -406,7 +406,7 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
 
-            strQuery = "Exec usp_GetReportSourceForCapGainDetailed_ReturnOnInv '" & Format(dtpSdate, "dd-MMM-yyyy") & "', '" & Format(dtpEDate, "dd-MMM-yyyy") & "', @Criteria,@CapCriteria"
+            strQuery = "Exec usp_GetReportSourceForCapGainDetailed_ReturnOnInv '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', '" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', @Criteria,@CapCriteria"
             dt = SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery, New SqlParameter("@Criteria", If(strCriteria, "")), New SqlParameter("@CapCriteria", If(strCapCriteriaforDtl, ""))).Tables(0)
 
         Catch ex As Exception
@@ -450,7 +450,7 @@ Partial Public Class clsDataLayer
             ' The group option is always 0 here. The valuation rate date comes from dtpratedate,
             ' separate from the period dates.
             intGroupoption = 0
-            strQuery = "Exec Usp_getPersonDtlForMarketValuationInPersonwiseTabular_ReturnOnInv '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "',@Criteria,'" & Format(dtpratedate, "dd-MMM-yyyy") & "'," & intGroupoption & "" & ""
+            strQuery = "Exec Usp_getPersonDtlForMarketValuationInPersonwiseTabular_ReturnOnInv '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',@Criteria,'" & dtpratedate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'," & intGroupoption & "" & ""
             dt = SqlHelper.ExecuteDataset(conn, CommandType.Text, strQuery, New SqlParameter("@Criteria", If(strCriteria, ""))).Tables(0)
 
 
