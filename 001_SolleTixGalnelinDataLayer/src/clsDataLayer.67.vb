@@ -83,8 +83,8 @@ Partial Public Class clsDataLayer
                 & Replace(strShh_TRHTransNo, "'", "''") _
                 & "','" & Replace(strShh_ScriptName, "'", "''") & "','" & Replace(strShh_OfferType, "'", "''") & "','" _
                 & Format(dtShh_Trans, "yyyyMMdd") & "'," & IIf(dtShh_Deal = nulldate, "NULL", Format(dtShh_Deal, "yyyyMMdd")) & ",'" & Replace(strShh_IssueType, "'", "''") & "','" _
-                & Replace(strShh_PS, "'", "''") & "','" & Shh_Qty & "','" & Replace(strShh_Remarks, "'", "''") & "','" _
-                & Shh_Rate & "','" & Shh_Amount & "'," & IIf(blnShh_Allotted, 1, 0) & ",'" _
+                & Replace(strShh_PS, "'", "''") & "','" & fnSqlNumber(Shh_Qty) & "','" & Replace(strShh_Remarks, "'", "''") & "','" _
+                & fnSqlNumber(Shh_Rate) & "','" & fnSqlNumber(Shh_Amount) & "'," & IIf(blnShh_Allotted, 1, 0) & ",'" _
                 & Format(dtShh_RePurchaseDt, "yyyyMMdd") & "'," & IIf(dtShh_MaturityDt = nulldate, "NULL", Format(dtShh_MaturityDt, "yyyyMMdd")) & ","
 
                 ' An empty reference number, broker or DP name is sent as SQL NULL rather than an
@@ -160,7 +160,7 @@ endfn:
             If blnOp = False Then
                 ' Dates go to these procedures as dd-MMM-yyyy, while the market-rate and import
                 ' procedures take yyyyMMdd.
-                strSQL = "Exec Usp_getInvBusinessForTotalHold '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+                strSQL = "Exec Usp_getInvBusinessForTotalHold '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
             Else
                 strSQL = "Exec Usp_getOpReportForINVTotHold '" & Replace(strCriteria, "'", "''") & "'"
             End If
@@ -191,7 +191,7 @@ endfn:
                 End If
             End If
             If blnOp = False Then
-                strSQL = "Exec Usp_GetINVBusinessforLotWiseHolding  '" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
+                strSQL = "Exec Usp_GetINVBusinessforLotWiseHolding  '" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
             Else
                 strSQL = "Exec Usp_GetOPReportForINVLotWiseHolding  '" & Replace(strCriteria, "'", "''") & "'," & intHoldingType & ""
             End If
@@ -283,7 +283,7 @@ endfn:
                 Call fnAttachConnection(DataBaseType.User, False)
                 conn.Open()
             End If
-            strSql = "Usp_GetSaleExpPurGridForMAH " & intLoggedCompanyID & "," & intDocID & ",'" & Format(dtpSdate, "dd-MMM-yyyy") & "','" & Format(dtpEDate, "dd-MMM-yyyy") & "','" & Replace(strCriteria, "'", "''") & "'"
+            strSql = "Usp_GetSaleExpPurGridForMAH " & intLoggedCompanyID & "," & intDocID & ",'" & dtpSdate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & dtpEDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','" & Replace(strCriteria, "'", "''") & "'"
             Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch
             Return Nothing
