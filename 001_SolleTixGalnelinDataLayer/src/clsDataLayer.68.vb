@@ -76,7 +76,7 @@ Partial Public Class clsDataLayer
 
             ' Save Hdr
             StrQry = "Execute Usp_SaveDayBookHdrforSales " & "'" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", " & _
-                            "'" & Format(dtTransDate, "yyyyMMdd") & "', " & dblHdrAmt & ", " & _
+                            "'" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(dblHdrAmt) & ", " & _
                             "'" & Replace(strBillNo, "'", "''") & "', " & _
                             "'" & dtBillDate & "', " & IIf(blnMemo = True, 1, 0) & ", '" & Replace(strNarration, "'", "''") & "', " & _
                             IIf(blnLock_Status = True, 1, 0) & ", '" & Replace(strUserID, "'", "''") & "', " & intLoggedCompanyID & ", '" & Replace(strACName, "'", "''") & "', '" & Replace(strSalesHead, "'", "''") & "'"
@@ -105,7 +105,7 @@ Partial Public Class clsDataLayer
 
                     StrQry = "Execute USP_SaveDaybook " & "'" & Replace(strTransNo, "'", "''") & "', " & _
                                     "'" & Replace(.Item("ACHead"), "'", "''") & "', " & _
-                                    "'" & Replace(.Item("DrCr"), "'", "''") & "', " & .Item("Amount") & ", " & _
+                                    "'" & Replace(.Item("DrCr"), "'", "''") & "', " & fnSqlNumber(.Item("Amount")) & ", " & _
                                     "'" & Replace(.Item("Party Head"), "'", "''") & "', '" & Replace(strNarration, "'", "''") & "'"
 
                     If strCostCenter = "" Then
@@ -158,21 +158,21 @@ Partial Public Class clsDataLayer
             Else
                 StrQry &= "'" & Replace(strDiscountName, "'", "''") & "', "
             End If
-            StrQry &= dblDiscountAmt & ","
+            StrQry &= fnSqlNumber(dblDiscountAmt) & ","
 
             If strPreTaxHead = "" Or dblPreTaxAmt = 0 Then
                 StrQry &= "Null,"
             Else
                 StrQry &= "'" & Replace(strPreTaxHead, "'", "''") & "', "
             End If
-            StrQry &= dblPreTaxAmt & ","
+            StrQry &= fnSqlNumber(dblPreTaxAmt) & ","
 
             If strTaxHead = "" Then
                 StrQry &= "Null,"
             Else
                 StrQry &= "'" & Replace(strTaxHead, "'", "''") & "',"
             End If
-            StrQry &= "'" & Replace(strAgainstFormNo, "'", "''") & "'," & dblTaxAmt & ", "
+            StrQry &= "'" & Replace(strAgainstFormNo, "'", "''") & "'," & fnSqlNumber(dblTaxAmt) & ", "
             If strProTaxHead = "" Or dblProTaxAmt = 0 Then
                 StrQry &= "Null,"
             Else
@@ -180,16 +180,16 @@ Partial Public Class clsDataLayer
             End If
 
             If strChallandate = "" Then
-                StrQry &= dblProTaxAmt & "," & dblKasarAmt & ",'" & Replace(strChallanNo, "'", "''") & "'," & StrParty_Head & ",'" & Replace(strOrderNo, "'", "''") & "',"
+                StrQry &= fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'" & Replace(strChallanNo, "'", "''") & "'," & StrParty_Head & ",'" & Replace(strOrderNo, "'", "''") & "',"
             Else
-                StrQry &= dblProTaxAmt & "," & dblKasarAmt & ",'" & Replace(strChallanNo, "'", "''") & "'," & Format(Convert.ToDateTime(strChallandate), "yyyyMMdd") & ",'" & Replace(strOrderNo, "'", "''") & "',"
+                StrQry &= fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'" & Replace(strChallanNo, "'", "''") & "'," & Format(Convert.ToDateTime(strChallandate), "yyyyMMdd") & ",'" & Replace(strOrderNo, "'", "''") & "',"
             End If
             If dtOrderDate = DirectCast(nulldate, DateTime) Then
                 StrQry &= "NULL"
             Else
                 StrQry &= dtOrderDate.ToString("yyyyMMdd")
             End If
-            StrQry &= "," & dblDiscPer & ","
+            StrQry &= "," & fnSqlNumber(dblDiscPer) & ","
 
             If strExciseHead = "" Or dblExciseAmt = 0 Then
                 StrQry &= "Null,"
@@ -197,11 +197,11 @@ Partial Public Class clsDataLayer
                 StrQry &= "'" & Replace(strExciseHead, "'", "''") & "',"
             End If
 
-            StrQry &= dblExcisePer & "," & dblExciseAmt & "," & intLoggedCompanyID & ",'" & Replace(strBillNo, "'", "''") & "', " & dblNetAmt & _
-                " , '" & Replace(strCostCenter, "'", "''") & "','" & Replace(strVehNo, "'", "''") & "'," & dblIssueTime & ",'" & Replace(strChapterHead, "'", "''") & "'," & dblCessAmt & "," & dblHECessAmt & "," & dblTaxableAmt
+            StrQry &= fnSqlNumber(dblExcisePer) & "," & fnSqlNumber(dblExciseAmt) & "," & intLoggedCompanyID & ",'" & Replace(strBillNo, "'", "''") & "', " & fnSqlNumber(dblNetAmt) & _
+                " , '" & Replace(strCostCenter, "'", "''") & "','" & Replace(strVehNo, "'", "''") & "'," & fnSqlNumber(dblIssueTime) & ",'" & Replace(strChapterHead, "'", "''") & "'," & fnSqlNumber(dblCessAmt) & "," & fnSqlNumber(dblHECessAmt) & "," & fnSqlNumber(dblTaxableAmt)
 
-            StrQry &= ",'" & Replace(strEx_GpNo, "'", "''") & "'," & dblEx_Basic & "," & dblEx_BedPerc & "," & dblEx_Bed & "," & dblEx_CessPerc & "," & _
-                        dblEx_Cess & "," & dblEx_HseCessPerc & "," & dblEX_HseCess & "," & dblEx_OthDuty & ",'" & Replace(strEx_Particulars, "'", "''") & "','" & Replace(Ex_CHSHNo, "'", "''") & "','" & Replace(strPartyExcise, "'", "''") & "', " & dblPretaxPer & "," & Format(dtCreditedDate, "yyyyMMdd")
+            StrQry &= ",'" & Replace(strEx_GpNo, "'", "''") & "'," & fnSqlNumber(dblEx_Basic) & "," & fnSqlNumber(dblEx_BedPerc) & "," & fnSqlNumber(dblEx_Bed) & "," & fnSqlNumber(dblEx_CessPerc) & "," & _
+                        fnSqlNumber(dblEx_Cess) & "," & fnSqlNumber(dblEx_HseCessPerc) & "," & fnSqlNumber(dblEX_HseCess) & "," & fnSqlNumber(dblEx_OthDuty) & ",'" & Replace(strEx_Particulars, "'", "''") & "','" & Replace(Ex_CHSHNo, "'", "''") & "','" & Replace(strPartyExcise, "'", "''") & "', " & fnSqlNumber(dblPretaxPer) & "," & Format(dtCreditedDate, "yyyyMMdd")
 
             StrQry &= ",'',0"
 
@@ -211,7 +211,7 @@ Partial Public Class clsDataLayer
                 StrQry &= ",'" & Replace(strTaxHead2, "'", "''") & "',"
             End If
 
-            StrQry &= dblTaxAmt2 & "," & dblTax1Per & "," & dblTax2Per
+            StrQry &= fnSqlNumber(dblTaxAmt2) & "," & fnSqlNumber(dblTax1Per) & "," & fnSqlNumber(dblTax2Per)
 
             StrQry &= "," & intConsigneeId
 
@@ -249,7 +249,7 @@ Partial Public Class clsDataLayer
                             Else
                                 StrQry &= Format(.Item("ChallanDt"), "yyyyMMdd") & ","
                             End If
-                            StrQry &= "'" & Replace(.Item("Item"), "'", "''") & "', " & IIf(IsDBNull(.Item("Units")) = True, 0, .Item("Units")) & ", " & .Item("Basic") & "," & intLoggedCompanyID & "," & .Item("Basicfromdb") & "," & IIf(.Item("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "','" & Replace(strPkg, "'", "''") & "'"
+                            StrQry &= "'" & Replace(.Item("Item"), "'", "''") & "', " & fnSqlNumber(IIf(IsDBNull(.Item("Units")) = True, 0, .Item("Units"))) & ", " & fnSqlNumber(.Item("Basic")) & "," & intLoggedCompanyID & "," & fnSqlNumber(.Item("Basicfromdb")) & "," & IIf(.Item("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "','" & Replace(strPkg, "'", "''") & "'"
                             StrQry &= ",'" & Replace(.Item("HSNCode"), "'", "''") & "'"
                             SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
                         End With
@@ -271,17 +271,17 @@ Partial Public Class clsDataLayer
                                         StrQry &= Format(.Item("ChallanDt"), "yyyyMMdd") & ","
                                     End If
 
-                                    StrQry &= "'" & Replace(.Item("Item"), "'", "''") & "', " & IIf(IsDBNull(.Item("Units")) = True, 0, .Item("Units")) & ", " & .Item("Basic") & "," & intLoggedCompanyID & "," & .Item("Basicfromdb") & "," & IIf(.Item("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "','" & Replace(strPkg, "'", "''") & "'"
+                                    StrQry &= "'" & Replace(.Item("Item"), "'", "''") & "', " & fnSqlNumber(IIf(IsDBNull(.Item("Units")) = True, 0, .Item("Units"))) & ", " & fnSqlNumber(.Item("Basic")) & "," & intLoggedCompanyID & "," & fnSqlNumber(.Item("Basicfromdb")) & "," & IIf(.Item("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "','" & Replace(strPkg, "'", "''") & "'"
                                     StrQry &= ",'" & Replace(.Item("HSNCode"), "'", "''") & "'"
                                     SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
                                 ElseIf strCompany = "P" Then
                                     StrQry = "Execute Usp_SaveDayBook_ItemDtl '" & Replace(strTransNo, "'", "''") & "', " & .Item("SrNo") & ", '', "
                                     StrQry &= "Null,"
-                                    StrQry &= "'" & Replace(.Item("Name"), "'", "''") & "', " & IIf(IsDBNull(.Item("Doc Qty")) = True, 0, .Item("Doc Qty")) & ", " & .Item("Basic") & "," & intLoggedCompanyID & "," & .Item("Basicfromdb") & "," & IIf(.Item("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "','" & Replace(strPkg, "'", "''") & "'"
+                                    StrQry &= "'" & Replace(.Item("Name"), "'", "''") & "', " & fnSqlNumber(IIf(IsDBNull(.Item("Doc Qty")) = True, 0, .Item("Doc Qty"))) & ", " & fnSqlNumber(.Item("Basic")) & "," & intLoggedCompanyID & "," & fnSqlNumber(.Item("Basicfromdb")) & "," & IIf(.Item("UpdateRate") = True, 1, 0) & ",'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "','" & Replace(strPkg, "'", "''") & "'"
                                     SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
                                 ElseIf strCompany = "J" Then
                                     StrQry = "Execute Usp_SaveDayBook_ItemDtlForNIM '" & Replace(strTransNo, "'", "''") & "', " & .Item("SrNo") & ", '', null,"
-                                    StrQry &= "'" & Replace(.Item("Item"), "'", "''") & "', " & IIf(IsDBNull(.Item("Units")) = True, 0, .Item("Units")) & ", " & .Item("Basic") & "," & intLoggedCompanyID & ",0,0,'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "','" & Replace(.Item("Brand"), "'", "''") & "','" & Replace(.Item("Product"), "'", "''") & "','" & Replace(.Item("Size"), "'", "''") & "'," & .Item("DiscPer") & "," & .Item("DiscAmt")
+                                    StrQry &= "'" & Replace(.Item("Item"), "'", "''") & "', " & fnSqlNumber(IIf(IsDBNull(.Item("Units")) = True, 0, .Item("Units"))) & ", " & fnSqlNumber(.Item("Basic")) & "," & intLoggedCompanyID & ",0,0,'" & Replace(strACName, "'", "''") & "','s','" & Replace(strUserID, "'", "''") & "','" & Replace(.Item("Brand"), "'", "''") & "','" & Replace(.Item("Product"), "'", "''") & "','" & Replace(.Item("Size"), "'", "''") & "'," & fnSqlNumber(.Item("DiscPer")) & "," & fnSqlNumber(.Item("DiscAmt"))
 
                                     SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
                                 End If
@@ -328,11 +328,11 @@ Partial Public Class clsDataLayer
                                 StrQry &= .Item("DIP_SRNO") & "," & .Item("DIP_PackNo") & ",'" & Replace(.Item("DIP_Packing"), "'", "''") & "'"
                                 StrQry &= ",'" & Replace(.Item("DIP_PkgType"), "'", "''") & "'," & IIf(IsDBNull(.Item("DIP_Nos")) = True, 0, .Item("DIP_Nos"))
 
-                                StrQry &= "," & IIf(IsDBNull(.Item("DIP_GrossWt")) = True, 0, .Item("DIP_GrossWt")) & "," & IIf(IsDBNull(.Item("DIP_TareWt")) = True, 0, .Item("DIP_TareWt"))
-                                StrQry &= "," & IIf(IsDBNull(.Item("DIP_NETWt")) = True, 0, .Item("DIP_NETWt")) & "," & IIf(IsDBNull(.Item("DIP_Mtr_Per")) = True, 0, .Item("DIP_Mtr_Per"))
-                                StrQry &= "," & IIf(IsDBNull(.Item("DIP_TotalMtr")) = True, 0, .Item("DIP_TotalMtr")) & "," & IIf(IsDBNull(.Item("DIP_Piece_Per")) = True, 0, .Item("DIP_Piece_Per"))
+                                StrQry &= "," & fnSqlNumber(IIf(IsDBNull(.Item("DIP_GrossWt")) = True, 0, .Item("DIP_GrossWt"))) & "," & fnSqlNumber(IIf(IsDBNull(.Item("DIP_TareWt")) = True, 0, .Item("DIP_TareWt")))
+                                StrQry &= "," & fnSqlNumber(IIf(IsDBNull(.Item("DIP_NETWt")) = True, 0, .Item("DIP_NETWt"))) & "," & fnSqlNumber(IIf(IsDBNull(.Item("DIP_Mtr_Per")) = True, 0, .Item("DIP_Mtr_Per")))
+                                StrQry &= "," & fnSqlNumber(IIf(IsDBNull(.Item("DIP_TotalMtr")) = True, 0, .Item("DIP_TotalMtr"))) & "," & fnSqlNumber(IIf(IsDBNull(.Item("DIP_Piece_Per")) = True, 0, .Item("DIP_Piece_Per")))
                                 StrQry &= "," & IIf(IsDBNull(.Item("DIP_TotalPiece")) = True, 0, .Item("DIP_TotalPiece"))
-                                StrQry &= "," & IIf(IsDBNull(.Item("DIP_ReelWt")) = True, 0, .Item("DIP_ReelWt"))
+                                StrQry &= "," & fnSqlNumber(IIf(IsDBNull(.Item("DIP_ReelWt")) = True, 0, .Item("DIP_ReelWt")))
 
                                 SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
                             End With
@@ -351,7 +351,7 @@ Partial Public Class clsDataLayer
                             "'" & Replace(strCashTransNo, "'", "''") & "', " & _
                             "2, " & _
                             "'" & dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', " & _
-                            dblHdrAmt & ",'', "
+                            fnSqlNumber(dblHdrAmt) & ",'', "
 
                 StrQry &= "NULL,"
 
@@ -392,7 +392,7 @@ Partial Public Class clsDataLayer
                         "'" & Replace(strCashTransNo, "'", "''") & "', " & _
                         "'" & "C" & "', "
 
-                StrQry &= dblHdrAmt & ",'" & Replace(strACName, "'", "''") & "','" & Replace(strCashAc, "'", "''") & "','',"
+                StrQry &= fnSqlNumber(dblHdrAmt) & ",'" & Replace(strACName, "'", "''") & "','" & Replace(strCashAc, "'", "''") & "','',"
 
                 StrQry &= "'" & Replace(strCostCenter, "'", "''") & "'"
 
@@ -429,7 +429,7 @@ Partial Public Class clsDataLayer
                 SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
 
                 StrQry = "Usp_AgSave  " & _
-                       "'" & Replace(strCashTransNo, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "','" & Replace(strACName, "'", "''") & "'," & dblHdrAmt & "," & intLoggedCompanyID
+                       "'" & Replace(strCashTransNo, "'", "''") & "','" & Replace(strTransNo, "'", "''") & "','" & Replace(strACName, "'", "''") & "'," & fnSqlNumber(dblHdrAmt) & "," & intLoggedCompanyID
                 SqlHelper.ExecuteNonQuery(tran, CommandType.Text, StrQry)
 
                 StrQry = "Usp_AgUpdatebalanceofSingleAC '" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID
