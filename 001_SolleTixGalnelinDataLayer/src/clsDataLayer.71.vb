@@ -29,7 +29,7 @@ Partial Public Class clsDataLayer
             OldTransNo = strTransNo
             strSql = "Execute USP_CallSaveSaleDaybookHdr '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & _
                          dtTransDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', " & _
-                         dblAmount & ", '" & _
+                         fnSqlNumber(dblAmount) & ", '" & _
                          Replace(strBillNo, "'", "''") & "', "
 
             If dtBillDate = "" Then
@@ -67,7 +67,7 @@ Partial Public Class clsDataLayer
                     With .Rows(iLoop)
                         strSql = "Usp_SavePaymentDtl  '" & Replace(strTransNo, "'", "''") & "', '" & _
                         Microsoft.VisualBasic.Left(.Item("Dr_Cr"), 1) & "', "
-                        strSql = strSql & .Item("Amount") & ",'" & _
+                        strSql = strSql & fnSqlNumber(.Item("Amount")) & ",'" & _
                         Replace(.Item("Account"), "'", "''") & "','" & _
                         Replace(strACName, "'", "''") & "','" & _
                         Replace(.Item("Narration"), "'", "''") & "',"
@@ -135,24 +135,24 @@ Partial Public Class clsDataLayer
                 Replace(strLRNO, "'", "''") & "', " & _
                 dtLRDate.ToString("yyyyMMdd") & ", '" & _
                 Replace(strVehNo, "'", "''") & "', " & _
-                dblIssueTime & ", '" & _
+                fnSqlNumber(dblIssueTime) & ", '" & _
                 Replace(strDespThrou, "'", "''") & "', '" & _
                 Replace(strFrieghtDetails, "'", "''") & "', " & _
                 IIf(strExciseHead = "", "NULL", "'" & Replace(strExciseHead, "'", "''") & "'") & ", " & _
-                dblExciseAmt & ", " & _
-                dblCessAmt & ", " & _
-                dblHECessAmt & ", " & _
+                fnSqlNumber(dblExciseAmt) & ", " & _
+                fnSqlNumber(dblCessAmt) & ", " & _
+                fnSqlNumber(dblHECessAmt) & ", " & _
                 IIf(strPreTaxHead = "", "NULL", "'" & Replace(strPreTaxHead, "'", "''") & "'") & ", " & _
-                dblPreTaxAmt & ", " & _
+                fnSqlNumber(dblPreTaxAmt) & ", " & _
                 IIf(strTaxHead = "", "NULL", "'" & Replace(strTaxHead, "'", "''") & "'") & ", '" & _
                 Replace(strAgainstFormNo, "'", "''") & "', " & _
-                dblTaxAmt & ", " & _
+                fnSqlNumber(dblTaxAmt) & ", " & _
                 IIf(strProTaxHead = "", "NULL", "'" & Replace(strProTaxHead, "'", "''") & "'") & ", " & _
-                dblProTaxAmt & ", " & _
-                dblKasarAmt & ", '" & _
+                fnSqlNumber(dblProTaxAmt) & ", " & _
+                fnSqlNumber(dblKasarAmt) & ", '" & _
                 Replace("N", "'", "''") & "'"
 
-                strSql = strSql & " ,'" & Replace(strPreExciseHead, "'", "''") & "', " & dblPreExciseAmt & ", " & dblPreExcisePer
+                strSql = strSql & " ,'" & Replace(strPreExciseHead, "'", "''") & "', " & fnSqlNumber(dblPreExciseAmt) & ", " & fnSqlNumber(dblPreExcisePer)
                 strSql = strSql & " ,'" & Replace(strSalesHead, "'", "''") & "'"
 
                 libDAAB.SqlHelper.ExecuteNonQuery(tr, CommandType.Text, strSql)
