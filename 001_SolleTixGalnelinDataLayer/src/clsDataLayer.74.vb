@@ -295,7 +295,7 @@ Partial Public Class clsDataLayer
             ' The argument order must match the procedure exactly. The margins, spacing and chq
             ' and ruler sizes are Doubles joined without quotes, and the text fields have their
             ' quotes doubled.
-            strQuery = "Execute USP_InsertOrUpdateLabelDetails '" & Replace(strACName, "'", "''") & "', '" & Replace(strLbAddress, "'", "''") & "','" & Replace(strLbCompany, "'", "''") & "','" & Replace(strLbCCTel, "'", "''") & "','" & Replace(strLbCCEmail, "'", "''") & "'," & dblLbTMargin & "," & dblLbBMargin & "," & dblLbRTMargin & "," & dblLbLtMargin & "," & dblLbSpace & "," & intChqWidth & ", " & intChqHeight & "," & intRulerWidth & ", " & intRulerHeight & "," & dblLbSpaceRows & ",'" & Replace(strLbImportedon, "'", "''") & "','" & Replace(strLbPkdOn, "'", "''") & "','" & Replace(strLbLine1, "'", "''") & "','" & Replace(strLbLine2, "'", "''") & "','" & Replace(strLbLine3, "'", "''") & "','" & Replace(strLabelType, "'", "''") & "'"
+            strQuery = "Execute USP_InsertOrUpdateLabelDetails '" & Replace(strACName, "'", "''") & "', '" & Replace(strLbAddress, "'", "''") & "','" & Replace(strLbCompany, "'", "''") & "','" & Replace(strLbCCTel, "'", "''") & "','" & Replace(strLbCCEmail, "'", "''") & "'," & fnSqlNumber(dblLbTMargin) & "," & fnSqlNumber(dblLbBMargin) & "," & fnSqlNumber(dblLbRTMargin) & "," & fnSqlNumber(dblLbLtMargin) & "," & fnSqlNumber(dblLbSpace) & "," & fnSqlNumber(intChqWidth) & ", " & fnSqlNumber(intChqHeight) & "," & fnSqlNumber(intRulerWidth) & ", " & fnSqlNumber(intRulerHeight) & "," & fnSqlNumber(dblLbSpaceRows) & ",'" & Replace(strLbImportedon, "'", "''") & "','" & Replace(strLbPkdOn, "'", "''") & "','" & Replace(strLbLine1, "'", "''") & "','" & Replace(strLbLine2, "'", "''") & "','" & Replace(strLbLine3, "'", "''") & "','" & Replace(strLabelType, "'", "''") & "'"
 
 
             ' The header procedure must return the account ID as its first value. A null or
@@ -312,9 +312,9 @@ Partial Public Class clsDataLayer
                     With dtPosition.Rows(i)
                         ' Each position row needs Obj_Name, Obj_Top, Obj_Left, Obj_FontName,
                         ' Obj_FontSize and Obj_FontStyle. The numeric ones are joined without
-                        ' quotes, so each must print as a plain number, for example 12.5 and not
+                        ' quotes through fnSqlNumber, so each prints as a plain number, for example 12.5 and not
                         ' 12,5, which would read as two arguments.
-                        strQuery = "Execute USP_InsertOrUpdateLabelLocationDetails " & intAcID & ", '" & Replace(.Item("Obj_Name").ToString, "'", "''") & "', " & .Item("Obj_Top") & ", " & .Item("Obj_Left") & ", '" & Replace(.Item("Obj_FontName").ToString, "'", "''") & "', " & .Item("Obj_FontSize") & ",'" & Replace(.Item("Obj_FontStyle").ToString, "'", "''") & "'"
+                        strQuery = "Execute USP_InsertOrUpdateLabelLocationDetails " & intAcID & ", '" & Replace(.Item("Obj_Name").ToString, "'", "''") & "', " & fnSqlNumber(.Item("Obj_Top")) & ", " & fnSqlNumber(.Item("Obj_Left")) & ", '" & Replace(.Item("Obj_FontName").ToString, "'", "''") & "', " & fnSqlNumber(.Item("Obj_FontSize")) & ",'" & Replace(.Item("Obj_FontStyle").ToString, "'", "''") & "'"
                         intRes = SqlHelper.ExecuteNonQuery(memTrans, CommandType.Text, strQuery)
                     End With
                 Next
