@@ -225,7 +225,7 @@ Partial Public Class clsDataLayer
                 ' undoes its generation.
                 strBillNo = SqlHelper.ExecuteScalar(trnSave, CommandType.Text, strSQL)
 
-                strSQL = "Execute Usp_CallSaveDayBookHdr_LorlafenFA  '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & dblHdrAmt & ", " _
+                strSQL = "Execute Usp_CallSaveDayBookHdr_LorlafenFA  '" & Replace(strTransNo, "'", "''") & "', " & intDocID & ", '" & Format(dtTransDate, "yyyyMMdd") & "', " & fnSqlNumber(dblHdrAmt) & ", " _
                   & "'" & Replace(strbankname, "'", "''") & "', " _
                   & "'" & Replace(strPlace, "'", "''") & "', " _
                   & "'" & Replace(strBillNo, "'", "''") & "', "
@@ -252,7 +252,7 @@ Partial Public Class clsDataLayer
                 IIf(blnIsSystemEntry, 1, 0) & ", '" &
                 Replace(strUserID, "'", "''") & "','" &
                        Replace(strGrTransNo, "'", "''") & "'," &
-                        IIf(blnACPayeeOnly, 1, 0) & ",'" & Replace(strSupportDoc, "'", "''") & "'," & dblRate & ", '" & Replace(strChqNo, "'", "''") & "' "
+                        IIf(blnACPayeeOnly, 1, 0) & ",'" & Replace(strSupportDoc, "'", "''") & "'," & fnSqlNumber(dblRate) & ", '" & Replace(strChqNo, "'", "''") & "' "
                 dsTemp = SqlHelper.ExecuteDataset(trnSave, CommandType.Text, strSQL)
                 ' The header procedure reports a failure through ErrMsg instead of raising one.
                 ' Any text here causes the whole transaction to roll back further down.
@@ -282,7 +282,7 @@ Partial Public Class clsDataLayer
                                 strDC = "C"
                             End If
                             strSQL = "Usp_SavePaymentDtl  '" & Replace(strTransNo, "'", "''") & "','" & strDC & "',"
-                            strSQL = strSQL & .Item("Amt") & ",'" & Replace(.Item("Ac_Name"), "'", "''") & "','" & Replace(strACName, "'", "''") & "','" & Replace(.Item("Narration"), "'", "''") & "','" & Replace(strCostCenter, "'", "''") & "'," & intLoggedCompanyID & "," & intGrpCompanyId & ""
+                            strSQL = strSQL & fnSqlNumber(.Item("Amt")) & ",'" & Replace(.Item("Ac_Name"), "'", "''") & "','" & Replace(strACName, "'", "''") & "','" & Replace(.Item("Narration"), "'", "''") & "','" & Replace(strCostCenter, "'", "''") & "'," & intLoggedCompanyID & "," & intGrpCompanyId & ""
                             strSQL = strSQL & ", 0,0,0,0,'','', "
                             strSQL = strSQL & "Null"
                             strSQL = strSQL & ",'',0,0,0,0,0,'' "
@@ -298,39 +298,39 @@ Partial Public Class clsDataLayer
                 strSQL = "Usp_DelInvoice  '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ""
                 SqlHelper.ExecuteNonQuery(trnSave, CommandType.Text, strSQL)
 
-                strSQL = "Usp_SaveInvoice_LorlafenFA '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ",'" & Replace(strPartHead, "'", "''") & "','" & Replace(strBillNo, "'", "''") & "'," & dbAmount & ","
+                strSQL = "Usp_SaveInvoice_LorlafenFA '" & Replace(strTransNo, "'", "''") & "'," & intLoggedCompanyID & ",'" & Replace(strPartHead, "'", "''") & "','" & Replace(strBillNo, "'", "''") & "'," & fnSqlNumber(dbAmount) & ","
                 If strPreTaxHead = "" Or dblPreTaxAmt = 0 Then
                     strSQL = strSQL & "Null,"
                 Else
                     strSQL = strSQL & "'" & Replace(strPreTaxHead, "'", "''") & "', "
                 End If
-                strSQL = strSQL & dblPreTaxAmt & ","
+                strSQL = strSQL & fnSqlNumber(dblPreTaxAmt) & ","
 
                 If strTaxHead = "" Then
                     strSQL = strSQL & "Null,"
                 Else
                     strSQL = strSQL & "'" & Replace(strTaxHead, "'", "''") & "',"
                 End If
-                strSQL = strSQL & dblTaxAmt1 & ", "
+                strSQL = strSQL & fnSqlNumber(dblTaxAmt1) & ", "
                 If strProTaxHead = "" Or dblProTaxAmt = 0 Then
                     strSQL = strSQL & "Null,"
                 Else
                     strSQL = strSQL & "'" & Replace(strProTaxHead, "'", "''") & "',"
                 End If
-                strSQL = strSQL & dblProTaxAmt & "," & dblKasarAmt & ",'" & Replace(strCostCenter, "'", "''") & "'," & dblTaxableAmt & ",'" & Format(dtpBillSDate, "yyyyMMdd") & "','" & Format(dtpBillEDate, "yyyyMMdd") & "','" & Replace(strExciseHead, "'", "''") & "'," & dblExcisePer & "," & dblExciseAmt & "," & dblCessAmount & "," & dblHECessAmt & "," & dblKKCessAmt
+                strSQL = strSQL & fnSqlNumber(dblProTaxAmt) & "," & fnSqlNumber(dblKasarAmt) & ",'" & Replace(strCostCenter, "'", "''") & "'," & fnSqlNumber(dblTaxableAmt) & ",'" & Format(dtpBillSDate, "yyyyMMdd") & "','" & Format(dtpBillEDate, "yyyyMMdd") & "','" & Replace(strExciseHead, "'", "''") & "'," & fnSqlNumber(dblExcisePer) & "," & fnSqlNumber(dblExciseAmt) & "," & fnSqlNumber(dblCessAmount) & "," & fnSqlNumber(dblHECessAmt) & "," & fnSqlNumber(dblKKCessAmt)
                 If strPreExciseHead = "" Or dblPreExciseAmt = 0 Then   'added on 18.01.05
                     strSQL = strSQL & ",'',0"
                 Else
-                    strSQL = strSQL & ",'" & Replace(strPreExciseHead, "'", "''") & "'," & dblPreExciseAmt & ""
+                    strSQL = strSQL & ",'" & Replace(strPreExciseHead, "'", "''") & "'," & fnSqlNumber(dblPreExciseAmt) & ""
                 End If
                 If strTaxHead2 = "" Then
                     strSQL = strSQL & ",Null,"
                 Else
                     strSQL = strSQL & ",'" & Replace(strTaxHead2, "'", "''") & "',"
                 End If
-                strSQL = strSQL & dblTaxAmt2 & "," & dblTax1Per & "," & dblTax2Per                 'added on 22.06.05
+                strSQL = strSQL & fnSqlNumber(dblTaxAmt2) & "," & fnSqlNumber(dblTax1Per) & "," & fnSqlNumber(dblTax2Per)                 'added on 22.06.05
                 strSQL = strSQL & ",'" & Replace(strJobNo, "'", "''") & "'"
-                strSQL = strSQL & "," & dblFeesDue & "," & dblPrevFeesDue & "," & dblFeesRecd & ",'" & Replace(strInvoiceStatus, "'", "''") & "'" 'added on 23.04.2007
+                strSQL = strSQL & "," & fnSqlNumber(dblFeesDue) & "," & fnSqlNumber(dblPrevFeesDue) & "," & fnSqlNumber(dblFeesRecd) & ",'" & Replace(strInvoiceStatus, "'", "''") & "'" 'added on 23.04.2007
                 strSQL = strSQL & "," & blnBillUnderReverseCal
                 strSQL = strSQL & ",'" & Replace(strGSTCategory, "'", "''") & "','" & Replace(strEligibility, "'", "''") & "'"
                 strSQL = strSQL & ",'" & Replace(strRefInvNo, "'", "''") & "'"
@@ -367,7 +367,7 @@ Partial Public Class clsDataLayer
                     dbAmount = dblRate * (DateDiff(DateInterval.Month, dtpBillSDate, dtpBillEDate) + 1)
 
                     strSQL = "Execute USP_UpdateOSforNetandServTax " & intDocID & ", " & "'" & Replace(strTransNo, "'", "''") & "', " _
-                             & "'" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID & "," & dbAmount & "," & dblExciseAmt & "," & dblCessAmount + dblHECessAmt & "," & dblKKCessAmt
+                             & "'" & Replace(strACName, "'", "''") & "'," & intLoggedCompanyID & "," & fnSqlNumber(dbAmount) & "," & fnSqlNumber(dblExciseAmt) & "," & fnSqlNumber(dblCessAmount + dblHECessAmt) & "," & fnSqlNumber(dblKKCessAmt)
                     SqlHelper.ExecuteNonQuery(trnSave, CommandType.Text, strSQL)
                 End If
 
