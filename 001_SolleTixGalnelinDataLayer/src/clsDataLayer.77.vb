@@ -381,11 +381,11 @@ Partial Public Class clsDataLayer
                                                     Replace(strSChqNo, "'", "''") & "'," & _
                                                     Format(dtpSChqDate, "yyyyMMdd") & ",'" & _
                                                     Replace(strSDrawnBank, "'", "''") & "'," & _
-                                                    dblSPayableAmt & "," & _
-                                                    dblSPaidAmt & "," & _
-                                                    dblSServTax & "," & _
-                                                    dblSCess & "," & _
-                                                    dblSHCess & _
+                                                    fnSqlNumber(dblSPayableAmt) & "," & _
+                                                    fnSqlNumber(dblSPaidAmt) & "," & _
+                                                    fnSqlNumber(dblSServTax) & "," & _
+                                                    fnSqlNumber(dblSCess) & "," & _
+                                                    fnSqlNumber(dblSHCess) & _
                                                     ""
             SqlHelper.ExecuteNonQuery(objTrans, CommandType.Text, strSql)
 
@@ -565,7 +565,7 @@ Partial Public Class clsDataLayer
             End If
             ' Arguments in order: company, account name, dtpSdate, dtpEDate, burning loss,
             ' criteria and item. Strings are quoted with their single quotes doubled.
-            strSql = "Usp_getReportSourceforChallan " & intLoggedCompanyID & ",'" & Replace(strACName, "'", "''") & "'," & Format(dtpSdate, "yyyyMMdd") & "," & Format(dtpEDate, "yyyyMMdd") & "," & dblBurningLoss & ",'" & Replace(strCriteria, "'", "''") & "','" & Replace(strItem, "'", "''") & "'"
+            strSql = "Usp_getReportSourceforChallan " & intLoggedCompanyID & ",'" & Replace(strACName, "'", "''") & "'," & Format(dtpSdate, "yyyyMMdd") & "," & Format(dtpEDate, "yyyyMMdd") & "," & fnSqlNumber(dblBurningLoss) & ",'" & Replace(strCriteria, "'", "''") & "','" & Replace(strItem, "'", "''") & "'"
             Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
         Catch ex As Exception
             Return Nothing
