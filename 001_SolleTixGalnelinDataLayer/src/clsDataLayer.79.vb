@@ -270,9 +270,9 @@ Partial Public Class clsDataLayer
             For i As Integer = 0 To Dt_Opening.Rows.Count - 1
                 With Dt_Opening.Rows(i)
                     ' OP_Qty and OP_Value go in unquoted, so they must convert to valid numeric
-                    ' literals. A null value leaves an empty argument and the batch fails.
-                    strSql = "Execute Usp_SaveOpening_BalanceSTK '" & Replace(CStr(.Item("Im_Name")), "'", "''") & "', " & .Item("OP_Qty") & ","
-                    strSql = strSql & .Item("OP_Value") & ",  " & intLoggedCompanyID & ",'" & Replace(strUserID, "'", "''") & "'"
+                    ' literals. A null value makes fnSqlNumber throw and the batch fails.
+                    strSql = "Execute Usp_SaveOpening_BalanceSTK '" & Replace(CStr(.Item("Im_Name")), "'", "''") & "', " & fnSqlNumber(.Item("OP_Qty")) & ","
+                    strSql = strSql & fnSqlNumber(.Item("OP_Value")) & ",  " & intLoggedCompanyID & ",'" & Replace(strUserID, "'", "''") & "'"
                 End With
                 ' Each call runs inside trans. A command on conn without it would fail while the
                 ' transaction is open.
@@ -482,7 +482,7 @@ Partial Public Class clsDataLayer
             conn.Open()
         End If
         Try
-            strSql = "exec usp_sh_updatemsg " & intId & "," & IIf(blnQueStatus, 1, 0) & "," & intQueOut & ",'" & Replace(strQueFailedMsg, "'", "''") & "'," & IIf(blnQueSent, 1, 0) & "," & IIf(blnRetry, 1, 0)
+            strSql = "exec usp_sh_updatemsg " & intId & "," & IIf(blnQueStatus, 1, 0) & "," & fnSqlNumber(intQueOut) & ",'" & Replace(strQueFailedMsg, "'", "''") & "'," & IIf(blnQueSent, 1, 0) & "," & IIf(blnRetry, 1, 0)
             ExecuteNonQuery(conn, CommandType.Text, strSql)
         Catch ex As Exception
             Return False
