@@ -108,7 +108,7 @@ Partial Public Class clsDataLayer
             ' inside one literal. Dates go unquoted as eight-digit yyyyMMdd numbers.
             strSql = "Usp_SaveDayToDayTask " & intJobID & ",'" & Replace(strJobUserName, "'", "''") & "'," & Format(dtpJobDate, "yyyyMMdd") & ",'"
             strSql = strSql & Replace(strJobCode, "'", "''") & "','" & Replace(strJobSrNo, "'", "''") & "','"
-            strSql = strSql & Replace(strJobType, "'", "''") & "'," & dblJobHours & ",'"
+            strSql = strSql & Replace(strJobType, "'", "''") & "'," & fnSqlNumber(dblJobHours) & ",'"
             strSql = strSql & Replace(strremark, "'", "''") & "'," & intLoggedInCompanyId
             strSql = strSql & ",'" & Replace(strACName, "'", "''") & "'"
 
@@ -565,8 +565,8 @@ Partial Public Class clsDataLayer
                             ' Replace would otherwise receive a DBNull. The table must have
                             ' SRNo, StagesOfWork, Percentage and PercentageOf columns.
                             ' Percentage and PercentageOf go in unquoted, as numbers.
-                            strSql = "Usp_SaveJobMasterDtl '" & Replace(strJobNo, "'", "''") & "','" & Replace(.Item("SRNo") & "", "'", "''") & "','" & Replace(.Item("StagesOfWork") & "", "'", "''") & "'," & .Item("Percentage")
-                            strSql = strSql & "," & .Item("PercentageOf") & "," & intLoggedInCompanyId
+                            strSql = "Usp_SaveJobMasterDtl '" & Replace(strJobNo, "'", "''") & "','" & Replace(.Item("SRNo") & "", "'", "''") & "','" & Replace(.Item("StagesOfWork") & "", "'", "''") & "'," & fnSqlNumber(.Item("Percentage"))
+                            strSql = strSql & "," & fnSqlNumber(.Item("PercentageOf")) & "," & intLoggedInCompanyId
                             libDAAB.SqlHelper.ExecuteNonQuery(tran, CommandType.Text, strSql)
                         End With
                     Next
