@@ -45,34 +45,34 @@ Partial Public Class clsDataLayer
                      "@Is_Senior = " & CStr(IIf(blnIsSenior, 1, 0)) & ", " & _
                      "@Is_Super_Senior = " & CStr(IIf(blnIsSuperSenior, 1, 0)) & ", " & _
                      "@Allow_Loss_SetOff = " & CStr(IIf(blnAllowLossSetOff, 1, 0)) & ", " & _
-                     "@Income_From_Salary = " & CStr(decIncome_From_Salary) & ", " & _
-                     "@Std_Deduction = " & CStr(decStd_Deduction) & ", " & _
-                     "@Net_Salary = " & CStr(decNet_Salary) & ", " & _
-                     "@Income_From_Business = " & CStr(decIncome_From_Business) & ", " & _
-                     "@STCG_111A = " & CStr(decSTCG_111A) & ", " & _
-                     "@LTCG_112A = " & CStr(decLTCG_112A) & ", " & _
-                     "@Income_From_Other_Sources = " & CStr(decIncome_From_Other_Sources) & ", " & _
-                     "@Gross_Total_Income = " & CStr(decGross_Total_Income) & ", " & _
-                     "@Total_VIA_Deductions = " & CStr(decTotal_VIA_Deductions) & ", " & _
-                     "@Total_Income_Before_Round = " & CStr(decTotal_Income_Before_Round) & ", " & _
-                     "@Total_Income_Rounded = " & CStr(decTotal_Income_Rounded) & ", " & _
-                     "@Normal_Income_For_Tax = " & CStr(decNormal_Income_For_Tax) & ", " & _
-                     "@Slab_Tax = " & CStr(decSlab_Tax) & ", " & _
-                     "@Tax_STCG_111A = " & CStr(decTax_STCG_111A) & ", " & _
-                     "@Tax_LTCG_112A = " & CStr(decTax_LTCG_112A) & ", " & _
-                     "@Rebate_87A = " & CStr(decRebate_87A) & ", " & _
-                     "@Surcharge = " & CStr(decSurcharge) & ", " & _
-                     "@Cess = " & CStr(decCess) & ", " & _
-                     "@Total_Tax = " & CStr(decTotal_Tax) & ", " & _
-                     "@TDS_Others = " & CStr(decTDS_Others) & ", " & _
-                     "@Advance_Tax = " & CStr(decAdvance_Tax) & ", " & _
-                     "@Self_Assessment_Tax = " & CStr(decSelf_Assessment_Tax) & ", " & _
-                     "@Total_Prepaid_Taxes = " & CStr(decTotal_Prepaid_Taxes) & ", " & _
-                     "@Tax_Before_Interest = " & CStr(decTax_Before_Interest) & ", " & _
-                     "@Refund_Due = " & CStr(decRefund_Due) & ", " & _
-                     "@Balance_Tax_Payable = " & CStr(decBalance_Tax_Payable) & ", " & _
-                     "@LTCG_Loss_CarryForward = " & CStr(decLTCG_Loss_CarryForward) & ", " & _
-                     "@STCG_Loss_CarryForward = " & CStr(decSTCG_Loss_CarryForward) & ", " & _
+                     "@Income_From_Salary = " & fnSqlNumber(decIncome_From_Salary) & ", " & _
+                     "@Std_Deduction = " & fnSqlNumber(decStd_Deduction) & ", " & _
+                     "@Net_Salary = " & fnSqlNumber(decNet_Salary) & ", " & _
+                     "@Income_From_Business = " & fnSqlNumber(decIncome_From_Business) & ", " & _
+                     "@STCG_111A = " & fnSqlNumber(decSTCG_111A) & ", " & _
+                     "@LTCG_112A = " & fnSqlNumber(decLTCG_112A) & ", " & _
+                     "@Income_From_Other_Sources = " & fnSqlNumber(decIncome_From_Other_Sources) & ", " & _
+                     "@Gross_Total_Income = " & fnSqlNumber(decGross_Total_Income) & ", " & _
+                     "@Total_VIA_Deductions = " & fnSqlNumber(decTotal_VIA_Deductions) & ", " & _
+                     "@Total_Income_Before_Round = " & fnSqlNumber(decTotal_Income_Before_Round) & ", " & _
+                     "@Total_Income_Rounded = " & fnSqlNumber(decTotal_Income_Rounded) & ", " & _
+                     "@Normal_Income_For_Tax = " & fnSqlNumber(decNormal_Income_For_Tax) & ", " & _
+                     "@Slab_Tax = " & fnSqlNumber(decSlab_Tax) & ", " & _
+                     "@Tax_STCG_111A = " & fnSqlNumber(decTax_STCG_111A) & ", " & _
+                     "@Tax_LTCG_112A = " & fnSqlNumber(decTax_LTCG_112A) & ", " & _
+                     "@Rebate_87A = " & fnSqlNumber(decRebate_87A) & ", " & _
+                     "@Surcharge = " & fnSqlNumber(decSurcharge) & ", " & _
+                     "@Cess = " & fnSqlNumber(decCess) & ", " & _
+                     "@Total_Tax = " & fnSqlNumber(decTotal_Tax) & ", " & _
+                     "@TDS_Others = " & fnSqlNumber(decTDS_Others) & ", " & _
+                     "@Advance_Tax = " & fnSqlNumber(decAdvance_Tax) & ", " & _
+                     "@Self_Assessment_Tax = " & fnSqlNumber(decSelf_Assessment_Tax) & ", " & _
+                     "@Total_Prepaid_Taxes = " & fnSqlNumber(decTotal_Prepaid_Taxes) & ", " & _
+                     "@Tax_Before_Interest = " & fnSqlNumber(decTax_Before_Interest) & ", " & _
+                     "@Refund_Due = " & fnSqlNumber(decRefund_Due) & ", " & _
+                     "@Balance_Tax_Payable = " & fnSqlNumber(decBalance_Tax_Payable) & ", " & _
+                     "@LTCG_Loss_CarryForward = " & fnSqlNumber(decLTCG_Loss_CarryForward) & ", " & _
+                     "@STCG_Loss_CarryForward = " & fnSqlNumber(decSTCG_Loss_CarryForward) & ", " & _
                      "@User_ID = '" & Replace(strUser_ID, "'", "''") & "', " & _
                      "@Remarks = " & strRemarksSql & "; " & _
                      "SELECT @SavedCompID AS Comp_ID;"
@@ -481,7 +481,7 @@ Partial Public Class clsDataLayer
         Dim decVal As Decimal = 0
         If Decimal.TryParse(row(columnName).ToString(), decVal) Then
             ' F2 rounds to two decimals, so 1234.567 becomes "1234.57".
-            Return decVal.ToString("F2")
+            Return decVal.ToString("F2", System.Globalization.CultureInfo.InvariantCulture)
         End If
         Return "0"
     End Function
