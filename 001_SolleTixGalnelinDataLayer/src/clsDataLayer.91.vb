@@ -610,7 +610,7 @@ Partial Public Class clsDataLayer
             ' CompID and Tolerance are inlined as numbers. Only the year string is quoted.
             strSql = "EXEC brarevo.Usp_RunAISReconciliation @ComID = " & CompID &
                     ", @Asst_Year = '" & Replace(AsstYear, "'", "''") &
-                    "', @Tolerance = " & Tolerance
+                    "', @Tolerance = " & fnSqlNumber(Tolerance)
 
             Return SqlHelper.ExecuteDataset(conn, CommandType.Text, strSql)
 
