@@ -4,7 +4,7 @@ Imports libDAAB
 Partial Public Class clsDataLayer
 
 #Region "Item Master"
-    ' Units and item groups come from fnGetTypeDtlDLUN and fnGetTypeDtlDLIG (clsDataLayer.72.vb).
+    ' Units and item groups come from fnGetTypeDtlDLUN and fnGetTypeDtlDLIG (clsDataLayer.MAHDeleteAndTypes.vb).
 
     ''' <summary>Groups offered on the item master, every result set of the procedure.</summary>
     Public Function fnGetGroups() As DataSet
@@ -119,7 +119,7 @@ Partial Public Class clsDataLayer
 #End Region
 
 #Region "Consignee Master"
-    ' State checks use fnValidateStateAndStateCode (clsDataLayer.81.vb), the state list fnFillComboForState (clsDataLayer.25.vb).
+    ' State checks use fnValidateStateAndStateCode (clsDataLayer.GSTAndProjectManagement.vb), the state list fnFillComboForState (clsDataLayer.AccountDetailsAndDateRanges.vb).
 
     ''' <summary>The consignee fields that add and edit send, after the leading arguments given.</summary>
     Private Function fnConsigneeParameters(ByVal ParamArray leading As SqlParameter()) As SqlParameter()
