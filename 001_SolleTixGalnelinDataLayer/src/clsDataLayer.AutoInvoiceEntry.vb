@@ -60,8 +60,8 @@ Partial Public Class clsDataLayer
 
 
             dtpBillSDate = dsTemp.Tables(0).Rows(0).Item("StartDate")
-            ' A start date later than the end date means the period is already billed, so only a
-            ' message is set and nothing is written.
+            ' A start date later than the end date means the period is already billed, so a
+            ' message is set, False is returned and nothing is written.
             If dtpBillSDate <= dtpBillEDate Then
 
                 Dim strTempRemTransno As String = strTransNo

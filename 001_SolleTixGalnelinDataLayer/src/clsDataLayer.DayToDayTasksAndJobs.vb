@@ -560,7 +560,7 @@ Partial Public Class clsDataLayer
                 With dtJobDetails
                     For intCount = 0 To .Rows.Count - 1
                         With .Rows(intCount)
-                            ' SRNo and column 0 are concatenated with "" before Replace,
+                            ' SRNo, StagesOfWork and column 0 are concatenated with "" before Replace,
                             ' because the & operator turns DBNull into an empty string and
                             ' Replace would otherwise receive a DBNull. The table must have
                             ' SRNo, StagesOfWork, Percentage and PercentageOf columns.
