@@ -338,7 +338,7 @@ Partial Public Class clsDataLayer
     End Property
 
     ''' <summary>
-    ''' Written into the update command using the default number-to-text conversion.
+    ''' Written into the update command through fnSqlNumber, in the invariant culture.
     ''' </summary>
     Public Property QueOut() As Double
         Get

@@ -254,7 +254,7 @@ Partial Public Class clsDataLayer
 
                     strSql = "exec Usp_TrfBalancesAc2 '" & Replace(strUserID, "'", "''") & "','" & Replace(strCompanyNames, "'", "''") & "'"
                     ' This count is overwritten by True after the commit. The method's result
-                    ' reflects only whether the commit was reached.
+                    ' reflects whether the commit was reached and the database name restored.
                     returnValue = SqlHelper.ExecuteNonQuery(trSql, CommandType.Text, strSql)
 
                 ElseIf strType = "B" Then

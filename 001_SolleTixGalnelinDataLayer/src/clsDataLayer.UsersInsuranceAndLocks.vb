@@ -263,7 +263,7 @@ Partial Public Class clsDataLayer
             For i As Integer = 0 To dtpolicyReminder.Rows.Count - 1
                 With dtpolicyReminder.Rows(i)
                     ' Each reminder row needs a date in DueDate and a numeric Premium. The premium
-                    ' is sent unquoted, so it must format as a plain number.
+                    ' is sent unquoted through fnSqlNumber, so it goes as a plain number.
                     strSql = "Execute  Usp_InsertPolicyReminder " & intId & ", '" & Format(.Item("DueDate"), "yyyyMMdd") & "', " & fnSqlNumber(.Item("Premium")) & " "
                     SqlHelper.ExecuteNonQuery(objTran, CommandType.Text, strSql)
                 End With
