@@ -3256,7 +3256,8 @@ Public Class clsBLSalesAnalysis
             dtColumn.DataType = GetType(Double)
             dtColumn.DefaultValue = 0.0
             dtSource.Columns.Add(dtColumn)
-            ' Replacing a zero grand total with 1 keeps the expression from dividing by zero.
+            ' A zero grand total is replaced with 1 in a local divisor, which keeps the
+            ' expression from dividing by zero.
             Dim dblDivisor As Double = dblGrandTotal
             If dblDivisor = 0.0 Then dblDivisor = 1
             ' The grand total is written into the expression as a constant. For example, 2500

@@ -205,8 +205,8 @@ Public Class Index
                 Dim _Indextmp As Index
                 _Indextmp = hsIndex(_Index.Name)
                 ' A column is appended only when it is not already in the list. Rows for a, b, a
-                ' give "a,b". The order is the order the rows are read in, since keyno is not used
-                ' for sorting.
+                ' give "a,b". The order is the order the rows are read in, which the query sorts by
+                ' keyno.
                 Dim strcolnames() As String = _Indextmp.ColName.Split(",")
                 Dim flag As Boolean = True
                 For x As Integer = 0 To strcolnames.Length - 1 Step 1
