@@ -54,8 +54,8 @@ Partial Public Class clsDataLayer
 
             strBackupDBName = strdbname
             ' With strName "X" and database "Y" this gives "B4Del_X_Y" followed by a 12-digit
-            ' stamp; hh is the 12-hour clock.
-            backupName = "B4Del_" + fnSafeFileNamePart(strName) + "_" + strdbname + Now.ToString("yyyyMMddhhmm")
+            ' stamp; HH is the 24-hour clock.
+            backupName = "B4Del_" + fnSafeFileNamePart(strName) + "_" + strdbname + Now.ToString("yyyyMMddHHmm")
             ' No file extension is added to the backup file name.
             strfilepath = strBackupPath & "\" & backupName
 

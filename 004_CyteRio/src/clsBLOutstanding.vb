@@ -228,10 +228,9 @@ Public Class clsBLOutstanding
         Dim blnResult As Boolean = True
         Dim settings As New Configuration.AppSettingsReader
         Try
-            ' Taken once so the backup name and the returned path carry the same stamp. hh is the
-            ' 12-hour hour with no AM/PM marker, so a run at 14:05:09 gives 020509 as the time
-            ' part.
-            Dim strBackNo As String = Now.ToString("yyyyMMddhhmmss") & "B4OS"
+            ' Taken once so the backup name and the returned path carry the same stamp. HH is the
+            ' 24-hour hour, so a run at 14:05:09 gives 140509 as the time part.
+            Dim strBackNo As String = Now.ToString("yyyyMMddHHmmss") & "B4OS"
             clsbackuprestore = New clsBLDatabaseBackup
             With clsbackuprestore
                 .DBName = dbName
