@@ -559,7 +559,7 @@ Partial Public Class clsDataLayer
 
             strQuery = "Execute Usp_SaveCollectionFollowup '" & Replace(strTransactionNo, "'", "''") & "','" & Replace(strPartHead, "'", "''") & "'"
             strQuery = strQuery & ",'" & Replace(strType, "'", "''") & "'"
-            ' Dates are sent unquoted as a 12-digit number, yyyyMMddhhmm, e.g. 15 March 2024 09:05
+            ' Dates are sent unquoted as a 12-digit number, yyyyMMddHHmm, e.g. 15 March 2024 09:05
             ' becomes 202403150905. "HH" is the .NET 24-hour field.
             strQuery = strQuery & "," & Format(dtTransDate, "yyyyMMddHHmm") & ""
             strQuery = strQuery & ",'" & Replace(strSubject, "'", "''") & "'"
