@@ -342,7 +342,7 @@ Partial Public Class clsDataLayer
 
             ' The Double becomes text under the invariant culture, so it always uses a dot as the
             ' decimal separator, e.g. 12.5.
-            strSql = "EXECUTE Usp_SaveGpPercent " & dblGpPercent.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & intLoggedCompanyID & ""
+            strSql = "EXECUTE Usp_SaveGpPercent " & fnSqlNumber(dblGpPercent) & "," & intLoggedCompanyID & ""
 
             SqlHelper.ExecuteScalar(conn, CommandType.Text, strSql)
             Return True
