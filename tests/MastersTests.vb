@@ -72,17 +72,13 @@ Public Class MastersTests
             bills.Columns.Add(c, GetType(Double))
         Next
         bills.Rows.Add("OP/1", "Kiran Stores", "B-17", "D", "", "", #4/1/2024#, #3/7/2024#, 500, 500, 0, 0, 0, 0, 0)
-        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
-        Try
+        TestCulture.Under("en-US", Sub()
             Dim m As Long = StandIn.Mark()
             Dim op As New clsBLOpBalAccountOrItem With {.DBName = "Books2024", .LoginCompanyId = 3, .LoginYearID = 8, .UserId = "7", .OpBal = balances, .BrDtl = bills}
             Assert.True(op.fnInsertOutstandingBreakups())
             ' The bill of 7 March 2024 goes as 20240307 whatever order the culture writes a date in.
             Assert.Contains("@BillNo='B-17', @BillDate=20240307,", StandIn.LoggedSince(m))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = culture
-        End Try
+        End Sub)
     End Sub
 
     <Fact>
@@ -124,14 +120,10 @@ Public Class MastersTests
     <Fact>
     Public Sub GrossProfitPercentGoesWithADotUnderACommaCulture()
         Dim m As Long = StandIn.Mark()
-        Dim saved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-        Try
+        TestCulture.Under("de-DE", Sub()
             Dim company As New CyteRio.clsBLCompany With {.DBName = "Books2024", .CompanyId = 3, .GpPercent = 12.5}
             Assert.True(company.fnSaveGPPercent())
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = saved
-        End Try
+        End Sub)
         Assert.Contains("EXECUTE Usp_SaveGpPercent 12.5,3", StandIn.LoggedSince(m))
     End Sub
 End Class

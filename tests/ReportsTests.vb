@@ -160,9 +160,7 @@ Public Class ReportsTests
 
     <Fact>
     Public Sub GstAndLedgerReportsSendEnglishMonthsUnderAnotherCulture()
-        Dim saved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fr-FR")
-        Try
+        TestCulture.Under("fr-FR", Sub()
             Dim m As Long = StandIn.Mark()
             Dim gst As New CyteRio.clsBLGSTR1 With {.DBName = "Books2024", .LoggedInCompanyId = 3, .StartDate = #4/1/2024#, .EndDate = #6/30/2024#}
             gst.GetreportsourceforGSTR1()
@@ -173,9 +171,7 @@ Public Class ReportsTests
             Dim sql As String = StandIn.LoggedSince(m)
             Assert.Contains("usp_GetreportsourceforGSTR1 3,'01-Apr-2024','30-Jun-2024'", sql)
             Assert.Contains("USP_GetReportSourceForLEDGERFromTreeGridview 3,'01-Apr-2024','30-Jun-2024',", sql)
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = saved
-        End Try
+        End Sub)
     End Sub
 
     <Fact>

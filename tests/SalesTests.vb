@@ -168,16 +168,12 @@ Public Class SalesTests
     <Fact>
     Public Sub MahPendingOrdersAndItemsForSaleSendEnglishMonthsUnderAFrenchCulture()
         Dim m As Long = StandIn.Mark()
-        Dim saved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fr-FR")
-        Try
+        TestCulture.Under("fr-FR", Sub()
             Dim bl As New CyteRio.clsBLSalesmah
             bl.DBName = "Books2024" : bl.CompanyID = 3 : bl.PeriodID = 8 : bl.TransactionDate = #2/15/2024# : bl.Ac_Name = "Ravi & Co" : bl.ItemType = "G" : bl.JobType = "S"
             bl.fnGetPendingOrderDetails()
             bl.fnGetItemsForSale()
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = saved
-        End Try
+        End Sub)
         Dim sql As String = StandIn.LoggedSince(m)
         Assert.Contains("Execute Usp_GetReportSourceForPendingSO 3, 8, @JobType, '15-Feb-2024','Y','Y',@ACName,''", sql)
         Assert.Contains("Execute Usp_GetItemsForSale 3,8,'S','G','15-Feb-2024'", sql)

@@ -26,3 +26,17 @@ Public Module StandIn
         End Using
     End Function
 End Module
+
+' Runs a test's work under another culture (the data layer's SQL text must not depend on it) and
+' puts the thread's culture back afterwards.
+Public Module TestCulture
+    Public Sub Under(ByVal name As String, ByVal work As Action)
+        Dim saved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(name)
+        Try
+            work()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = saved
+        End Try
+    End Sub
+End Module
