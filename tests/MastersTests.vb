@@ -126,4 +126,11 @@ Public Class MastersTests
         End Sub)
         Assert.Contains("EXECUTE Usp_SaveGpPercent 12.5,3", StandIn.LoggedSince(m))
     End Sub
+
+    <Fact>
+    Public Sub GroupCompanyCheckAsksWhetherTheCompanyIsAGroup()
+        Dim m As Long = StandIn.Mark("== Books2024 Usp_IsGroupCompany 3" & vbLf & "IsGroup:bit" & vbLf & "1")
+        Assert.True(New CyteRio.clsBLCompany With {.DBName = "Books2024", .CompanyId = 3}.fnIsGroupCompany())
+        Assert.Contains("Execute Usp_IsGroupCompany 3", StandIn.LoggedSince(m))
+    End Sub
 End Class

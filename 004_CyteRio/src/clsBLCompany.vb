@@ -2063,7 +2063,8 @@ Public Class clsBLCompany
     Public Function fnIsGroupCompany() As Boolean
         With clsDataLayer
             .Id = intCompanyID
-            Return CBool(.fnIsDuplicateCompany())
+            .DBName = strdbname
+            Return .fnIsGroupCompany()
         End With
     End Function
 
