@@ -680,28 +680,28 @@ Partial Public Class clsDataLayer
     Public Function fnGetmasterDBConnection() As Data.SqlClient.SqlConnection
         Dim cnSQL As New SqlConnection
         prcReadSettings()
-        cnSQL.ConnectionString = "Data Source = " & strPPServer & "; Initial Catalog =master; User id =sa; password =<db-password> "
+        cnSQL.ConnectionString = "Data Source = " & strPPServer & "; Initial Catalog =master; User id =sa; password =" & strSaPassword
         Return cnSQL
     End Function
     Public Function fnGetperosonalDBConnectionWithSa(ByVal strDB As String) As Data.SqlClient.SqlConnection
         Dim cnSQL As New SqlConnection
         prcReadSettings()
 
-        cnSQL.ConnectionString = "Data Source = " & server & "; Initial Catalog =" & strDB & "; User id =sa; password =<db-password> "
+        cnSQL.ConnectionString = "Data Source = " & server & "; Initial Catalog =" & strDB & "; User id =sa; password =" & strSaPassword
         Return cnSQL
     End Function
 
     Public Function fnGetSelsaraMasterDBConnectionWithSa() As Data.SqlClient.SqlConnection
         Dim cnSQL As New SqlConnection
         prcReadSettings()
-        cnSQL.ConnectionString = "Data Source = " & server & "; Initial Catalog =selsaraMaster; User id =sa; password =<db-password> "
+        cnSQL.ConnectionString = "Data Source = " & server & "; Initial Catalog =selsaraMaster; User id =sa; password =" & strSaPassword
         Return cnSQL
     End Function
 
     Public Function fnGetSbyMasterDBConnectionWithSa() As Data.SqlClient.SqlConnection
         Dim cnSQL As New SqlConnection
         prcReadSettings()
-        cnSQL.ConnectionString = "Data Source = " & server & "; Initial Catalog =sbyMaster; User id =sa; password =<db-password> "
+        cnSQL.ConnectionString = "Data Source = " & server & "; Initial Catalog =sbyMaster; User id =sa; password =" & strSaPassword
         Return cnSQL
     End Function
 
@@ -783,6 +783,9 @@ Partial Public Class clsDataLayer
         strPPServer = System.Configuration.ConfigurationManager.AppSettings("DBServer")
         strPPUserName = System.Configuration.ConfigurationManager.AppSettings("DBUserName")
         strPPPassord = System.Configuration.ConfigurationManager.AppSettings("DBPWD")
+        strSaPassword = System.Configuration.ConfigurationManager.AppSettings("SaPassword")
+        strAppUserPassword = System.Configuration.ConfigurationManager.AppSettings("AppUserPassword")
+        strSbMasterPassword = System.Configuration.ConfigurationManager.AppSettings("SbMasterPassword")
     End Sub
 
     Public Function fnGetSQLTransaction() As SqlTransaction
@@ -814,7 +817,7 @@ Partial Public Class clsDataLayer
 
         If strDb.ToLower = "ppmodel" Then
             strUserName = "appuser"
-            strPwd = "<db-password>"
+            strPwd = strAppUserPassword
             strServer = server
         ElseIf strDb.ToLower = "sbymaster" Then
             strUserName = user
@@ -822,12 +825,12 @@ Partial Public Class clsDataLayer
             strServer = server
         ElseIf strDb.ToLower = "sbymodel" Then
             strUserName = "sbMaster"
-            strPwd = "<db-password>"
+            strPwd = strSbMasterPassword
             strServer = server
 
         ElseIf strDb.ToLower = "ppmasters" Then
             strUserName = "appuser"
-            strPwd = "<db-password>"
+            strPwd = strAppUserPassword
             strServer = server
         Else
             If Conn.State = ConnectionState.Closed Then
@@ -854,7 +857,7 @@ Partial Public Class clsDataLayer
             strval = strDb
             If strDb.ToLower = "ppmodel" Then
                 strUserName = "appuser"
-                strPwd = "<db-password>"
+                strPwd = strAppUserPassword
                 strServer = server
             ElseIf strDb.ToLower = "sbymaster" Then
                 strUserName = user
@@ -862,11 +865,11 @@ Partial Public Class clsDataLayer
                 strServer = server
             ElseIf strDb.ToLower = "sbymodel" Then
                 strUserName = "sbMaster"
-                strPwd = "<db-password>"
+                strPwd = strSbMasterPassword
                 strServer = server
             ElseIf strDb.ToLower = "ppmasters" Then
                 strUserName = "appuser"
-                strPwd = "<db-password>"
+                strPwd = strAppUserPassword
                 strServer = server
             Else
                 conn.Close()

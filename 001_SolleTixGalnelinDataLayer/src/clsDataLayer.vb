@@ -108,6 +108,9 @@ Partial Public Class clsDataLayer
     Private strPPServer As String
     Private strPPUserName As String
     Private strPPPassord As String
+    Private strSaPassword As String
+    Private strAppUserPassword As String
+    Private strSbMasterPassword As String
     Private strdbname As String
     Private strBackupDBName As String
     Private datecreateddate As Date
