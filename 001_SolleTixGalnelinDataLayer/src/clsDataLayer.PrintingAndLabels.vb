@@ -467,7 +467,7 @@ Partial Public Class clsDataLayer
                 con.Close()
             End If
             '@@@ CREATING USERS @@@
-            con.ConnectionString = Replace(con.ConnectionString, "master", strnewdatabase) & " password=<PASSWORD>"
+            con.ConnectionString = Replace(con.ConnectionString, "master", strnewdatabase) & " password=" & strSaPassword
             If (con.State = ConnectionState.Closed) Then
                 con.Open()
             End If

@@ -235,7 +235,7 @@ Partial Public Class clsDataLayer
             If conn.State = ConnectionState.Open Then conn.Close()
             ' Reconnects to the new database so the users, schemas and roles below are created
             ' inside it.
-            conn = fnGetConnection(NewDatabaseName, "<sa-password>", "sa")
+            conn = fnGetConnection(NewDatabaseName, strSaPassword, "sa")
             If conn.State = ConnectionState.Closed Then conn.Open()
             strSql = "CREATE USER [brarevo] FOR LOGIN [brarevo] With DEFAULT_SCHEMA = [brarevo]"
             SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
@@ -296,7 +296,7 @@ Partial Public Class clsDataLayer
         Dim user_bkp As String = user
         Dim dbpwd_bkp As String = DbPassword
         user = "sa"
-        DbPassword = "<sa-password>"
+        DbPassword = strSaPassword
         conn.ConnectionString = "Data Source = " & server & "; Initial Catalog = " & strdbname & "; User id = " & user & "; password = " & DbPassword
         Dim ConnMaster As New SqlConnection(conn.ConnectionString)
         Try
@@ -317,7 +317,7 @@ Partial Public Class clsDataLayer
             ' connection is using.
             strdbname = "master"
             user = "sa"
-            DbPassword = "<sa-password>"
+            DbPassword = strSaPassword
             If conn.State = ConnectionState.Closed Then
                 conn.ConnectionString = "Data Source = " & server & "; Initial Catalog = " & strdbname & "; User id = " & user & "; password = " & DbPassword
                 conn.Open()
