@@ -76,6 +76,8 @@ Public Class AisTests
         Dim cg = details.Single(Function(d) d.IT_Head = "CG")
         Assert.Equal({100D, 1000D, 100000D, 150000D, 120000D}, {cg.Quantity, cg.Buy_Rate, cg.Buy_Value, cg.Sale_Value, cg.FMV})
         Assert.Equal(("SAMPLE IND", "INE000A01011", "112A - LTCG"), (cg.Scrip_Name, cg.ISIN, cg.IT_Schedule))
+        ' None of the statement's text stays behind in the temp folder.
+        Assert.DoesNotContain({"AIS_PDF_Full_Text.txt", "Part_B2_Section.txt", "CG_Section_Only.txt"}, Function(f) File.Exists(Path.Combine(Path.GetTempPath(), f)))
     End Sub
 
     <Theory>

@@ -62,6 +62,15 @@ Public Class AISPDFParser
 
         Catch ex As Exception
             Throw
+        Finally
+            ' The debug files hold the decrypted statement's text, so they are removed once parsing
+            ' ends and none of it stays in the temp folder.
+            For Each debugFile As String In {"AIS_PDF_Full_Text.txt", "Part_B2_Section.txt", "CG_Section_Only.txt"}
+                Try
+                    File.Delete(Path.Combine(Path.GetTempPath(), debugFile))
+                Catch ex As Exception
+                End Try
+            Next
         End Try
 
         Return allDetails
