@@ -81,13 +81,14 @@ Public Class AisTests
     End Sub
 
     <Theory>
-    <InlineData(".json", 0)>
-    <InlineData(".pdf", 1)>
-    Public Sub PreviewGivesPanYearAndCountsPerHead(ext As String, salaries As Integer)
+    <InlineData(".json", 0, 1)>
+    <InlineData(".pdf", 1, 0)>
+    Public Sub PreviewGivesPanYearAndCountsPerHead(ext As String, salaries As Integer, investments As Integer)
         Dim preview = New clsBLAISImport With {.JSONPassword = Password}.fnPreviewAISFile(If(ext = ".json", JsonFile(), PdfFile()))
         Assert.Equal("", preview.ErrorMessage)
         Assert.Equal(("ABCDE1234F", "2025-2026"), (preview.PAN, preview.AssessmentYear))
-        Assert.Equal({3, salaries, 1, 1}, {preview.TotalRecords, preview.SalaryCount, preview.CapitalGainsCount, preview.OtherSourcesCount})
+        ' The total counts every row the import keeps, the JSON's purchase (INV) row too.
+        Assert.Equal({3 + investments, salaries, 1, 1, investments}, {preview.TotalRecords, preview.SalaryCount, preview.CapitalGainsCount, preview.OtherSourcesCount, preview.InvestmentCount})
     End Sub
 
     <Fact>

@@ -407,7 +407,6 @@ Public Class clsBLAISImport
             End If
 
             ' Count by category
-            details = details.Where(Function(d) d.IT_Head <> "INV").ToList()
             If details IsNot Nothing AndAlso details.Count > 0 Then
                 result.TotalRecords = details.Count
                 result.SalaryCount = details.Where(Function(d) d.IT_Head = "SAL").Count()
