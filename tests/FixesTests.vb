@@ -147,6 +147,23 @@ Public Class FixesTests
     End Sub
 
     <Fact>
+    Public Sub CapitalGainDecreaseSavedAgainAfterAFailureStillPostsItsCredits()
+        Dim m As Long = StandIn.Mark("== Books2024 'Broker', 3," & vbLf & "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & "Broker is locked" & vbTab & "0" & vbTab & "NULL" & vbLf &
+                                     "== Books2024 Usp_CallSaveDayBookHdr" & vbLf & "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "9" & vbTab & "SD/0009")
+        Dim decrease As New clsBLInvestment With {.DBName = "Books2024", .CompanyID = 3, .Capgain = True}
+        For Each p In {("Capital Loss", -250.0, True), ("Broker", 100.0, False)}
+            Dim r As DataRow = decrease.PaymentTable.NewRow()
+            r("Ac_Name") = p.Item1 : r("Amount") = p.Item2 : r("Capgain") = p.Item3 : r("Paid_To") = "Tata Steel" : r("Narration") = "Sale"
+            decrease.PaymentTable.Rows.Add(r)
+        Next
+        Assert.False(decrease.fnSaveDecrease(Nothing))
+        Assert.False(decrease.fnSaveDecrease(Nothing))
+        Dim sql As String = StandIn.LoggedSince(m)
+        Assert.Contains("@DrCr='C', @Amount=250", sql)
+        Assert.DoesNotContain("@DrCr='D'", sql)
+    End Sub
+
+    <Fact>
     Public Sub InterestBelowOneUnitIsPostedPositiveOnTheDrSide()
         Dim m As Long = StandIn.Mark("== Books2024 Usp_CallSaveDayBookHdr" & vbLf & "ErrMsg" & vbTab & "Result:int" & vbTab & "Number" & vbLf & vbTab & "7" & vbTab & "JV/0009")
         Dim interest As New DataTable

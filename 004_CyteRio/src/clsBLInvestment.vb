@@ -655,7 +655,8 @@ Public Class clsBLInvestment
                         drNew("DR_CR") = "C"
                         dblAmount = dblAmount * (-1)
                         ' Writes the positive amount back into PaymentTable, so a second call on
-                        ' the same table turns those rows into debits.
+                        ' the same table turns those rows into debits. fnSaveDecrease puts the
+                        ' given amounts back when its save fails.
                         dr("Amount") = dblAmount
                     Else
                         drNew("DR_CR") = "D"
@@ -1366,6 +1367,8 @@ Public Class clsBLInvestment
     ''' </summary>
     Public Function fnSaveDecrease(ByVal Trans As SqlTransaction) As Boolean
         clsDL = New clsDataLayer(strdbname, clsDataLayer.DataBaseType.SQL_SERVER)
+        ' The amounts as given, put back if the save fails, so that saving again posts the same sides.
+        Dim dtPaymentGiven As DataTable = dtPayment.Copy()
 
         With clsDL
             .UserId = struserid
@@ -1434,6 +1437,9 @@ Public Class clsBLInvestment
                 strmessage = "Changes are saved successfully under Entry No." & strTRHTransNo
                 Return True
             Else
+                For intcounter As Integer = 0 To dtPaymentGiven.Rows.Count - 1
+                    dtPayment.Rows(intcounter)("Amount") = dtPaymentGiven.Rows(intcounter)("Amount")
+                Next
                 If .Message = "" Then
                     strmessage = "transaction failed."
                     Return False
