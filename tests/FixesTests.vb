@@ -266,4 +266,10 @@ Public Class FixesTests
         Assert.Equal(40D, pivot.Rows(0)("Rent Cr"))
         Assert.Equal(10D, pivot.Rows(1)("Rent Dr"))
     End Sub
+
+    <Fact>
+    Public Sub FailuresAreReportedAsFailures()
+        ' A pending-items read that can't run (no database named) gives Nothing, as its neighbours do.
+        Assert.Null(New clsBLSalesmah().fnGetItems())
+    End Sub
 End Class

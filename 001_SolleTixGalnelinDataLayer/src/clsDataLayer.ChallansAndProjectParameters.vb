@@ -191,7 +191,7 @@ Partial Public Class clsDataLayer
             End If
             ds = SqlHelper.ExecuteDataset(conn, CommandType.Text, strCmd)
         Catch ex As Exception
-            ds = Nothing
+            Return Nothing
         Finally
             conn.Close()
         End Try
