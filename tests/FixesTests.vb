@@ -271,5 +271,15 @@ Public Class FixesTests
     Public Sub FailuresAreReportedAsFailures()
         ' A pending-items read that can't run (no database named) gives Nothing, as its neighbours do.
         Assert.Null(New clsBLSalesmah().fnGetItems())
+        ' A script import whose second row fails saves nothing, so both rows come back flagged.
+        StandIn.Mark("== Books2024 Usp_CheckduplicateScript2  'Beta'" & vbLf & "Cnt" & vbLf & "many")
+        Dim scripts As New DataTable
+        For Each c In "Script,SC_Type,Sector,MapScript".Split(","c)
+            scripts.Columns.Add(c)
+        Next
+        scripts.Columns.Add("Error", GetType(Boolean))
+        scripts.Rows.Add("Alpha", "", "", "", False) : scripts.Rows.Add("Beta", "", "", "", False)
+        Dim imported As DataTable = New clsBLScriptMaster("Books2024").fnSaveScriptImport(scripts)
+        Assert.Equal({True, True}, imported.Rows.Cast(Of DataRow).Select(Function(r) CBool(r("Error"))))
     End Sub
 End Class

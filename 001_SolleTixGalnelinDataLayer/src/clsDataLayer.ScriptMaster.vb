@@ -12,8 +12,8 @@ Partial Public Class clsDataLayer
 
     ''' <summary>
     ''' Inserts or maps every row in one transaction, so any exception rolls back the whole import.
-    ''' The same table is always returned, including after a rollback, with whatever Error flags
-    ''' were set before the failure.
+    ''' The same table is always returned; after a rollback every row's Error flag is set, as no
+    ''' row was saved.
     ''' </summary>
     Public Function fnSaveScriptImport(ByVal dt As DataTable) As DataTable
         ' Nothing and empty tables are returned unchanged without touching the database.
@@ -93,6 +93,9 @@ Nexti:          Next
             FnLogDlError(ex, strSql, "clsDataLayer.fnSaveScriptImport")
             ' This rolls back mapping updates as well as inserts made by earlier rows.
             If trans IsNot Nothing Then trans.Rollback()
+            For Each drFailed As DataRow In dt.Rows
+                drFailed.Item("Error") = True
+            Next
         Finally
             conn.Close()
         End Try
