@@ -89,4 +89,15 @@ Public Class UpdateTests
             Assert.DoesNotContain("Usp_updateMasterVersion   1,'9.1'", sql)
         Next
     End Sub
+
+    <Fact>
+    Public Sub ModelScriptRunsItsLastBatchWithOrWithoutAClosingGo()
+        For Each ending As String In {"", vbCrLf & "GO"}
+            Dim script As String = Path.Combine(Path.GetTempPath(), "model" & Guid.NewGuid().ToString("N") & ".sql")
+            File.WriteAllText(script, "PRINT 'first'" & vbCrLf & "GO" & vbCrLf & "PRINT 'last'" & ending)
+            Dim m As Long = StandIn.Mark()
+            Assert.True(New clsBLUpdate("ModelDb").FnCreateNewModelDb(script, SolleTix.Galnelin.DataLayer.clsDataLayer.DataBaseType.Model))
+            Assert.Contains("PRINT 'last'", StandIn.LoggedSince(m))
+        Next
+    End Sub
 End Class

@@ -166,19 +166,18 @@ Partial Public Class clsDataLayer
             Dim strScriptPath As String = CStr(appReader.GetValue("scriptPath", GetType(String)))
             Dim fiScript As New FileInfo(strScriptPath)
             ' GO is a client batch separator and not T-SQL, so each batch has to be sent on its
-            ' own. Each "GO"+CRLF is first widened to CRLF+" GO "+CRLF and then split on that
-            ' token. For example, "A"+CRLF+"GO"+CRLF+"B"+CRLF+"GO"+CRLF gives "A"+CRLF, "B"+CRLF
-            ' and "".
+            ' own. A CRLF is added at the end, each "GO"+CRLF is widened to CRLF+" GO "+CRLF and
+            ' the text is split on that token. For example, "A"+CRLF+"GO"+CRLF+"B" gives
+            ' "A"+CRLF and "B"+CRLF.
             Dim strScriptText As String
             Using srScript As StreamReader = fiScript.OpenText()
                 strScriptText = srScript.ReadToEnd()
             End Using
-            Dim arrScript As Object = Split(Replace(strScriptText, "GO" & vbCrLf, vbCrLf & " GO " & vbCrLf), vbCrLf & " GO " & vbCrLf)
+            Dim arrScript As Object = Split(Replace(strScriptText & vbCrLf, "GO" & vbCrLf, vbCrLf & " GO " & vbCrLf), vbCrLf & " GO " & vbCrLf)
             Dim intCnt As Integer
             Dim trans As SqlTransaction
-            ' The last element after the split is never run. A batch only runs if it is followed
-            ' by GO and CRLF, so the script must end that way.
-            For intCnt = 0 To UBound(arrScript) - 1
+            ' Every non-blank element runs, the last one too, whether or not a GO follows it.
+            For intCnt = 0 To UBound(arrScript)
                 strSql = CStr(arrScript(intCnt))
                 If Trim(strSql) <> "" Then
                     ' A failing batch is swallowed and not logged, and the remaining batches still

@@ -264,17 +264,18 @@ Partial Public Class clsDataLayer
             Dim reader As StreamReader = myFile.OpenText()
             Dim text As String = reader.ReadToEnd()
             reader.Close()
-            ' Splitting on a line that holds only GO turns the script into batches. The loop stops
-            ' one short of the last piece, so only text before the final GO line runs. For
-            ' example, "A\r\nGO\r\nB\r\nGO\r\n" splits into A, B and "", and runs A and B.
-            scrt = Split(text, vbNewLine & "GO" & vbNewLine)
-            For i = 0 To UBound(scrt) - 1
+            ' Splitting on a line that holds only GO turns the script into batches; a line break
+            ' is added at the end so a closing GO needs none. Blank pieces are skipped, so the
+            ' last batch runs whether or not a GO follows it. For example, "A\r\nGO\r\nB" and
+            ' "A\r\nGO\r\nB\r\nGO\r\n" both run A and B.
+            scrt = Split(text & vbNewLine, vbNewLine & "GO" & vbNewLine)
+            For i = 0 To UBound(scrt)
 
                 strSql = scrt(i)
                 ' Holds the zero-based index of the batch being run, so after an exception it
                 ' points at the batch that failed.
                 intindex = i
-                SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
+                If Trim(strSql) <> "" Then SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
             Next
             If conn.State = ConnectionState.Open Then conn.Close()
             Return True
