@@ -180,11 +180,11 @@ Partial Public Class clsDataLayer
             For intCnt = 0 To UBound(arrScript)
                 strSql = CStr(arrScript(intCnt))
                 If Trim(strSql) <> "" Then
-                    ' A failing batch is swallowed and not logged, and the remaining batches still
-                    ' run. The export result does not reflect script errors.
+                    ' A failing batch ends the export with False; the batches after it do not run.
                     Try
                         libDAAB.SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
                     Catch ex As Exception
+                        Return False
                     End Try
                 End If
             Next
