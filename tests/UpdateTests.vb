@@ -100,4 +100,13 @@ Public Class UpdateTests
             Assert.Contains("PRINT 'last'", StandIn.LoggedSince(m))
         Next
     End Sub
+
+    <Fact>
+    Public Sub ScriptAfterPeriodCreateRunsItsLastBatchWithoutAClosingGo()
+        Dim script As String = Path.Combine(Path.GetTempPath(), "period" & Guid.NewGuid().ToString("N") & ".sql")
+        File.WriteAllText(script, "PRINT 'first'" & vbCrLf & "GO" & vbCrLf & "PRINT 'last'")
+        Dim m As Long = StandIn.Mark()
+        Assert.True(New clsBLPeriod With {.DBName = "Books2025"}.fnRunScriptAfterCreate(script))
+        Assert.Contains("PRINT 'last'", StandIn.LoggedSince(m))
+    End Sub
 End Class

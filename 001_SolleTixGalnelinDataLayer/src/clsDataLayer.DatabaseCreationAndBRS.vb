@@ -280,22 +280,21 @@ Partial Public Class clsDataLayer
             ' Every "GO" plus line break becomes a fixed marker so the split below happens only at
             ' batch separators that end a line.
             Using reader As StreamReader = FileInfo.OpenText()
-                strData = Replace(reader.ReadToEnd(), "GO" & vbCrLf, vbCrLf & " GO " & vbCrLf)
+                strData = Replace(reader.ReadToEnd() & vbCrLf, "GO" & vbCrLf, vbCrLf & " GO " & vbCrLf)
             End Using
             strData = Split(strData, vbCrLf & " GO " & vbCrLf)
 
-            ' The loop stops one short of the last piece, so text after the final GO is never run
-            ' and the script must end with GO.
-            For i As Integer = 0 To UBound(strData) - 1
+            ' Every piece runs, the last one too, whether or not a GO follows it.
+            For i As Integer = 0 To UBound(strData)
                 strSql = CStr(strData(i))
 
-                ' Blank pieces from consecutive GO lines are skipped. A batch that fails is
-                ' ignored and the remaining batches still run.
+                ' Blank pieces from consecutive GO lines are skipped. A batch that fails ends the
+                ' create with False, through the Catch below, which cleans up the new database.
                 If Trim((strSql)) <> "" Then
                     Try
                         SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
                     Catch ex As Exception
-
+                        Throw
                     End Try
                 End If
             Next
@@ -504,9 +503,9 @@ Partial Public Class clsDataLayer
             Using reader As StreamReader = FileInfo.OpenText()
                 strData = System.Text.RegularExpressions.Regex.Split(reader.ReadToEnd(), "\bGO\b")
             End Using
-            For i As Integer = 0 To UBound(strData) - 1
+            For i As Integer = 0 To UBound(strData)
                 strSql = CStr(strData(i))
-                SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
+                If Trim(strSql) <> "" Then SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
             Next
             Return True
         Catch ex As Exception
