@@ -92,12 +92,14 @@ Public Class UpdateTests
 
     <Fact>
     Public Sub ModelScriptRunsItsLastBatchWithOrWithoutAClosingGo()
-        For Each ending As String In {"", vbCrLf & "GO"}
+        For Each ending As String In {"", vbCrLf & "GO", vbCrLf & "GO" & vbCrLf}
             Dim script As String = Path.Combine(Path.GetTempPath(), "model" & Guid.NewGuid().ToString("N") & ".sql")
             File.WriteAllText(script, "PRINT 'first'" & vbCrLf & "GO" & vbCrLf & "PRINT 'last'" & ending)
             Dim m As Long = StandIn.Mark()
             Assert.True(New clsBLUpdate("ModelDb").FnCreateNewModelDb(script, SolleTix.Galnelin.DataLayer.clsDataLayer.DataBaseType.Model))
             Assert.Contains("PRINT 'last'", StandIn.LoggedSince(m))
+            ' No batch of only the line break after the closing GO is sent.
+            Assert.DoesNotContain("BATCH" & vbTab & " " & vbLf, StandIn.LoggedSince(m))
         Next
     End Sub
 

@@ -288,9 +288,10 @@ Partial Public Class clsDataLayer
             For i As Integer = 0 To UBound(strData)
                 strSql = CStr(strData(i))
 
-                ' Blank pieces from consecutive GO lines are skipped. A batch that fails ends the
-                ' create with False, through the Catch below, which cleans up the new database.
-                If Trim((strSql)) <> "" Then
+                ' Blank pieces, from consecutive GO lines or after the closing GO, are skipped. A
+                ' batch that fails ends the create with False, through the Catch below, which
+                ' cleans up the new database.
+                If strSql.Trim() <> "" Then
                     Try
                         SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
                     Catch ex As Exception
@@ -505,7 +506,7 @@ Partial Public Class clsDataLayer
             End Using
             For i As Integer = 0 To UBound(strData)
                 strSql = CStr(strData(i))
-                If Trim(strSql) <> "" Then SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
+                If strSql.Trim() <> "" Then SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
             Next
             Return True
         Catch ex As Exception

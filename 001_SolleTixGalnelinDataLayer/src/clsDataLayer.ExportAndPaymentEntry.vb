@@ -179,7 +179,7 @@ Partial Public Class clsDataLayer
             ' Every non-blank element runs, the last one too, whether or not a GO follows it.
             For intCnt = 0 To UBound(arrScript)
                 strSql = CStr(arrScript(intCnt))
-                If Trim(strSql) <> "" Then
+                If strSql.Trim() <> "" Then
                     ' A failing batch ends the export with False; the batches after it do not run.
                     Try
                         libDAAB.SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)

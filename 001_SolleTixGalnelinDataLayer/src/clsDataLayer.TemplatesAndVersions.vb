@@ -275,7 +275,7 @@ Partial Public Class clsDataLayer
                 ' Holds the zero-based index of the batch being run, so after an exception it
                 ' points at the batch that failed.
                 intindex = i
-                If Trim(strSql) <> "" Then SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
+                If strSql.Trim() <> "" Then SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
             Next
             If conn.State = ConnectionState.Open Then conn.Close()
             Return True
