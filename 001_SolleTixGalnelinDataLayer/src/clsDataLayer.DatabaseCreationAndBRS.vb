@@ -292,11 +292,7 @@ Partial Public Class clsDataLayer
                 ' batch that fails ends the create with False, through the Catch below, which
                 ' cleans up the new database.
                 If strSql.Trim() <> "" Then
-                    Try
-                        SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
-                    Catch ex As Exception
-                        Throw
-                    End Try
+                    SqlHelper.ExecuteNonQuery(conn, CommandType.Text, strSql)
                 End If
             Next
             If conn.State = ConnectionState.Open Then conn.Close()
