@@ -133,4 +133,17 @@ Public Class MastersTests
         Assert.True(New CyteRio.clsBLCompany With {.DBName = "Books2024", .CompanyId = 3}.fnIsGroupCompany())
         Assert.Contains("Execute Usp_IsGroupCompany 3", StandIn.LoggedSince(m))
     End Sub
+
+    <Fact>
+    Public Sub AccountsToDeleteAreCheckedAgainstTheUnusedList()
+        StandIn.Mark("== Books2024 usp_GetUnUsedAccountNames 3" & vbLf & "Ac_Name" & vbLf & "Cash")
+        Assert.Equal("'Bank'|", New CyteRio.clsBLAccountMaster With {.DBName = "Books2024", .LoggedCompanyId = 3, .AccountList = "'Cash'|'Bank'|"}.fnValidateAccounts())
+        ' An unused list that can't be read (no database named) raises its own error.
+        Dim master As New CyteRio.clsBLAccountMaster With {.AccountList = "'Cash'|"}
+        For Each validate As Func(Of String) In New Func(Of String)() {AddressOf master.fnValidateAccounts, AddressOf master.fnValidateScripts,
+                AddressOf master.fnValidateShareBrokers, AddressOf master.fnValidateDP, AddressOf master.fnValidateGroup,
+                AddressOf master.fnValidatePolicy, AddressOf master.fnValidateSector}
+            Assert.Equal("Please Enter DataBase Name.", Assert.Throws(Of Exception)(Function() validate()).Message)
+        Next
+    End Sub
 End Class

@@ -104,11 +104,13 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
-    Public Sub ScriptAfterPeriodCreateRunsItsLastBatchWithoutAClosingGo()
+    Public Sub ScriptAfterPeriodCreateSplitsOnlyAtGoLinesAndRunsItsLastBatch()
         Dim script As String = Path.Combine(Path.GetTempPath(), "period" & Guid.NewGuid().ToString("N") & ".sql")
-        File.WriteAllText(script, "PRINT 'first'" & vbCrLf & "GO" & vbCrLf & "PRINT 'last'")
+        File.WriteAllText(script, "PRINT 'READY TO GO'" & vbCrLf & "GO" & vbCrLf & "PRINT 'last'")
         Dim m As Long = StandIn.Mark()
         Assert.True(New clsBLPeriod With {.DBName = "Books2025"}.fnRunScriptAfterCreate(script))
+        ' A GO word inside a batch does not cut it.
+        Assert.Contains("PRINT 'READY TO GO'", StandIn.LoggedSince(m))
         Assert.Contains("PRINT 'last'", StandIn.LoggedSince(m))
     End Sub
 End Class

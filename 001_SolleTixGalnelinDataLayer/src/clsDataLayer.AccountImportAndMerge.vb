@@ -229,7 +229,7 @@ Partial Public Class clsDataLayer
             ' The company id is appended as the procedure's only argument.
             dsData = SqlHelper.ExecuteDataset(conn, CommandType.Text, "usp_GetUnUsedAccountNames " & intLoggedCompanyID)
         Catch ex As Exception
-            dsData = Nothing
+            Throw
         Finally
             conn.Close()
         End Try
@@ -246,7 +246,7 @@ Partial Public Class clsDataLayer
             ' This procedure is called with no company id.
             dsData = SqlHelper.ExecuteDataset(conn, CommandType.Text, "usp_GetUnUsedScripts ")
         Catch ex As Exception
-            dsData = Nothing
+            Throw
         Finally
             conn.Close()
         End Try
@@ -263,7 +263,7 @@ Partial Public Class clsDataLayer
             ' This procedure is called with no company id.
             dsData = SqlHelper.ExecuteDataset(conn, CommandType.Text, "usp_GetUnUsedShareBrokers ")
         Catch ex As Exception
-            dsData = Nothing
+            Throw
         Finally
             conn.Close()
         End Try
@@ -279,7 +279,7 @@ Partial Public Class clsDataLayer
             End If
             dsData = SqlHelper.ExecuteDataset(conn, CommandType.Text, "usp_GetUnUsedDP " & intLoggedCompanyID)
         Catch ex As Exception
-            dsData = Nothing
+            Throw
         Finally
             conn.Close()
         End Try
@@ -295,7 +295,7 @@ Partial Public Class clsDataLayer
             End If
             dsData = SqlHelper.ExecuteDataset(conn, CommandType.Text, "usp_GetUnUsedGroup " & intLoggedCompanyID)
         Catch ex As Exception
-            dsData = Nothing
+            Throw
         Finally
             conn.Close()
         End Try
@@ -310,7 +310,7 @@ Partial Public Class clsDataLayer
             End If
             dsData = SqlHelper.ExecuteDataset(conn, CommandType.Text, "usp_GetUnUsedPolicy  " & intLoggedCompanyID)
         Catch ex As Exception
-            dsData = Nothing
+            Throw
         Finally
             conn.Close()
         End Try
@@ -327,7 +327,7 @@ Partial Public Class clsDataLayer
             ' This procedure is called with no company id.
             dsData = SqlHelper.ExecuteDataset(conn, CommandType.Text, "usp_GetUnUsedSector  ")
         Catch ex As Exception
-            dsData = Nothing
+            Throw
         Finally
             conn.Close()
         End Try

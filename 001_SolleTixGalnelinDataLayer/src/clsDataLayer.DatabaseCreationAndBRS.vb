@@ -277,10 +277,10 @@ Partial Public Class clsDataLayer
             strScriptPath = CStr(mycnfg.GetValue("scriptPath", GetType(System.String)))
             Dim FileInfo As New FileInfo(strScriptPath)
             Dim strData As Object
-            ' Every "GO" plus line break becomes a fixed marker so the split below happens only at
-            ' batch separators that end a line.
+            ' Every line that holds only "GO" becomes a fixed marker so the split below happens only
+            ' at batch separators, not at a GO that ends a longer line, as in "CARGO".
             Using reader As StreamReader = FileInfo.OpenText()
-                strData = Replace(reader.ReadToEnd() & vbCrLf, "GO" & vbCrLf, vbCrLf & " GO " & vbCrLf)
+                strData = System.Text.RegularExpressions.Regex.Replace(reader.ReadToEnd() & vbCrLf, "^[ \t]*GO\r\n", vbCrLf & " GO " & vbCrLf, System.Text.RegularExpressions.RegexOptions.Multiline)
             End Using
             strData = Split(strData, vbCrLf & " GO " & vbCrLf)
 
@@ -485,8 +485,8 @@ Partial Public Class clsDataLayer
         End Try
     End Function
     ''' <summary>
-    ''' Splits on every GO word, not only on separator lines. The first failing batch stops
-    ''' the run and is rethrown with its message only. As above, text after the last GO is not run.
+    ''' Splits on lines that hold only GO, so a GO word inside a batch stays in it. The first
+    ''' failing batch stops the run and is rethrown with its message only.
     ''' </summary>
     Public Function fnRunScriptAfterCreate(ByVal scriptpath As String) As Boolean
         Try
@@ -498,7 +498,7 @@ Partial Public Class clsDataLayer
             Dim FileInfo As New FileInfo(scriptpath)
             Dim strData As Object
             Using reader As StreamReader = FileInfo.OpenText()
-                strData = System.Text.RegularExpressions.Regex.Split(reader.ReadToEnd(), "\bGO\b")
+                strData = System.Text.RegularExpressions.Regex.Split(reader.ReadToEnd(), "^[ \t]*GO[ \t]*\r?$", System.Text.RegularExpressions.RegexOptions.Multiline)
             End Using
             For i As Integer = 0 To UBound(strData)
                 strSql = CStr(strData(i))

@@ -166,14 +166,14 @@ Partial Public Class clsDataLayer
             Dim strScriptPath As String = CStr(appReader.GetValue("scriptPath", GetType(String)))
             Dim fiScript As New FileInfo(strScriptPath)
             ' GO is a client batch separator and not T-SQL, so each batch has to be sent on its
-            ' own. A CRLF is added at the end, each "GO"+CRLF is widened to CRLF+" GO "+CRLF and
-            ' the text is split on that token. For example, "A"+CRLF+"GO"+CRLF+"B" gives
-            ' "A"+CRLF and "B"+CRLF.
+            ' own. A CRLF is added at the end, each line of only "GO"+CRLF is widened to
+            ' CRLF+" GO "+CRLF and the text is split on that token. For example,
+            ' "A"+CRLF+"GO"+CRLF+"B" gives "A"+CRLF and "B"+CRLF.
             Dim strScriptText As String
             Using srScript As StreamReader = fiScript.OpenText()
                 strScriptText = srScript.ReadToEnd()
             End Using
-            Dim arrScript As Object = Split(Replace(strScriptText & vbCrLf, "GO" & vbCrLf, vbCrLf & " GO " & vbCrLf), vbCrLf & " GO " & vbCrLf)
+            Dim arrScript As Object = Split(System.Text.RegularExpressions.Regex.Replace(strScriptText & vbCrLf, "^[ \t]*GO\r\n", vbCrLf & " GO " & vbCrLf, System.Text.RegularExpressions.RegexOptions.Multiline), vbCrLf & " GO " & vbCrLf)
             Dim intCnt As Integer
             Dim trans As SqlTransaction
             ' Every non-blank element runs, the last one too, whether or not a GO follows it.
