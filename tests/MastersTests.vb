@@ -146,4 +146,19 @@ Public Class MastersTests
             Assert.Equal("Please Enter DataBase Name.", Assert.Throws(Of Exception)(Function() validate()).Message)
         Next
     End Sub
+
+    <Fact>
+    Public Sub AccountImportThatFailsOnALaterRowFlagsEveryRow()
+        ' The second account's duplicate check can't be read, so the import rolls back and no row reads as saved.
+        StandIn.Mark("== Books2024 CO_GrpCoId" & vbLf & "CO_GrpCoId:int" & vbLf & "1" & vbLf &
+                     "== Books2024 Usp_CheckduplicateAccountName2 'Bank'" & vbLf & "Cnt" & vbLf & "many")
+        Dim accounts As New DataTable
+        For Each c In "type,Group,Account,AcType,AcName,Address1,Address2".Split(","c)
+            accounts.Columns.Add(c)
+        Next
+        accounts.Columns.Add("Error", GetType(Boolean))
+        accounts.Rows.Add("1", "", "Cash", "", "", "", "", False) : accounts.Rows.Add("1", "", "Bank", "", "", "", "", False)
+        Dim saved As DataTable = New CyteRio.clsBLAccountMaster With {.DBName = "Books2024", .ComId = 3}.fnSaveAccountImport(accounts)
+        Assert.Equal({True, True}, saved.Rows.Cast(Of DataRow).Select(Function(r) CBool(r("Error"))))
+    End Sub
 End Class

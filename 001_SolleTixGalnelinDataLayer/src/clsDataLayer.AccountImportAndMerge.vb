@@ -31,7 +31,7 @@ Partial Public Class clsDataLayer
                 conn.Open()
             End If
             ' One transaction covers the whole table. Any exception undoes every insert and
-            ' rename, and dt is still returned with whatever Error flags were set.
+            ' rename, and dt is still returned with every row's Error flag set, as no row was saved.
             tran = conn.BeginTransaction("Account")
             For i As Integer = 0 To dt.Rows.Count - 1
                 With dt.Rows(i)
@@ -59,8 +59,7 @@ Partial Public Class clsDataLayer
                 Else
                     strSql = "Execute Usp_CheckduplicateAccountName2 '" & Replace(strName, "'", "''") & "', '" & intCompanyId & "'"
                     ' A name that already exists is flagged in the row's Error column and
-                    ' skipped, so dt must carry that column. The flag stays set even if a
-                    ' later row fails and the transaction is rolled back.
+                    ' skipped, so dt must carry that column.
                     If CInt(SqlHelper.ExecuteScalar(tran, CommandType.Text, strSql)) >= 1 Then
                         dt.Rows(i)("Error") = True
                         Continue For
@@ -108,6 +107,9 @@ Partial Public Class clsDataLayer
             ' failed before the rollback.
             Call FnLogDlError(ex, strSql, "clsDataLayer.fnSaveAccountImport")
             If tran IsNot Nothing Then tran.Rollback()
+            For Each drFailed As DataRow In dt.Rows
+                drFailed.Item("Error") = True
+            Next
         Finally
             conn.Close()
         End Try
